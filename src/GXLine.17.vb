@@ -1,0 +1,430 @@
+Option Strict Off
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports System.Data.OleDb
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.Geometry
+Partial Public Class GXLine
+    Partial Class GYLine
+
+#Region "fields"
+#End Region
+#Region "properities"
+#End Region
+
+
+        Public Sub Update(ByVal conn1 As OleDbConnection, ByVal conn2 As OleDbConnection)
+            Dim sql As String
+            Dim sqlh As String
+            Dim str As New Text.StringBuilder
+            str.Append("Type = '" & Type & "',")
+            str.Append("qdh = '" & _startNodeId & "',")
+            str.Append("S_Deep = " & S_Deep & ",")
+            str.Append("zdh = '" & _endNodeId & "',")
+            str.Append("E_Deep = " & E_Deep & ",")
+            str.Append("PSize = '" & PSize & "',")
+            str.Append("EmBed = '" & EmbedMode & "',")
+            str.Append("Material = '" & Material & "',")
+            str.Append("ServiceLife = " & ServiceLife & ",")
+            str.Append("Address = '" & Address & "',")
+            str.Append("[Note] = '" & Note & "',")
+            str.Append("status = '" & status.ToString & "',")
+            str.Append("Pressure = '" & Pressure & "',")
+            str.Append("MDate = '" & MDate.ToLongDateString & "',")
+            str.Append("SDate = '" & SDate.ToLongDateString & "',")
+            str.Append("Belong = '" & Belong & "',")
+            str.Append("SUnit = '" & SUnit & "',")
+            str.Append("Operator = '" & [Operator] & "',")
+            str.Append("DataSource = '" & DataSource.ToString & "',")
+            str.Append("LLong = '" & LLong & "',")
+            str.Append("SType = '" & SType & "',")
+            str.Append("Plan = '" & Plan & "',")
+            Dim gxdm As String = ""
+            sqlh = "select * from gxbm where GXZL = ?"
+            Dim lda As New OleDbDataAdapter(sqlh, conn2)
+            lda.SelectCommand.Parameters.AddWithValue("@GXZL", If(Type, ""))
+            Dim ldt As New DataTable
+            lda.Fill(ldt)
+            If ldt.Rows.Count > 0 Then
+                gxdm = ldt.Rows(0)("GXBM").ToString()
+            End If
+            str.Append("Code = '" & gxdm & "',")
+            str.Append("Gxbh = '" & _startNodeId & _endNodeId & "',")
+            Dim zt As String = Getdalei(Type)
+            str.Append("ZType = '" & zt & "',")
+            str.Length -= 1
+            sql = "update Line set " + str.ToString + " where ID=" & _firstRecordId
+            Dim cmd As New OleDbCommand(sql, conn1)
+            cmd.ExecuteNonQuery()
+            sql = "update Line set startx=" & startx.ToString + ",starty=" & starty.ToString + ",starth=" & starth.ToString + ",endx=" & endx.ToString + ",endy=" & endy.ToString + ",endh=" & endh.ToString
+            sql = sql + " where line.ID=" & _firstRecordId
+            cmd = New OleDbCommand(sql, conn1)
+            cmd.ExecuteNonQuery()
+            Try
+                If Type <> "" Then
+                    Dim Cizo As String, len As String = "0"
+                    Dim s, e As String
+                    Dim starty, enddy As Double
+                    s = "" : e = ""
+                    Cizo = PSize : Dim xxi As Integer = 0
+                    Dim d As String = EmbedMode : starty = starth : enddy = endh
+                    s = S_Deep.ToString : e = E_Deep.ToString
+                    Dim sstartb As String = "0", sendb As String = "0", estartb As String = "0", eendb As String = "0"
+                    If Cizo = "" Then Cizo = "0"
+                    xxi = 0
+                    xxi = Cizo.IndexOf("X")
+                    If Convert.ToDouble(xxi) > 0 Then
+                        len = (Convert.ToDouble(Cizo.Substring(xxi + 1)) / 1000).ToString()
+                    Else
+                        len = Convert.ToString(Convert.ToDouble(Cizo) / 1000)
+                    End If
+                    If Type = "HS" Or Type = "YS" Or Type = "WS" Or Type = "AS" Then
+                        sstartb = Convert.ToString(starty - Convert.ToDouble(s)).Trim : sendb = Convert.ToString(starty - Convert.ToDouble(s) + Convert.ToDouble(len)).Trim
+                    Else
+                        If d = "方沟" Or d = "管沟" Or d = "矩形管沟" Then
+                            sstartb = Convert.ToString(starty - Convert.ToDouble(s)).Trim : sendb = Convert.ToString(starty - Convert.ToDouble(s) + Convert.ToDouble(len)).Trim
+                        Else
+                            sstartb = Convert.ToString(starty - Convert.ToDouble(s) - Convert.ToDouble(len)).Trim : sendb = Convert.ToString(starty - Convert.ToDouble(s)).Trim
+                        End If
+                    End If
+                    If Type = "HS" Or Type = "YS" Or Type = "WS" Or Type = "AS" Then
+                        estartb = Convert.ToString(enddy - Convert.ToDouble(e)).Trim : eendb = Convert.ToString(enddy - Convert.ToDouble(e) + Convert.ToDouble(len)).Trim
+                    Else
+                        If d = "方沟" Or d = "管沟" Or d = "矩形管沟" Then
+                            estartb = Convert.ToString(enddy - Convert.ToDouble(e)).Trim : eendb = Convert.ToString(enddy - Convert.ToDouble(e) + Convert.ToDouble(len)).Trim
+                        Else
+                            estartb = Convert.ToString(enddy - Convert.ToDouble(e) - Convert.ToDouble(len)).Trim : eendb = Convert.ToString(enddy - Convert.ToDouble(e)).Trim
+                        End If
+                    End If
+                    sql = "update line set startbottom='" + sstartb + "',endbottom='" + estartb + "',startcrow='" + sendb + "',endcrow='" + eendb + "' where ID=" + _firstRecordId.ToString
+                    cmd = New OleDbCommand(sql, conn1)
+                    cmd.ExecuteNonQuery()
+                    sql = "update line set startbottom='" + estartb + "',endbottom='" + sstartb + "',startcrow='" + eendb + "',endcrow='" + sendb + "' where ID=" + _endRecordId.ToString
+                    cmd = New OleDbCommand(sql, conn1)
+                    cmd.ExecuteNonQuery()
+                End If
+            Catch ex As Exception
+            End Try
+            str = New Text.StringBuilder
+            str.Append("Type = '" & Type & "',")
+            str.Append("qdh = '" & _endNodeId & "',")
+            str.Append("S_Deep = " & E_Deep & ",")
+            str.Append("zdh = '" & _startNodeId & "',")
+            str.Append("E_Deep = " & S_Deep & ",")
+            str.Append("PSize = '" & PSize & "',")
+            str.Append("EmBed = '" & EmbedMode & "',")
+            str.Append("Material = '" & Material & "',")
+            str.Append("ServiceLife = '" & ServiceLife & "',")
+            str.Append("Address = '" & Address & "',")
+            str.Append("[Note] = '" & Note & "',")
+            str.Append("status = '" & status.ToString & "',")
+            str.Append("Pressure = '" & Pressure & "',")
+            str.Append("MDate = '" & MDate.ToLongDateString & "',")
+            str.Append("SDate = '" & SDate.ToLongDateString & "',")
+            str.Append("Belong = '" & Belong & "',")
+            str.Append("SUnit = '" & SUnit & "',")
+            str.Append("Operator = '" & [Operator] & "',")
+            str.Append("DataSource = '" & DataSource.ToString & "',")
+            str.Append("LLong = '" & LLong & "',")
+            str.Append("SType = '" & SType & "',")
+            str.Append("Plan = '" & Plan & "',")
+            str.Append("Code = '" & gxdm & "',")
+            str.Append("Gxbh = '" & _endNodeId & _startNodeId & "',")
+            str.Append("ZType = '" & zt & "',")
+            str.Append("startx = " & endx & ",")
+            str.Append("starty = " & endy & ",")
+            str.Append("starth = " & endh & ",")
+            str.Append("endx = " & startx & ",")
+            str.Append("endy = " & starty & ",")
+            str.Append("endh = " & starth & ",")
+
+            str.Length -= 1
+            sql = "update Line set " + str.ToString + " where ID=" & _endRecordId
+            cmd = New OleDbCommand(sql, conn1)
+            cmd.ExecuteNonQuery()
+
+            If S_Point IsNot Nothing And E_Point IsNot Nothing Then
+                If S_Point.Length > 6 And E_Point.Length > 6 Then
+                    Dim prjno As String = Row("Prj_No")
+                    _lineNo = Type & prjno & S_Point.Substring(S_Point.Length - 6) & E_Point.Substring(E_Point.Length - 6)
+                    Dim lno2 As String = Type & prjno & E_Point.Substring(E_Point.Length - 6) & S_Point.Substring(S_Point.Length - 6)
+                    sql = "update Line set S_Point='" & S_Point & "',E_Point='" & E_Point & "',Lno='" & _lineNo & "' where ID=" & _firstRecordId
+                    cmd = New OleDbCommand(sql, conn1)
+                    cmd.ExecuteNonQuery()
+                    sql = "update Line set S_Point='" & E_Point & "',E_Point='" & S_Point & "',Lno='" & lno2 & "' where ID=" & _endRecordId
+                    cmd = New OleDbCommand(sql, conn1)
+                    cmd.ExecuteNonQuery()
+                End If
+            End If
+
+        End Sub
+        Public Sub UpdateDX(ByVal conn1 As OleDbConnection, ByVal conn2 As OleDbConnection)
+            Dim sql As String
+            Dim sqlh As String
+            Dim str As New Text.StringBuilder
+            str.Append("Type = '" & Type & "',")
+            str.Append("qdh = '" & _startNodeId & "',")
+            str.Append("S_Deep = " & S_Deep & ",")
+            str.Append("zdh = '" & _endNodeId & "',")
+            str.Append("E_Deep = " & E_Deep & ",")
+            str.Append("PSize = '" & PSize & "',")
+            str.Append("EmBed = '" & EmbedMode & "',")
+            str.Append("Material = '" & Material & "',")
+            str.Append("ServiceLife = " & ServiceLife & ",")
+            str.Append("Address = '" & Address & "',")
+            str.Append("[Note] = '" & Note & "',")
+            str.Append("status = '" & status.ToString & "',")
+            str.Append("Pressure = '" & Pressure & "',")
+            str.Append("MDate = '" & MDate.ToLongDateString & "',")
+            str.Append("SDate = '" & SDate.ToLongDateString & "',")
+            str.Append("Belong = '" & Belong & "',")
+            str.Append("SUnit = '" & SUnit & "',")
+            str.Append("Operator = '" & [Operator] & "',")
+            str.Append("DataSource = '" & DataSource.ToString & "',")
+            str.Append("LLong = '" & LLong & "',")
+            str.Append("SType = '" & SType & "',")
+            str.Append("Plan = '" & Plan & "',")
+            Dim gxdm As String = ""
+            sqlh = "select * from gxbm where GXZL = ?"
+            Dim lda As New OleDbDataAdapter(sqlh, conn2)
+            lda.SelectCommand.Parameters.AddWithValue("@GXZL", If(Type, ""))
+            Dim ldt As New DataTable
+            lda.Fill(ldt)
+            If ldt.Rows.Count > 0 Then
+                gxdm = ldt.Rows(0)("GXBM").ToString()
+            End If
+            str.Append("Code = '" & gxdm & "',")
+            str.Append("Gxbh = '" & _startNodeId & _endNodeId & "',")
+            Dim zt As String = Getdalei(Type)
+            str.Append("ZType = '" & zt & "',")
+            str.Length -= 1
+            sql = "update Line set " + str.ToString + " where ID=" & _firstRecordId
+            Dim cmd As New OleDbCommand(sql, conn1)
+            cmd.ExecuteNonQuery()
+            sql = "update Line set startx=" & startx.ToString + ",starty=" & starty.ToString + ",starth=" & starth.ToString + ",endx=" & endx.ToString + ",endy=" & endy.ToString + ",endh=" & endh.ToString
+            sql = sql + " where line.ID=" & _firstRecordId
+            cmd = New OleDbCommand(sql, conn1)
+            cmd.ExecuteNonQuery()
+            Try
+                If Type <> "" Then
+                    Dim Cizo As String, len As String = "0"
+                    Dim s, e As String
+
+                    s = "" : e = ""
+                    Cizo = PSize : Dim xxi As Integer = 0
+                    Dim d As String = EmbedMode : Dim starty, enddy As Double
+                    starty = starth : enddy = endh
+                    s = S_Deep.ToString : e = E_Deep.ToString
+                    Dim sstartb As String = "0", sendb As String = "0", estartb As String = "0", eendb As String = "0"
+                    If Cizo = "" Then Cizo = "0"
+                    xxi = 0
+                    xxi = Cizo.IndexOf("X")
+                    If Convert.ToDouble(xxi) > 0 Then
+                        len = (Convert.ToDouble(Cizo.Substring(xxi + 1)) / 1000).ToString()
+                    Else
+                        len = Convert.ToString(Convert.ToDouble(Cizo) / 1000)
+                    End If
+                    If Type = "HS" Or Type = "YS" Or Type = "WS" Or Type = "AS" Then
+                        sstartb = Convert.ToString(starty - Convert.ToDouble(s)).Trim : sendb = Convert.ToString(starty - Convert.ToDouble(s) + Convert.ToDouble(len)).Trim
+                    Else
+                        If d = "方沟" Or d = "管沟" Or d = "矩形管沟" Then
+                            sstartb = Convert.ToString(starty - Convert.ToDouble(s)).Trim : sendb = Convert.ToString(starty - Convert.ToDouble(s) + Convert.ToDouble(len)).Trim
+                        Else
+                            sstartb = Convert.ToString(starty - Convert.ToDouble(s) - Convert.ToDouble(len)).Trim : sendb = Convert.ToString(starty - Convert.ToDouble(s)).Trim
+                        End If
+                    End If
+                    If Type = "HS" Or Type = "YS" Or Type = "WS" Or Type = "AS" Then
+                        estartb = Convert.ToString(enddy - Convert.ToDouble(e)).Trim : eendb = Convert.ToString(enddy - Convert.ToDouble(e) + Convert.ToDouble(len)).Trim
+                    Else
+                        If d = "方沟" Or d = "管沟" Or d = "矩形管沟" Then
+                            estartb = Convert.ToString(enddy - Convert.ToDouble(e)).Trim : eendb = Convert.ToString(enddy - Convert.ToDouble(e) + Convert.ToDouble(len)).Trim
+                        Else
+                            estartb = Convert.ToString(enddy - Convert.ToDouble(e) - Convert.ToDouble(len)).Trim : eendb = Convert.ToString(enddy - Convert.ToDouble(e)).Trim
+                        End If
+                    End If
+                    sql = "update line set startbottom='" + sstartb + "',endbottom='" + estartb + "',startcrow='" + sendb + "',endcrow='" + eendb + "' where ID=" + _firstRecordId.ToString
+                    cmd = New OleDbCommand(sql, conn1)
+                    cmd.ExecuteNonQuery()
+
+                End If
+
+            Catch ex As Exception
+            End Try
+
+
+            If S_Point IsNot Nothing And E_Point IsNot Nothing Then
+                If S_Point.Length > 6 And E_Point.Length > 6 Then
+                    Dim prjno As String = Row("Prj_No")
+                    _lineNo = Type & prjno & S_Point.Substring(S_Point.Length - 6) & E_Point.Substring(E_Point.Length - 6)
+                    Dim lno2 As String = Type & prjno & E_Point.Substring(E_Point.Length - 6) & S_Point.Substring(S_Point.Length - 6)
+                    sql = "update Line set S_Point='" & S_Point & "',E_Point='" & E_Point & "',Lno='" & _lineNo & "' where ID=" & _firstRecordId
+                    cmd = New OleDbCommand(sql, conn1)
+                    cmd.ExecuteNonQuery()
+                End If
+            End If
+
+        End Sub
+        Public Sub Insert(ByVal conn1 As OleDbConnection, ByVal conn2 As OleDbConnection, _
+                          ByVal Prj_Name As String, ByVal Prj_No As String)
+            Dim sql As String
+            Dim sqlh As String
+            Dim str, str2 As New Text.StringBuilder
+            Dim strf As New Text.StringBuilder
+            strf.Append("'" & Prj_Name & "',")
+            str.Append("'" & Prj_Name & "',")
+            str2.Append("[Prj_Name],")
+            strf.Append("'" & Prj_No & "',")
+            str.Append("'" & Prj_No & "',")
+            str2.Append("[Prj_No],")
+            strf.Append("'" & Type & "',")
+            str.Append("'" & Type & "',")
+            str2.Append("[Type],")
+            Dim zt As String = Getdalei(Type)
+            strf.Append("'" & zt & "',")
+            str.Append("'" & zt & "',")
+            str2.Append("[ZType],")
+            strf.Append("'" & _startNodeId & "',")
+            str.Append("'" & _endNodeId & "',")
+            str2.Append("[qdh],")
+            strf.Append("" & S_Deep & ",")
+            str.Append("" & E_Deep & ",")
+            str2.Append("[S_Deep],")
+            strf.Append("'" & _endNodeId & "',")
+            str.Append("'" & _startNodeId & "',")
+            str2.Append("[zdh],")
+            strf.Append("" & E_Deep & ",")
+            str.Append("" & S_Deep & ",")
+            str2.Append("[E_Deep],")
+            strf.Append("'" & PSize & "',")
+            str.Append("'" & PSize & "',")
+            str2.Append("[PSize],")
+            strf.Append("'" & EmbedMode & "',")
+            str.Append("'" & EmbedMode & "',")
+            str2.Append("[EmBed],")
+            strf.Append("'" & Material & "',")
+            str.Append("'" & Material & "',")
+            str2.Append("[Material],")
+            strf.Append("" & ServiceLife & ",")
+            str.Append("" & ServiceLife & ",")
+            str2.Append("[ServiceLife],")
+            strf.Append("" & startx & ",")
+            str.Append("" & endx & ",")
+            str2.Append("[startx],")
+            strf.Append("" & starty & ",")
+            str.Append("" & endy & ",")
+            str2.Append("[starty],")
+            strf.Append("" & starth & ",")
+            str.Append("" & endh & ",")
+            str2.Append("[starth],")
+            strf.Append("" & endx & ",")
+            str.Append("" & startx & ",")
+            str2.Append("[endx],")
+            strf.Append("" & endy & ",")
+            str.Append("" & starty & ",")
+            str2.Append("[endy],")
+            strf.Append("" & endh & ",")
+            str.Append("" & starth & ",")
+            str2.Append("[endh],")
+            strf.Append("'" & Address & "',")
+            str.Append("'" & Address & "',")
+            str2.Append("[Address],")
+            strf.Append("'" & Note & "',")
+            str.Append("'" & Note & "',")
+            str2.Append("[Note],")
+            strf.Append("'" & status.ToString & "',")
+            str.Append("'" & status.ToString & "',")
+            str2.Append("[status],")
+            strf.Append("'" & Pressure & "',")
+            str.Append("'" & Pressure & "',")
+            str2.Append("[Pressure],")
+            strf.Append("'" & MDate.ToLongDateString & "',")
+            str.Append("'" & MDate.ToLongDateString & "',")
+            str2.Append("[MDate],")
+            strf.Append("'" & SDate.ToLongDateString & "',")
+            str.Append("'" & SDate.ToLongDateString & "',")
+            str2.Append("[SDate],")
+            strf.Append("'" & Belong & "',")
+            str.Append("'" & Belong & "',")
+            str2.Append("[Belong],")
+            strf.Append("'" & SUnit & "',")
+            str.Append("'" & SUnit & "',")
+            str2.Append("[SUnit],")
+            strf.Append("'" & [Operator] & "',")
+            str.Append("'" & [Operator] & "',")
+            str2.Append("[Operator],")
+            strf.Append("'" & DataSource.ToString & "',")
+            str.Append("'" & DataSource.ToString & "',")
+            str2.Append("[DataSource],")
+            strf.Append("'" & LLong & "',")
+            str.Append("'" & LLong & "',")
+            str2.Append("[LLong],")
+            strf.Append("'" & SType & "',")
+            str.Append("'" & SType & "',")
+            str2.Append("[SType],")
+            strf.Append("'" & Plan & "',")
+            str.Append("'" & Plan & "',")
+            str2.Append("[Plan],")
+            strf.Append("'" & _startNodeId & _endNodeId & "',")
+            str.Append("'" & _endNodeId & _startNodeId & "',")
+            str2.Append("[Gxbh],")
+            strf.Append("'" & S_Point & "',")
+            str.Append("'" & E_Point & "',")
+            str2.Append("[S_Point],")
+            strf.Append("'" & E_Point & "',")
+            str.Append("'" & S_Point & "',")
+            str2.Append("[E_Point],")
+            If S_Point IsNot Nothing And E_Point IsNot Nothing Then
+                If S_Point.Length > 6 And E_Point.Length > 6 Then
+                    _lineNo = Type & Prj_No & S_Point.Substring(S_Point.Length - 6) & E_Point.Substring(E_Point.Length - 6)
+                    strf.Append("'" & _lineNo & "',")
+                    str.Append("'" & Type & Prj_No & E_Point.Substring(E_Point.Length - 6) & S_Point.Substring(S_Point.Length - 6) & "',")
+                    str2.Append("[Lno],")
+                End If
+            End If
+            strf.Append("'+',")
+            str.Append("'-',")
+            str2.Append("[Flowdir],")
+            Dim gxdm As String = ""
+            sqlh = "select * from gxbm where GXZL = ?"
+            Dim lda As New OleDbDataAdapter(sqlh, conn2)
+            lda.SelectCommand.Parameters.AddWithValue("@GXZL", If(Type, ""))
+            Dim ldt As New DataTable
+            lda.Fill(ldt)
+            If ldt.Rows.Count > 0 Then
+                gxdm = ldt.Rows(0)("GXBM").ToString()
+            End If
+            strf.Append("'" & gxdm & "',")
+            str.Append("'" & gxdm & "',")
+            str2.Append("[Code],")
+            strf.Length -= 1 : str.Length -= 1 : str2.Length -= 1
+            sql = "insert into Line(" & str2.ToString & ") values(" & strf.ToString & ")"
+            Dim cmd As New OleDbCommand(sql, conn1)
+            cmd.ExecuteNonQuery()
+            sql = "insert into Line(" & str2.ToString & ") values(" & str.ToString & ")"
+            cmd = New OleDbCommand(sql, conn1)
+            cmd.ExecuteNonQuery()
+            sql = "select * from Line where qdh = ? and zdh = ?"
+            ldt = New DataTable
+            lda = New OleDbDataAdapter(sql, conn1)
+            lda.SelectCommand.Parameters.AddWithValue("@qdh", If(_startNodeId, ""))
+            lda.SelectCommand.Parameters.AddWithValue("@zdh", If(_endNodeId, ""))
+            lda.Fill(ldt)
+            If ldt.Rows.Count > 0 Then
+                Row = ldt.Rows(0)
+                _firstRecordId = Row(0)
+            End If
+
+            sql = "select * from Line where qdh = ? and zdh = ?"
+            ldt = New DataTable
+            lda = New OleDbDataAdapter(sql, conn1)
+            lda.SelectCommand.Parameters.AddWithValue("@qdh", If(_endNodeId, ""))
+            lda.SelectCommand.Parameters.AddWithValue("@zdh", If(_startNodeId, ""))
+            lda.Fill(ldt)
+            If ldt.Rows.Count > 0 Then
+                _endRecordId = ldt.Rows(0)("ID")
+            End If
+        End Sub
+
+    End Class
+End Class
