@@ -44,7 +44,7 @@ Partial Public Class GXLine
             sqlh = "select * from gxbm where GXZL = ?"
             Dim lda As New OleDbDataAdapter(sqlh, conn2)
             lda.SelectCommand.Parameters.AddWithValue("@GXZL", If(Type, ""))
-            Dim ldt As New DataTable
+            Dim ldt As New System.Data.DataTable
             lda.Fill(ldt)
             If ldt.Rows.Count > 0 Then
                 gxdm = ldt.Rows(0)("GXBM").ToString()
@@ -189,7 +189,7 @@ Partial Public Class GXLine
             sqlh = "select * from gxbm where GXZL = ?"
             Dim lda As New OleDbDataAdapter(sqlh, conn2)
             lda.SelectCommand.Parameters.AddWithValue("@GXZL", If(Type, ""))
-            Dim ldt As New DataTable
+            Dim ldt As New System.Data.DataTable
             lda.Fill(ldt)
             If ldt.Rows.Count > 0 Then
                 gxdm = ldt.Rows(0)("GXBM").ToString()
@@ -389,7 +389,7 @@ Partial Public Class GXLine
             sqlh = "select * from gxbm where GXZL = ?"
             Dim lda As New OleDbDataAdapter(sqlh, conn2)
             lda.SelectCommand.Parameters.AddWithValue("@GXZL", If(Type, ""))
-            Dim ldt As New DataTable
+            Dim ldt As New System.Data.DataTable
             lda.Fill(ldt)
             If ldt.Rows.Count > 0 Then
                 gxdm = ldt.Rows(0)("GXBM").ToString()
@@ -405,7 +405,7 @@ Partial Public Class GXLine
             cmd = New OleDbCommand(sql, conn1)
             cmd.ExecuteNonQuery()
             sql = "select * from Line where qdh = ? and zdh = ?"
-            ldt = New DataTable
+            ldt = New System.Data.DataTable
             lda = New OleDbDataAdapter(sql, conn1)
             lda.SelectCommand.Parameters.AddWithValue("@qdh", If(_startNodeId, ""))
             lda.SelectCommand.Parameters.AddWithValue("@zdh", If(_endNodeId, ""))
@@ -416,7 +416,7 @@ Partial Public Class GXLine
             End If
 
             sql = "select * from Line where qdh = ? and zdh = ?"
-            ldt = New DataTable
+            ldt = New System.Data.DataTable
             lda = New OleDbDataAdapter(sql, conn1)
             lda.SelectCommand.Parameters.AddWithValue("@qdh", If(_endNodeId, ""))
             lda.SelectCommand.Parameters.AddWithValue("@zdh", If(_startNodeId, ""))

@@ -305,7 +305,7 @@ Partial Public Class GXLine
                     ' OleDb binds parameters by position to each ?, so the name is ignored. A
                     ' Nothing point number is sent as an empty string.
                     oleDa.SelectCommand.Parameters.AddWithValue("@dh", If(qdh, String.Empty))
-                    Dim dataT As New DataTable
+                    Dim dataT As New System.Data.DataTable
                     oleDa.Fill(dataT)
                     ' Only the first matching row is used. If several points share a dh, which one
                     ' wins depends on the row order the query returns.
@@ -353,7 +353,7 @@ Partial Public Class GXLine
                     Dim strSql As String = "select * from Point where dh = ?"
                     Dim oleDa As New OleDbDataAdapter(strSql, conn)
                     oleDa.SelectCommand.Parameters.AddWithValue("@dh", If(zdh, String.Empty))
-                    Dim dataT As New DataTable
+                    Dim dataT As New System.Data.DataTable
                     oleDa.Fill(dataT)
                     If dataT.Rows.Count > 0 Then
                         Dim xv, yv, highv As Double
@@ -427,7 +427,7 @@ Partial Public Class GXLine
                 Dim oleDa As New OleDbDataAdapter(strSql, conn)
                 oleDa.SelectCommand.Parameters.AddWithValue("@qdh", StartHoleNo)
                 oleDa.SelectCommand.Parameters.AddWithValue("@zdh", EndHoleNo)
-                Dim dataT As New DataTable
+                Dim dataT As New System.Data.DataTable
                 oleDa.Fill(dataT)
                 If dataT.Rows.Count > 0 Then
                     FirstRecordId = CType(dataT.Rows(0)("ID"), Long)
@@ -440,7 +440,7 @@ Partial Public Class GXLine
                 oleDa = New OleDbDataAdapter(strSql, conn)
                 oleDa.SelectCommand.Parameters.AddWithValue("@qdh", EndHoleNo)
                 oleDa.SelectCommand.Parameters.AddWithValue("@zdh", StartHoleNo)
-                dataT = New DataTable
+                dataT = New System.Data.DataTable
                 oleDa.Fill(dataT)
                 If dataT.Rows.Count > 0 Then
                     EndLineId = CType(dataT.Rows(0)("ID"), Long)

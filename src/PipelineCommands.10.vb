@@ -25,7 +25,6 @@ Partial Public Class PipelineCommands
         Dim myDS As DataSet
         Dim pm As ProgressMeter
         Dim sql As String
-        Dim myds As New DataSet
         ' The ACE provider is tried first and Jet is the fallback. If neither opens, the command
         ' ends with no message.
         myconn.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" + SurveyDbPath
@@ -90,7 +89,7 @@ Partial Public Class PipelineCommands
             Try
                 ' File number 1 is fixed and opened for append, so each run adds a timestamped
                 ' block under the earlier ones.
-                FileOpen(1, datamulu & "\排水倒流检查.txt", OpenMode.Append, OpenAccess.Default, OpenShare.Default, -1)
+                FileOpen(1, datamulu & "\排水倒流检查.txt", Microsoft.VisualBasic.OpenMode.Append, OpenAccess.Default, OpenShare.Default, -1)
                 PrintLine(1, "")
                 PrintLine(1, "**********" + System.DateTime.Now.ToString + "*********")
             Catch ex As Exception
@@ -191,7 +190,6 @@ Partial Public Class PipelineCommands
         Dim myDS As DataSet
         Dim pm As ProgressMeter
         Dim sql As String
-        Dim myds As New DataSet
         myconn.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" + SurveyDbPath
         Try
             myconn.Open()
@@ -250,7 +248,7 @@ Partial Public Class PipelineCommands
         Dim k As Integer = 0
         Try
             Try
-                FileOpen(1, datamulu & "\管线点间距检查.txt", OpenMode.Append, OpenAccess.Default, OpenShare.Default, -1)
+                FileOpen(1, datamulu & "\管线点间距检查.txt", Microsoft.VisualBasic.OpenMode.Append, OpenAccess.Default, OpenShare.Default, -1)
                 PrintLine(1, "")
                 PrintLine(1, "*******************" + System.DateTime.Now.ToString + "******************")
             Catch ex As Exception

@@ -108,7 +108,7 @@ Partial Public Class PipelineCommands
             Try
                 ' The log file is opened in append mode, so each run adds a block between two
                 ' timestamp lines rather than overwriting earlier runs.
-                FileOpen(1, datamulu & "\往返记录一致性检查.txt", OpenMode.Append)
+                FileOpen(1, datamulu & "\往返记录一致性检查.txt", Microsoft.VisualBasic.OpenMode.Append)
                 PrintLine(1, "")
                 PrintLine(1, "**********" & Date.Now.ToString() & "*********")
             Catch ex As Exception

@@ -115,7 +115,7 @@ Partial Public Class PipelineCommands
 
             Try
                 ' File number 1 stays open for the whole scan and is closed in the Finally block.
-                FileOpen(1, datamulu + "\同点位点号检查.txt", OpenMode.Append)
+                FileOpen(1, datamulu + "\同点位点号检查.txt", Microsoft.VisualBasic.OpenMode.Append)
                 PrintLine(1, "")
                 PrintLine(1, "**********" + DateTime.Now.ToString() + "*********")
             Catch ex As Exception

@@ -123,7 +123,7 @@ Partial Public Class PipelineCommands
                 ' File number 1 is opened in append mode, so each run adds a block between two
                 ' timestamp banners. If the open fails, every later PrintLine throws inside its
                 ' check's Try, and the err insert that follows it is skipped too.
-                FileOpen(1, datamulu + "\管线规范性检查.txt", OpenMode.Append)
+                FileOpen(1, datamulu + "\管线规范性检查.txt", Microsoft.VisualBasic.OpenMode.Append)
                 PrintLine(1, "")
                 PrintLine(1, "**********" + Date.Now.ToString + "*********")
             Catch ex As System.Exception

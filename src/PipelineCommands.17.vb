@@ -38,7 +38,7 @@ Partial Public Class PipelineCommands
         ' point carrying it.
         sqlstr = "select distinct ZType,Feature from Point"
         Dim da1 = New OleDbDataAdapter(sqlstr, conn1)
-        Dim res1 = New DataTable()
+        Dim res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
 
@@ -55,14 +55,14 @@ Partial Public Class PipelineCommands
             ' this method depends on this pairing of order.
             da3.SelectCommand.Parameters.AddWithValue("?", Feature)
             da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from Point where ZType = ? and Feature = ?"
                 Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                 da2.SelectCommand.Parameters.AddWithValue("?", ZTpye)
                 da2.SelectCommand.Parameters.AddWithValue("?", Feature)
-                Dim res2 = New DataTable()
+                Dim res2 = New System.Data.DataTable()
                 da2.Fill(res2)
                 For j = 0 To res2.Rows.Count - 1
                     ' Point rows fill only QDH, with their dh value. ZDH is left out of the
@@ -89,7 +89,7 @@ Partial Public Class PipelineCommands
         ' comparison with NULL is never true.
         sqlstr = "select distinct ZType,Subsid from Point where subsid<>''"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
 
@@ -101,14 +101,14 @@ Partial Public Class PipelineCommands
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", zcw)
             da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from Point where ZType = ? and Subsid = ?"
                 Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                 da2.SelectCommand.Parameters.AddWithValue("?", ZTpye)
                 da2.SelectCommand.Parameters.AddWithValue("?", zcw)
-                Dim res2 = New DataTable()
+                Dim res2 = New System.Data.DataTable()
                 da2.Fill(res2)
                 For j = 0 To res2.Rows.Count - 1
                     Dim QDH As String = res2.Rows(j).Item("dh").ToString
@@ -132,7 +132,7 @@ Partial Public Class PipelineCommands
         ' are not logged. The same holds for the other unfiltered checks.
         sqlstr = "select distinct ZType,Material from Line"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim GXCL = res1.Rows(i).Item("Material").ToString
@@ -141,14 +141,14 @@ Partial Public Class PipelineCommands
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", GXCL)
             da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from Line where ZType = ? and Material = ?"
                 Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                 da2.SelectCommand.Parameters.AddWithValue("?", ZTpye)
                 da2.SelectCommand.Parameters.AddWithValue("?", GXCL)
-                Dim res2 = New DataTable()
+                Dim res2 = New System.Data.DataTable()
                 da2.Fill(res2)
                 For j = 0 To res2.Rows.Count - 1
                     ' Line rows fill both QDH and ZDH, from qdh and zdh.
@@ -173,7 +173,7 @@ Partial Public Class PipelineCommands
         ' The <>'' filter means points with no well shape are never reported.
         sqlstr = "select distinct WellShape from Point where WellShape<>''"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim WellShape = res1.Rows(i).Item("WellShape").ToString
@@ -182,13 +182,13 @@ Partial Public Class PipelineCommands
             sqlstr = "select * from gxdjgxz where JGXZ = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", WellShape)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from Point where WellShape = ?"
                 Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                 da2.SelectCommand.Parameters.AddWithValue("?", WellShape)
-                Dim res2 = New DataTable()
+                Dim res2 = New System.Data.DataTable()
                 da2.Fill(res2)
                 For j = 0 To res2.Rows.Count - 1
                     Dim QDH As String = res2.Rows(j).Item("dh").ToString
@@ -209,7 +209,7 @@ Partial Public Class PipelineCommands
 
         sqlstr = "select distinct WellMaterial from Point where WellMaterial<>''"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim WellMaterial = res1.Rows(i).Item("WellMaterial").ToString
@@ -217,13 +217,13 @@ Partial Public Class PipelineCommands
             sqlstr = "select * from gxdjgcl where JGCL = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", WellMaterial)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from Point where WellMaterial = ?"
                 Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                 da2.SelectCommand.Parameters.AddWithValue("?", WellMaterial)
-                Dim res2 = New DataTable()
+                Dim res2 = New System.Data.DataTable()
                 da2.Fill(res2)
                 For j = 0 To res2.Rows.Count - 1
                     Dim QDH As String = res2.Rows(j).Item("dh").ToString
@@ -245,20 +245,20 @@ Partial Public Class PipelineCommands
         ' not listed there.
         sqlstr = "select distinct EmBed from Line"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim EmBed = res1.Rows(i).Item("EmBed").ToString
             sqlstr = "select * from gxmsfs where MSFS = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", EmBed)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from Line where EmBed = ?"
                 Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                 da2.SelectCommand.Parameters.AddWithValue("?", EmBed)
-                Dim res2 = New DataTable()
+                Dim res2 = New System.Data.DataTable()
                 da2.Fill(res2)
                 For j = 0 To res2.Rows.Count - 1
                     Dim QDH As String = res2.Rows(j).Item("qdh").ToString
@@ -282,7 +282,7 @@ Partial Public Class PipelineCommands
         ' ZType and fail for another, and the error text carries the ZType.
         sqlstr = "select distinct ZType,Interface from Line where Interface<>''"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim Inter = res1.Rows(i).Item("Interface").ToString
@@ -291,14 +291,14 @@ Partial Public Class PipelineCommands
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", Inter)
             da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from jkfs where bm = ? and gxzl = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", Inter)
                 da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
-                res3 = New DataTable()
+                res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
                     ' Rows are fetched by both Interface and ZType, so lines with the same text
@@ -307,7 +307,7 @@ Partial Public Class PipelineCommands
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", Inter)
                     da2.SelectCommand.Parameters.AddWithValue("?", ZTpye)
-                    Dim res2 = New DataTable()
+                    Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim QDH As String = res2.Rows(j).Item("qdh").ToString
@@ -331,7 +331,7 @@ Partial Public Class PipelineCommands
         ' Same rule as the Line interface check above, applied to Point.
         sqlstr = "select distinct ZType,Interface from Point where Interface<>''"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim Inter = res1.Rows(i).Item("Interface").ToString
@@ -340,21 +340,21 @@ Partial Public Class PipelineCommands
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", Inter)
             da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from jkfs where bm = ? and gxzl = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", Inter)
                 da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
-                res3 = New DataTable()
+                res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
                     sqlstr = "select * from Point where Interface = ? and Ztype = ?"
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", Inter)
                     da2.SelectCommand.Parameters.AddWithValue("?", ZTpye)
-                    Dim res2 = New DataTable()
+                    Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim QDH As String = res2.Rows(j).Item("dh").ToString
@@ -377,7 +377,7 @@ Partial Public Class PipelineCommands
         ' against tcunit further down.
         sqlstr = "select distinct Belong from Line"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim Belong = res1.Rows(i).Item("Belong").ToString
@@ -388,7 +388,7 @@ Partial Public Class PipelineCommands
             sqlstr = "select * from jsunit where mingcheng = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", Belong)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             ' A value passes if it matches either the mingcheng column or the bm column. Records
             ' are logged only when both lookups return no rows.
@@ -396,13 +396,13 @@ Partial Public Class PipelineCommands
                 sqlstr = "select * from jsunit where bm = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", Belong)
-                res3 = New DataTable()
+                res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
                     sqlstr = "select * from Line where Belong = ?"
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", Belong)
-                    Dim res2 = New DataTable()
+                    Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim QDH As String = res2.Rows(j).Item("qdh").ToString
@@ -425,7 +425,7 @@ Partial Public Class PipelineCommands
         oMeter.MeterProgress()
         sqlstr = "select distinct Operator from Line"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim Operator1 = res1.Rows(i).Item("Operator").ToString
@@ -436,19 +436,19 @@ Partial Public Class PipelineCommands
             sqlstr = "select * from jsunit where mingcheng = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", Operator1)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from jsunit where bm = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", Operator1)
-                res3 = New DataTable()
+                res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
                     sqlstr = "select * from Line where Operator = ?"
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", Operator1)
-                    Dim res2 = New DataTable()
+                    Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim QDH As String = res2.Rows(j).Item("qdh").ToString
@@ -471,7 +471,7 @@ Partial Public Class PipelineCommands
         oMeter.MeterProgress()
         sqlstr = "select distinct Belong from Point"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim Belong = res1.Rows(i).Item("Belong").ToString
@@ -482,19 +482,19 @@ Partial Public Class PipelineCommands
             sqlstr = "select * from jsunit where mingcheng = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", Belong)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from jsunit where bm = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", Belong)
-                res3 = New DataTable()
+                res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
                     sqlstr = "select * from Point where Belong = ?"
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", Belong)
-                    Dim res2 = New DataTable()
+                    Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim QDH As String = res2.Rows(j).Item("dh").ToString
@@ -515,7 +515,7 @@ Partial Public Class PipelineCommands
         oMeter.MeterProgress()
         sqlstr = "select distinct Operator from Point"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim Operator1 = res1.Rows(i).Item("Operator").ToString
@@ -526,19 +526,19 @@ Partial Public Class PipelineCommands
             sqlstr = "select * from jsunit where mingcheng = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", Operator1)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from jsunit where bm = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", Operator1)
-                res3 = New DataTable()
+                res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
                     sqlstr = "select * from Point where Operator = ?"
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", Operator1)
-                    Dim res2 = New DataTable()
+                    Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim QDH As String = res2.Rows(j).Item("dh").ToString
@@ -562,26 +562,26 @@ Partial Public Class PipelineCommands
         ' code table lacks them.
         sqlstr = "select distinct PointPosition from Point"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim PointPosition = res1.Rows(i).Item("PointPosition").ToString
             sqlstr = "select * from PointPosition where mingcheng = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", PointPosition)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from PointPosition where bm = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", PointPosition)
-                res3 = New DataTable()
+                res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
                     sqlstr = "select * from Point where PointPosition = ?"
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", PointPosition)
-                    Dim res2 = New DataTable()
+                    Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim QDH = res2.Rows(j).Item("dh").ToString
@@ -604,26 +604,26 @@ Partial Public Class PipelineCommands
         ' by code.
         sqlstr = "select distinct status from Point"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim status = res1.Rows(i).Item("status").ToString
             sqlstr = "select * from status where mingcheng = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", status)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from status where bm = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", status)
-                res3 = New DataTable()
+                res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
                     sqlstr = "select * from Point where status = ?"
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", status)
-                    Dim res2 = New DataTable()
+                    Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim QDH = res2.Rows(j).Item("dh").ToString
@@ -645,26 +645,26 @@ Partial Public Class PipelineCommands
 
         sqlstr = "select distinct status from Line"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim status = res1.Rows(i).Item("status").ToString
             sqlstr = "select * from status where mingcheng = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", status)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from status where bm = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", status)
-                res3 = New DataTable()
+                res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
                     sqlstr = "select * from Line where status = ?"
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", status)
-                    Dim res2 = New DataTable()
+                    Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim qdh = res2.Rows(j).Item("qdh").ToString
@@ -687,7 +687,7 @@ Partial Public Class PipelineCommands
         oMeter.MeterProgress()
         sqlstr = "select distinct SUnit from Line"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim SUnit = res1.Rows(i).Item("SUnit").ToString
@@ -698,19 +698,19 @@ Partial Public Class PipelineCommands
             sqlstr = "select * from tcunit where mingcheng = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", SUnit)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from tcunit where bm = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", SUnit)
-                res3 = New DataTable()
+                res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
                     sqlstr = "select * from Line where SUnit = ?"
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", SUnit)
-                    Dim res2 = New DataTable()
+                    Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim QDH As String = res2.Rows(j).Item("qdh").ToString
@@ -733,7 +733,7 @@ Partial Public Class PipelineCommands
         oMeter.MeterProgress()
         sqlstr = "select distinct SUnit from Point"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim SUnit = res1.Rows(i).Item("SUnit").ToString
@@ -744,19 +744,19 @@ Partial Public Class PipelineCommands
             sqlstr = "select * from tcunit where mingcheng = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", SUnit)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from tcunit where bm = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", SUnit)
-                res3 = New DataTable()
+                res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
                     sqlstr = "select * from Point where SUnit = ?"
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", SUnit)
-                    Dim res2 = New DataTable()
+                    Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim QDH As String = res2.Rows(j).Item("dh").ToString
@@ -777,26 +777,26 @@ Partial Public Class PipelineCommands
         oMeter.MeterProgress()
         sqlstr = "select distinct DataSource from Point"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim DataSource = res1.Rows(i).Item("DataSource").ToString
             sqlstr = "select * from DataSource where mingcheng = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", DataSource)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from PointPosition where bm = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", DataSource)
-                res3 = New DataTable()
+                res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
                     sqlstr = "select * from Point where DataSource = ?"
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", DataSource)
-                    Dim res2 = New DataTable()
+                    Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim QDH As String = res2.Rows(j).Item("dh").ToString
@@ -817,26 +817,26 @@ Partial Public Class PipelineCommands
         oMeter.MeterProgress()
         sqlstr = "select distinct DataSource from Line"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim DataSource = res1.Rows(i).Item("DataSource").ToString
             sqlstr = "select * from DataSource where mingcheng = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", DataSource)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from PointPosition where bm = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", DataSource)
-                res3 = New DataTable()
+                res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
                     sqlstr = "select * from Line where DataSource = ?"
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", DataSource)
-                    Dim res2 = New DataTable()
+                    Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim QDH As String = res2.Rows(j).Item("qdh").ToString
@@ -862,7 +862,7 @@ Partial Public Class PipelineCommands
         ' type and feature. A Spec that appears in several groups is looked up once per group.
         sqlstr = "select distinct ZType,Spec,Feature from Point where Spec<>''"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim Spec = res1.Rows(i).Item("Spec").ToString
@@ -871,7 +871,7 @@ Partial Public Class PipelineCommands
             sqlstr = "select * from gxdpjgg where PJGG = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", Spec)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from Point where Spec = ? and Feature = ? and Ztype = ?"
@@ -879,7 +879,7 @@ Partial Public Class PipelineCommands
                 da2.SelectCommand.Parameters.AddWithValue("?", Spec)
                 da2.SelectCommand.Parameters.AddWithValue("?", Feature)
                 da2.SelectCommand.Parameters.AddWithValue("?", ZType)
-                Dim res2 = New DataTable()
+                Dim res2 = New System.Data.DataTable()
                 da2.Fill(res2)
                 For j = 0 To res2.Rows.Count - 1
                     Dim QDH As String = res2.Rows(j).Item("dh").ToString
@@ -899,7 +899,7 @@ Partial Public Class PipelineCommands
         oMeter.MeterProgress()
         sqlstr = "select distinct ZType,Pressure from Line where Pressure<>''"
         da1 = New OleDbDataAdapter(sqlstr, conn1)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim Pressure = res1.Rows(i).Item("Pressure").ToString
@@ -908,7 +908,7 @@ Partial Public Class PipelineCommands
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", Pressure)
             da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
-            Dim res3 = New DataTable()
+            Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 ' Rows with the bad Pressure are fetched per ZType. The same value under a type
@@ -917,7 +917,7 @@ Partial Public Class PipelineCommands
                 Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                 da2.SelectCommand.Parameters.AddWithValue("?", Pressure)
                 da2.SelectCommand.Parameters.AddWithValue("?", ZTpye)
-                Dim res2 = New DataTable()
+                Dim res2 = New System.Data.DataTable()
                 da2.Fill(res2)
                 For j = 0 To res2.Rows.Count - 1
                     Dim QDH As String = res2.Rows(j).Item("qdh").ToString
@@ -944,7 +944,7 @@ Partial Public Class PipelineCommands
         ' Point.
         sqlstr = "select distinct zd from qtmjz"
         da1 = New OleDbDataAdapter(sqlstr, conn3)
-        res1 = New DataTable()
+        res1 = New System.Data.DataTable()
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             ' Any exception while checking one configured field ends that field's check. Rows
@@ -954,7 +954,7 @@ Partial Public Class PipelineCommands
                 sqlstr = "select *  from qtmjz where zd = ?"
                 Dim da2 = New OleDbDataAdapter(sqlstr, conn3)
                 da2.SelectCommand.Parameters.AddWithValue("?", zd)
-                Dim res2 = New DataTable()
+                Dim res2 = New System.Data.DataTable()
                 da2.Fill(res2)
                 Dim strsql As New StringBuilder
                 Dim values As New List(Of String)
@@ -982,7 +982,7 @@ Partial Public Class PipelineCommands
                 For Each value As String In values
                     da2.SelectCommand.Parameters.AddWithValue("?", value)
                 Next
-                res2 = New DataTable()
+                res2 = New System.Data.DataTable()
                 da2.Fill(res2)
                 For j As Integer = 0 To res2.Rows.Count - 1
                     ' Reads by the same spliced column name, so zd must match a Line column
@@ -996,7 +996,7 @@ Partial Public Class PipelineCommands
                     sqlstr = "select * from Line where " & zd & " = ?"
                     Dim da3 = New OleDbDataAdapter(sqlstr, conn1)
                     da3.SelectCommand.Parameters.AddWithValue("?", zj)
-                    Dim res3 = New DataTable()
+                    Dim res3 = New System.Data.DataTable()
                     da3.Fill(res3)
                     For k As Integer = 0 To res3.Rows.Count - 1
                         Dim qdh As String = res3.Rows(k).Item("qdh").ToString

@@ -46,14 +46,14 @@ Partial Public Class PipelineCommands
             End Try
         End Try
         Dim da As OleDb.OleDbDataAdapter
-        Dim dt As DataTable
+        Dim dt As System.Data.DataTable
         Dim sql As String
         Dim sb As New System.Text.StringBuilder
 
         sql = "select top 1 * from Point"
         da = New OleDb.OleDbDataAdapter(sql, conn1)
 
-        dt = New DataTable
+        dt = New System.Data.DataTable
         da.Fill(dt)
         Dim i As Integer
         Dim oStr1 As String = ""
@@ -94,7 +94,7 @@ Partial Public Class PipelineCommands
         sql = "select top 1 * from Line"
         da = New OleDb.OleDbDataAdapter(sql, conn1)
 
-        dt = New DataTable
+        dt = New System.Data.DataTable
         da.Fill(dt)
         Dim str1 As String = ""
         If dt.Rows.Count > 0 Then
@@ -126,7 +126,7 @@ Partial Public Class PipelineCommands
         sql = "select top 1 * from DangerInfo"
         da = New OleDb.OleDbDataAdapter(sql, conn1)
 
-        dt = New DataTable
+        dt = New System.Data.DataTable
         da.Fill(dt)
         Dim str As String = ""
         If dt.Rows.Count > 0 Then

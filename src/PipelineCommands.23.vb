@@ -107,7 +107,7 @@ Partial Public Class PipelineCommands
         On Error Resume Next
         ' Deleting first makes the Append below start an empty file on each run.
         System.IO.File.Delete(syspath & "\gxsystem\图上直线坐标.txt")
-        FileOpen(1, syspath & "\gxsystem\图上直线坐标.txt", OpenMode.Append)
+        FileOpen(1, syspath & "\gxsystem\图上直线坐标.txt", Microsoft.VisualBasic.OpenMode.Append)
         PrintLine(1, "****************************" & DateTime.Now.ToString & "****************************")
         acadapp = CType(Application.AcadApplication, AutoCAD.AcadApplication)
         Dim acaddoc As AcadDocument = acadapp.ActiveDocument
@@ -145,7 +145,7 @@ Partial Public Class PipelineCommands
         Dim filestr As String
         filestr = syspath & "\gxsystem\图上文字坐标.txt"
         System.IO.File.Delete(filestr)
-        FileOpen(1, filestr, OpenMode.Append)
+        FileOpen(1, filestr, Microsoft.VisualBasic.OpenMode.Append)
         PrintLine(1, "***************" & DateTime.Now.ToString & "***************")
         acadapp = CType(Application.AcadApplication, AutoCAD.AcadApplication)
         acaddoc = acadapp.ActiveDocument

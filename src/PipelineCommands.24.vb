@@ -275,7 +275,7 @@ qd:
             oledbadapter.SelectCommand.Parameters.AddWithValue("@Type", gyfl)
             oledbadapter.SelectCommand.Parameters.AddWithValue("@X", Math.Round(QdX, 3))
             oledbadapter.SelectCommand.Parameters.AddWithValue("@Y", Math.Round(qdY, 3))
-            Dim mytb As New DataTable
+            Dim mytb As New System.Data.DataTable
             oledbadapter.Fill(mytb)
             ' A stored point of the same type at the same rounded coordinates is reused. Its
             ' number, feature, fitting and elevation go into the lists and no prompts are shown.

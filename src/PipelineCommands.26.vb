@@ -311,7 +311,7 @@ label1:
             Exit Sub
         End If
         Dim MyDws As Database = HostApplicationServices.WorkingDatabase
-        Dim MyDwg As Editor = AcadApp.DocumentManager.MdiActiveDocument.Editor
+        Dim MyDwg As Editor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
 
         Dim saveName As String
         Dim currentPath = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)

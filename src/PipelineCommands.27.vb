@@ -84,7 +84,7 @@ Partial Public Class PipelineCommands
 
         '剪掉可以删除的线
         Dim da2 As OleDbDataAdapter = New OleDbDataAdapter("select * from Line", con2)
-        Dim dt2 As DataTable = New DataTable
+        Dim dt2 As System.Data.DataTable = New System.Data.DataTable
         da2.Fill(dt2)
 
         Dim qdh, zdh As String
@@ -117,7 +117,7 @@ Partial Public Class PipelineCommands
 
         sqlstr = "Select top 1 * from Point"
         Dim da1 As OleDbDataAdapter = New OleDbDataAdapter(sqlstr, con1)
-        Dim dt1 As DataTable = New DataTable
+        Dim dt1 As System.Data.DataTable = New System.Data.DataTable
 
         da1.Fill(dt1)
         For i As Integer = 0 To dt1.Columns.Count - 1
@@ -139,7 +139,7 @@ Partial Public Class PipelineCommands
         sqlstr = "select Line.* from line left join point b on line.qdh =b.dh  where b.ID is null"
 
         da2 = New OleDbDataAdapter(sqlstr, con2)
-        dt2 = New DataTable
+        dt2 = New System.Data.DataTable
         da2.Fill(dt2)
         Dim dh As String
         For i As Integer = 0 To dt2.Rows.Count - 1
@@ -155,7 +155,7 @@ Partial Public Class PipelineCommands
         sqlstr = "select Line.* from line left join point b on line.zdh =b.dh  where b.ID is null"
 
         da2 = New OleDbDataAdapter(sqlstr, con2)
-        dt2 = New DataTable
+        dt2 = New System.Data.DataTable
         da2.Fill(dt2)
         Dim dh2 As String
         For i As Integer = 0 To dt2.Rows.Count - 1
@@ -200,7 +200,7 @@ Partial Public Class PipelineCommands
         If SurveyDbPath = "" Then MsgBox("没有连接数据库!") : Exit Sub
 
         Dim db As Database = HostApplicationServices.WorkingDatabase
-        Dim ed As Editor = acadApp.DocumentManager.MdiActiveDocument.Editor
+        Dim ed As Editor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
         Dim res As PromptSelectionResult
         Dim Psoptions As PromptSelectionOptions
         Dim pline As Polyline
@@ -306,7 +306,7 @@ Partial Public Class PipelineCommands
             ' inside the polygon.
             sqlstr = "select * from Point where X>=" + CStr(minX) + " and X<= " + CStr(maxX) + " and Y>= " + CStr(minY) + " and Y<= " + CStr(maxY)
             Dim da1 As OleDbDataAdapter = New OleDbDataAdapter(sqlstr, con)
-            Dim dt1 As DataTable = New DataTable
+            Dim dt1 As System.Data.DataTable = New System.Data.DataTable
             da1.Fill(dt1)
             Dim dh As String, x, y As Double
             For i As Integer = 0 To dt1.Rows.Count - 1
@@ -343,7 +343,7 @@ Partial Public Class PipelineCommands
             sqlstr = "select * from Line where (startx >=" + CStr(minX) + " and startx <= " + CStr(maxX) + " and starty >= " + CStr(minY) + " and starty <= " + CStr(maxY) + ") or (endx >=" + _
                 CStr(minX) + " and endx <= " + CStr(maxX) + " and endy >= " + CStr(minY) + " and endy <= " + CStr(maxY) + ")"
             Dim da1 As OleDbDataAdapter = New OleDbDataAdapter(sqlstr, con)
-            Dim dt1 As DataTable = New DataTable
+            Dim dt1 As System.Data.DataTable = New System.Data.DataTable
             da1.Fill(dt1)
             Dim qdh, zdh As String, sy, sx, zy, zx As Double
             For i As Integer = 0 To dt1.Rows.Count - 1

@@ -401,7 +401,7 @@ Partial Public Class PipelineCommands
                 ' Distinct unit values are read from Line only, yet each rewrite below applies to
                 ' both Point and Line. A value that occurs only in Point is never converted.
                 Dim da7 As New OleDbDataAdapter(sql, conStr)
-                Dim dt7 As New DataTable
+                Dim dt7 As New System.Data.DataTable
                 da7.Fill(dt7)
                 '------將單位名稱改為編碼------
 
@@ -415,13 +415,13 @@ Partial Public Class PipelineCommands
                         sql = "select * from jsunit where bm = ?"
                         Dim da10 As New OleDbDataAdapter(sql, conStr2)
                         da10.SelectCommand.Parameters.AddWithValue("@bm", belongbm)
-                        Dim dt10 As New DataTable
+                        Dim dt10 As New System.Data.DataTable
                         da10.Fill(dt10)
                         If dt10.Rows.Count = 0 Then
                             sql = "select * from jsunit where mingcheng = ?"
                             da10 = New OleDbDataAdapter(sql, conStr2)
                             da10.SelectCommand.Parameters.AddWithValue("@mingcheng", belongbm)
-                            dt10 = New DataTable
+                            dt10 = New System.Data.DataTable
                             da10.Fill(dt10)
                             If dt10.Rows.Count > 0 Then
                                 bm2 = dt10.Rows(0).Item("bm").ToString
@@ -445,7 +445,7 @@ Partial Public Class PipelineCommands
                 sql = "select distinct Operator from Line"
                 ' Operator codes come from the same jsunit table as Belong.
                 Dim da8 As New OleDbDataAdapter(sql, conStr)
-                Dim dt8 As New DataTable
+                Dim dt8 As New System.Data.DataTable
                 da8.Fill(dt8)
                 '------將單位名稱改為編碼------
 
@@ -456,13 +456,13 @@ Partial Public Class PipelineCommands
                         sql = "select * from jsunit where bm = ?"
                         Dim da11 As New OleDbDataAdapter(sql, conStr2)
                         da11.SelectCommand.Parameters.AddWithValue("@bm", operatorbm)
-                        Dim dt11 As New DataTable
+                        Dim dt11 As New System.Data.DataTable
                         da11.Fill(dt11)
                         If dt11.Rows.Count = 0 Then
                             sql = "select * from jsunit where mingcheng = ?"
                             da11 = New OleDbDataAdapter(sql, conStr2)
                             da11.SelectCommand.Parameters.AddWithValue("@mingcheng", operatorbm)
-                            dt11 = New DataTable
+                            dt11 = New System.Data.DataTable
                             da11.Fill(dt11)
                             If dt11.Rows.Count > 0 Then
                                 bm2 = dt11.Rows(0).Item("bm").ToString
@@ -484,7 +484,7 @@ Partial Public Class PipelineCommands
                 sql = "select distinct SUnit from Line"
                 ' SUnit codes come from tcunit, not jsunit, with the same rules as Belong.
                 Dim da9 As New OleDbDataAdapter(sql, conStr)
-                Dim dt9 As New DataTable
+                Dim dt9 As New System.Data.DataTable
                 da9.Fill(dt9)
                 '------將單位名稱改為編碼------
 
@@ -495,13 +495,13 @@ Partial Public Class PipelineCommands
                         sql = "select * from tcunit where bm = ?"
                         Dim da12 As New OleDbDataAdapter(sql, conStr2)
                         da12.SelectCommand.Parameters.AddWithValue("@bm", suntbm)
-                        Dim dt12 As New DataTable
+                        Dim dt12 As New System.Data.DataTable
                         da12.Fill(dt12)
                         If dt12.Rows.Count = 0 Then
                             sql = "select * from tcunit where mingcheng = ?"
                             da12 = New OleDbDataAdapter(sql, conStr2)
                             da12.SelectCommand.Parameters.AddWithValue("@mingcheng", suntbm)
-                            dt12 = New DataTable
+                            dt12 = New System.Data.DataTable
                             da12.Fill(dt12)
                             If dt12.Rows.Count > 0 Then
                                 bm2 = dt12.Rows(0).Item("bm").ToString

@@ -104,16 +104,16 @@ Partial Public Class PipelineCommands
                             ' If the layer already exists or the style is missing, the failure is
                             ' ignored and the current layer or style stays active.
                             createlayer1("TK", 7)
-                        Catch ex As Exception
+                        Catch ex As System.Exception
                         End Try
                         Try
                             acaddoc.ActiveLayer = acaddoc.Layers.Item("TK")
-                        Catch ex As Exception
+                        Catch ex As System.Exception
 
                         End Try
                         Try
                             acaddoc.ActiveTextStyle = acaddoc.TextStyles.Item("FS")
-                        Catch ex As Exception
+                        Catch ex As System.Exception
 
                         End Try
                         Try
@@ -138,7 +138,7 @@ Partial Public Class PipelineCommands
                             acaddoc.SendCommand(strps)
                             acaddoc.SendCommand(" ")
                             acaddoc.SendCommand(" ")
-                        Catch ex As Exception
+                        Catch ex As System.Exception
 
                         End Try
                         Try
@@ -150,7 +150,7 @@ Partial Public Class PipelineCommands
                             acaddoc.SendCommand(strps)
                             acaddoc.SendCommand(" ")
                             acaddoc.SendCommand(" ")
-                        Catch ex As Exception
+                        Catch ex As System.Exception
 
                         End Try
                         acadapp.Update()
@@ -158,12 +158,12 @@ Partial Public Class PipelineCommands
                             ' The frame block is inserted at the sheet's lower-left corner,
                             ' unscaled and unrotated.
                             acaddoc.ModelSpace.InsertBlock(PtCorner01, syspath & "\gxsystem\TK1000.dwg", 1, 1, 1, 0, Reflection.Missing.Value)
-                        Catch ex As Exception
+                        Catch ex As System.Exception
 
                         End Try
                         Try
                             acaddoc.ActiveTextStyle = acaddoc.TextStyles.Item("GXTK")
-                        Catch ex As Exception
+                        Catch ex As System.Exception
 
                         End Try
                         Try
@@ -322,7 +322,7 @@ Partial Public Class PipelineCommands
                             pt5(0) = PtCorner01(0) + 500 - (Len(CStr(PtCorner01(0) + 500)) - 3) * 2 - 0.5
                             pt5(1) = PtCorner01(1) + 500 + 8
                             ta = acaddoc.ModelSpace.AddText(Format((PtCorner01(0) + 500) / 1000, "0.0"), pt5, 2.5)
-                        Catch ex As Exception
+                        Catch ex As System.Exception
 
                         End Try
 
@@ -336,7 +336,7 @@ Partial Public Class PipelineCommands
                     End If
                 Next
             End If
-        Catch ex As Exception
+        Catch ex As System.Exception
 
         End Try
     End Sub
@@ -349,7 +349,7 @@ Partial Public Class PipelineCommands
         Try
             Dim dk As New FreeSheetForm
             Application.ShowModalDialog(dk)
-        Catch ex As Exception
+        Catch ex As System.Exception
 
         End Try
 

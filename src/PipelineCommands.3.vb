@@ -215,9 +215,9 @@ Partial Public Class PipelineCommands
                             cscl = row.GetCell(col("材质"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim() '材质
                             ' Text and numeric cells are both taken. Any other cell type leaves
                             ' the field empty.
-                            If row.GetCell(col("附属物规格"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.STRING Then '附属物规格
+                            If row.GetCell(col("附属物规格"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.STRING Then '附属物规格
                                 csfzw = row.GetCell(col("附属物规格"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim()
-                            ElseIf row.GetCell(col("附属物规格"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.NUMERIC Then
+                            ElseIf row.GetCell(col("附属物规格"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.NUMERIC Then
                                 Dim v As Double = row.GetCell(col("附属物规格"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).NumericCellValue
                                 csfzw = v.ToString
                             End If
@@ -229,10 +229,10 @@ Partial Public Class PipelineCommands
                             ' Numbers are rounded to 2 places, so 1.236 becomes "1.24".
                             ' Non-numeric text or a blank cell gives -99, a placeholder that the
                             ' cleanup at the end sets to null.
-                            If row.GetCell(col("井深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.NUMERIC Then
+                            If row.GetCell(col("井深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.NUMERIC Then
                                 Dim j As Double = Math.Round(row.GetCell(col("井深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).NumericCellValue, 2)
                                 sfkk = j.ToString
-                            ElseIf row.GetCell(col("井深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.STRING Then
+                            ElseIf row.GetCell(col("井深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.STRING Then
                                 sfkk = row.GetCell(col("井深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue '井深
                                 If IsNumeric(sfkk) Then
                                     Dim j As Double = Math.Round(Convert.ToDouble(sfkk), 2)
@@ -246,9 +246,9 @@ Partial Public Class PipelineCommands
                             End If
                             szl = row.GetCell(col("井盖形状"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim() '井盖形状
                             shbc = row.GetCell(col("井盖材质"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim() '井盖材质
-                            If row.GetCell(col("井盖尺寸"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.STRING Then '井盖尺寸
+                            If row.GetCell(col("井盖尺寸"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.STRING Then '井盖尺寸
                                 jgcc = row.GetCell(col("井盖尺寸"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim()
-                            ElseIf row.GetCell(col("井盖尺寸"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.NUMERIC Then
+                            ElseIf row.GetCell(col("井盖尺寸"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.NUMERIC Then
                                 Dim v As Double = row.GetCell(col("井盖尺寸"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).NumericCellValue
                                 jgcc = v.ToString
                             End If
@@ -291,16 +291,16 @@ Partial Public Class PipelineCommands
                             If djs4 = "" Then
                                 djs4 = "2015-1-1"
                             End If
-                            If row.GetCell(col("使用状态"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.STRING Then  '使用状态
+                            If row.GetCell(col("使用状态"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.STRING Then  '使用状态
                                 ysfs = row.GetCell(col("使用状态"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim()
-                            ElseIf row.GetCell(col("使用状态"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.NUMERIC Then
+                            ElseIf row.GetCell(col("使用状态"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.NUMERIC Then
                                 Dim v As Double = row.GetCell(col("使用状态"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).NumericCellValue
                                 ysfs = v.ToString
                             End If
 
-                            If row.GetCell(col("管线位置"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.STRING Then
+                            If row.GetCell(col("管线位置"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.STRING Then
                                 gxwz = row.GetCell(col("管线位置"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim()
-                            ElseIf row.GetCell(col("管线位置"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.NUMERIC Then
+                            ElseIf row.GetCell(col("管线位置"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.NUMERIC Then
                                 Dim v As Double = row.GetCell(col("管线位置"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).NumericCellValue
                                 gxwz = v.ToString
                             End If
@@ -309,10 +309,10 @@ Partial Public Class PipelineCommands
                             ' Drainage sheets must have 水深 and 泥深. Values are rounded to 2 places,
                             ' and anything non-numeric becomes -99.
                             If type = 2 Then '排水多水深、泥深
-                                If row.GetCell(col("水深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.NUMERIC Then
+                                If row.GetCell(col("水深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.NUMERIC Then
                                     Dim j As Double = Math.Round(row.GetCell(col("水深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).NumericCellValue, 2)
                                     jd = j.ToString
-                                ElseIf row.GetCell(col("水深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.STRING Then
+                                ElseIf row.GetCell(col("水深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.STRING Then
                                     jd = row.GetCell(col("水深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue
                                     If IsNumeric(jd) Then
                                         Dim kjd As Double = jd
@@ -325,10 +325,10 @@ Partial Public Class PipelineCommands
                                 If jd = "" Then
                                     jd = "-99"
                                 End If
-                                If row.GetCell(col("泥深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.NUMERIC Then
+                                If row.GetCell(col("泥深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.NUMERIC Then
                                     Dim j As Double = Math.Round(row.GetCell(col("泥深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).NumericCellValue, 2)
                                     bz = j.ToString
-                                ElseIf row.GetCell(col("泥深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.STRING Then
+                                ElseIf row.GetCell(col("泥深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.STRING Then
                                     bz = row.GetCell(col("泥深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue
                                     If IsNumeric(bz) Then
                                         Dim kbz As Double = bz
@@ -345,20 +345,20 @@ Partial Public Class PipelineCommands
                             End If
                             '电力和电信多灯头数、灯杆高
                             If type = 4 Or type = 5 Then
-                                If row.GetCell(col("灯头数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.NUMERIC Then
+                                If row.GetCell(col("灯头数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.NUMERIC Then
                                     Dim j As Double = row.GetCell(col("灯头数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).NumericCellValue
                                     djs = j.ToString
-                                ElseIf row.GetCell(col("灯头数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.STRING Then
+                                ElseIf row.GetCell(col("灯头数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.STRING Then
                                     djs = row.GetCell(col("灯头数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue
                                 End If
                                 If djs = "" Then
                                     djs = "-99"
                                 End If
 
-                                If row.GetCell(col("灯杆高"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.NUMERIC Then
+                                If row.GetCell(col("灯杆高"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.NUMERIC Then
                                     Dim j As Double = row.GetCell(col("灯杆高"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).NumericCellValue
                                     dgg = j.ToString
-                                ElseIf row.GetCell(col("灯杆高"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.STRING Then
+                                ElseIf row.GetCell(col("灯杆高"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.STRING Then
                                     dgg = row.GetCell(col("灯杆高"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue
                                 End If
                                 If dgg = "" Then
@@ -367,9 +367,9 @@ Partial Public Class PipelineCommands
                             End If
 
                             Zdh = row.GetCell(col("连接点号"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim() '连接点号
-                            If row.GetCell(col("管径"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.STRING Then '管径
+                            If row.GetCell(col("管径"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.STRING Then '管径
                                 flowdelt = row.GetCell(col("管径"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim()
-                            ElseIf row.GetCell(col("管径"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.NUMERIC Then
+                            ElseIf row.GetCell(col("管径"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.NUMERIC Then
                                 Dim v As Double = row.GetCell(col("管径"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).NumericCellValue
                                 flowdelt = v.ToString
                             End If
@@ -384,10 +384,10 @@ Partial Public Class PipelineCommands
                             End If
 
                             msfs = row.GetCell(col("埋设方式"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim() '埋设方式
-                            If row.GetCell(col("埋深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.NUMERIC Then
+                            If row.GetCell(col("埋深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.NUMERIC Then
                                 Dim j As Double = Math.Round(row.GetCell(col("埋深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).NumericCellValue, 2)
                                 gd = j.ToString
-                            ElseIf row.GetCell(col("埋深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.STRING Then
+                            ElseIf row.GetCell(col("埋深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.STRING Then
                                 gd = row.GetCell(col("埋深"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue
                                 If IsNumeric(gd) Then
                                     Dim kgd As Double = gd
@@ -410,10 +410,10 @@ Partial Public Class PipelineCommands
                             If type = 4 Or type = 5 Then ' 电力和电信多电压、电缆数、孔数
                                 djg = row.GetCell(col("电压"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim() '电压
                                 hxl = row.GetCell(col("行X列"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim() '行X列
-                                If row.GetCell(col("电缆数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.NUMERIC Then
+                                If row.GetCell(col("电缆数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.NUMERIC Then
                                     Dim v As Double = row.GetCell(col("电缆数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).NumericCellValue
                                     dls = v.ToString
-                                ElseIf row.GetCell(col("电缆数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.STRING Then
+                                ElseIf row.GetCell(col("电缆数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.STRING Then
                                     dls = row.GetCell(col("电缆数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim()
                                 End If
                                 If dls = "" Then
@@ -425,7 +425,7 @@ Partial Public Class PipelineCommands
                                 ' set, so "12" gives TotalHole 12 and UsedHole -99, which the
                                 ' cleanup later turns into 0. A numeric cell is not read at all,
                                 ' so both stay -99.
-                                If row.GetCell(col("总孔已用孔数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.STRING Then
+                                If row.GetCell(col("总孔已用孔数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.STRING Then
                                     If Not row.GetCell(col("总孔已用孔数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim() = "" Then
                                         Try
                                             zjkys = row.GetCell(col("总孔已用孔数"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim() '总孔已用
@@ -461,9 +461,9 @@ Partial Public Class PipelineCommands
                                 chjg = "+"
                             End If
 
-                            If row.GetCell(col("探查方法"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.STRING Then '探查方法
+                            If row.GetCell(col("探查方法"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.STRING Then '探查方法
                                 tcff = row.GetCell(col("探查方法"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim()
-                            ElseIf row.GetCell(col("探查方法"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = CellType.NUMERIC Then
+                            ElseIf row.GetCell(col("探查方法"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).CellType = NPOI.SS.UserModel.CellType.NUMERIC Then
                                 Dim v As Double = row.GetCell(col("探查方法"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).NumericCellValue
                                 tcff = v.ToString
                             End If

@@ -15,7 +15,7 @@ Partial Public Class PipelineCommands
         Dim ptc(2), pto(2) As Double
         Dim strmdlh As String = ""
         r = 0
-        FileOpen(1, gxfftxtwj, OpenMode.Input)
+        FileOpen(1, gxfftxtwj, Microsoft.VisualBasic.OpenMode.Input)
         Dim s As Object
         Dim bh As String
         Dim a, b, c, d As Double
@@ -88,7 +88,7 @@ Partial Public Class PipelineCommands
         c = 30500
         b = 111000
         d = 30750
-        FileOpen(1, gxfftxtwj, OpenMode.Input)
+        FileOpen(1, gxfftxtwj, Microsoft.VisualBasic.OpenMode.Input)
         Do While Not EOF(1) '循环读取txt文件中的每一行信息，直到文件尾
             line = LineInput(1) '读取txt文件中一行文本信息赋给line
             If line = "" Then '如果line为空，跳出循环
@@ -114,7 +114,7 @@ Partial Public Class PipelineCommands
         ' polyline is built from these, while ptc keeps the values as read.
         ReDim arrd(r10 - 1, 4)
         Try
-            FileOpen(1, gxfftxtwj, OpenMode.Input)
+            FileOpen(1, gxfftxtwj, Microsoft.VisualBasic.OpenMode.Input)
             Do While Not EOF(1) '循环读取txt文件中的每一行信息，直到文件尾
                 line = LineInput(1) '读取txt文件中一行文本信息赋给line
                 If line = "" Then '如果line为空，跳出循环

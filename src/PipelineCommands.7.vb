@@ -100,7 +100,7 @@ Partial Public Class PipelineCommands
         ' A failure to start the meter is ignored and the import goes on.
         Try
             pm.Start("导入管线数据表")
-        Catch ex As Exception
+        Catch ex As System.Exception
         End Try
         pm.SetLimit(rowmax)
         Dim lastpxdh As String
@@ -175,7 +175,7 @@ Partial Public Class PipelineCommands
                     ' e.g. 1.2349 becomes 1.23. Text depths are parsed with the current culture.
                     Try
                         s_deep = Math.Round(ws_gs.GetRow(i).GetCell(8).NumericCellValue, 2)
-                    Catch ex As Exception
+                    Catch ex As System.Exception
 
                         Try
                             s_deep = Math.Round(Convert.ToDouble(ws_gs.GetRow(i).GetCell(8).StringCellValue.Trim), 2)
@@ -192,7 +192,7 @@ Partial Public Class PipelineCommands
                     Try
                         ' ToLongDateString formats with the current culture, so the stored text
                         ' depends on the machine's regional settings.
-                        mdate = ws_gs.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).DateCellValue.ToLongDateString
+                        mdate = ws_gs.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).DateCellValue.Value.ToLongDateString
                     Catch
 
                         ' Text dates are parsed by Convert.ToDateTime under the current culture,
@@ -325,7 +325,7 @@ Partial Public Class PipelineCommands
                     s_deep = 0
                     Try
                         s_deep = Math.Round(ws_mq.GetRow(i).GetCell(8).NumericCellValue, 2)
-                    Catch ex As Exception
+                    Catch ex As System.Exception
 
                         Try
                             s_deep = Math.Round(Convert.ToDouble(ws_mq.GetRow(i).GetCell(8).StringCellValue.Trim), 2)
@@ -338,7 +338,7 @@ Partial Public Class PipelineCommands
                     qdh = ws_mq.GetRow(i).GetCell(9, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                     mdate = "9999/12/31"
                     Try
-                        mdate = ws_mq.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).DateCellValue.ToLongDateString
+                        mdate = ws_mq.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).DateCellValue.Value.ToLongDateString
                     Catch
 
                         Try
@@ -450,7 +450,7 @@ Partial Public Class PipelineCommands
                     s_deep = 0
                     Try
                         s_deep = Math.Round(ws_ps.GetRow(i).GetCell(9).NumericCellValue, 2)
-                    Catch ex As Exception
+                    Catch ex As System.Exception
 
                         Try
                             s_deep = Math.Round(Convert.ToDouble(ws_ps.GetRow(i).GetCell(9).StringCellValue.Trim), 2)
@@ -463,7 +463,7 @@ Partial Public Class PipelineCommands
                     qdh = ws_ps.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                     mdate = "9999/12/31"
                     Try
-                        mdate = ws_ps.GetRow(i).GetCell(11, MissingCellPolicy.CREATE_NULL_AS_BLANK).DateCellValue.ToLongDateString
+                        mdate = ws_ps.GetRow(i).GetCell(11, MissingCellPolicy.CREATE_NULL_AS_BLANK).DateCellValue.Value.ToLongDateString
                     Catch
 
                         Try
@@ -598,7 +598,7 @@ Partial Public Class PipelineCommands
                     s_deep = 0
                     Try
                         s_deep = Math.Round(ws_dx.GetRow(i).GetCell(11).NumericCellValue, 2)
-                    Catch ex As Exception
+                    Catch ex As System.Exception
 
                         Try
                             s_deep = Math.Round(Convert.ToDouble(ws_dx.GetRow(i).GetCell(11).StringCellValue.Trim), 2)
@@ -612,7 +612,7 @@ Partial Public Class PipelineCommands
                     v_date = ws_dx.GetRow(i).GetCell(12, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                     mdate = "9999/12/31"
                     Try
-                        mdate = ws_dx.GetRow(i).GetCell(13, MissingCellPolicy.CREATE_NULL_AS_BLANK).DateCellValue.ToLongDateString
+                        mdate = ws_dx.GetRow(i).GetCell(13, MissingCellPolicy.CREATE_NULL_AS_BLANK).DateCellValue.Value.ToLongDateString
                     Catch
 
                         Try
@@ -744,7 +744,7 @@ Partial Public Class PipelineCommands
                     s_deep = 0
                     Try
                         s_deep = Math.Round(ws_dl.GetRow(i).GetCell(11).NumericCellValue, 2)
-                    Catch ex As Exception
+                    Catch ex As System.Exception
 
                         Try
                             s_deep = Math.Round(Convert.ToDouble(ws_dl.GetRow(i).GetCell(11).StringCellValue.Trim), 2)
@@ -761,7 +761,7 @@ Partial Public Class PipelineCommands
                     Voltage = ws_dl.GetRow(i).GetCell(13, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                     mdate = "9999/12/31"
                     Try
-                        mdate = ws_dl.GetRow(i).GetCell(14, MissingCellPolicy.CREATE_NULL_AS_BLANK).DateCellValue.ToLongDateString
+                        mdate = ws_dl.GetRow(i).GetCell(14, MissingCellPolicy.CREATE_NULL_AS_BLANK).DateCellValue.Value.ToLongDateString
                     Catch
 
                         Try
@@ -865,7 +865,7 @@ Partial Public Class PipelineCommands
                     s_deep = 0
                     Try
                         s_deep = Math.Round(ws_gy.GetRow(i).GetCell(8).NumericCellValue, 2)
-                    Catch ex As Exception
+                    Catch ex As System.Exception
 
                         Try
                             s_deep = Math.Round(Convert.ToDouble(ws_gy.GetRow(i).GetCell(8).StringCellValue.Trim), 2)
@@ -877,7 +877,7 @@ Partial Public Class PipelineCommands
                     qdh = ws_gy.GetRow(i).GetCell(9, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                     mdate = "9999/12/31"
                     Try
-                        mdate = ws_gy.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).DateCellValue.ToLongDateString
+                        mdate = ws_gy.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).DateCellValue.Value.ToLongDateString
                     Catch
 
                         Try

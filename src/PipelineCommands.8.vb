@@ -28,7 +28,7 @@ Partial Public Class PipelineCommands
 
     <CommandMethod("jcsz")> Public Sub jcsz()
         Dim frm As CheckSettingsForm = New CheckSettingsForm()
-        If acadApp.ShowModalDialog(frm) = DialogResult.OK Then
+        If Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frm) = DialogResult.OK Then
             Return
         End If
     End Sub

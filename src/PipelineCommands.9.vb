@@ -85,7 +85,7 @@ Partial Public Class PipelineCommands
             Try
                 ' Appends to the log with file number 1. The Finally block writes the closing
                 ' banner and closes that same number.
-                FileOpen(1, datamulu + "\" + "往返记录检查.txt", OpenMode.Append)
+                FileOpen(1, datamulu + "\" + "往返记录检查.txt", Microsoft.VisualBasic.OpenMode.Append)
                 PrintLine(1, "")
                 PrintLine(1, "**********" & System.DateTime.Now.ToString & "*********")
             Catch ex As Exception
@@ -261,7 +261,7 @@ Partial Public Class PipelineCommands
         Dim dl2 As String = ""
         Try
             Try
-                FileOpen(1, datamulu + "\" + "记录对流检查.txt", OpenMode.Append)
+                FileOpen(1, datamulu + "\" + "记录对流检查.txt", Microsoft.VisualBasic.OpenMode.Append)
                 PrintLine(1, "")
                 PrintLine(1, "**********" & System.DateTime.Now.ToString & "*********")
             Catch ex As Exception

@@ -953,7 +953,7 @@ Public Class pointsx
         laycode = GetTypeName(layname)
         isPoint = True
         ilay = New SelectLayer(laycode)
-        If ilay.ShowDialog = Windows.Forms.DialogResult.OK Then
+        If ilay.ShowDialog = System.Windows.Forms.DialogResult.OK Then
             ' The dialog decides point versus line, and its LayerType becomes the category of the
             ' new object.
             isPoint = ilay.isPoint
@@ -1275,7 +1275,7 @@ Public Class pointsx
             Dim strReader As New OleDbDataAdapter(sel, conn) '构造适配器
             ' OLE DB binds ? placeholders by position; the parameter name plays no part.
             strReader.SelectCommand.Parameters.AddWithValue("@qdh", If(dh, ""))
-            Dim dataSet1 As New DataTable
+            Dim dataSet1 As New System.Data.DataTable
             strReader.Fill(dataSet1)
             For i As Integer = 0 To dataSet1.Rows.Count - 1
                 ' A DBNull in zdh raises an error on this assignment.
@@ -1291,7 +1291,7 @@ Public Class pointsx
             sel = "select * from line where qdh = ? and flowdir = '-'" '查询完全与参数匹配的管线
             strReader = New OleDbDataAdapter(sel, conn) '构造适配器
             strReader.SelectCommand.Parameters.AddWithValue("@qdh", If(dh, ""))
-            dataSet1 = New DataTable
+            dataSet1 = New System.Data.DataTable
             strReader.Fill(dataSet1)
             For j As Integer = 0 To dataSet1.Rows.Count - 1
                 Dim qdh As String = dataSet1.Rows(j).Item("zdh")
@@ -1304,7 +1304,7 @@ Public Class pointsx
             Dim sel As String = "select * from line where qdh = ?" '查询完全与参数匹配的管线
             Dim strReader As New OleDbDataAdapter(sel, conn) '构造适配器
             strReader.SelectCommand.Parameters.AddWithValue("@qdh", If(dh, ""))
-            Dim dataSet1 As New DataTable
+            Dim dataSet1 As New System.Data.DataTable
             strReader.Fill(dataSet1)
             For i As Integer = 0 To dataSet1.Rows.Count - 1
                 Dim zdh As String = dataSet1.Rows(i).Item("zdh")
@@ -1347,7 +1347,7 @@ Public Class pointsx
         Dim sel As String = "select * from Line where zdh = ?"
         Dim strReader As New OleDbDataAdapter(sel, conn) '构造适配器
         strReader.SelectCommand.Parameters.AddWithValue("@zdh", If(dh, ""))
-        Dim dataSet As New DataTable
+        Dim dataSet As New System.Data.DataTable
         strReader.Fill(dataSet)
         '遍历数据集
         For i As Integer = 0 To dataSet.Rows.Count - 1
@@ -1371,7 +1371,7 @@ Public Class pointsx
     End Sub
 
     Private Sub DataGridView1_RowHeaderMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles DataGridView1.RowHeaderMouseClick
-        If e.Button = Windows.Forms.MouseButtons.Right Then
+        If e.Button = System.Windows.Forms.MouseButtons.Right Then
             ' rowIndex records the right-clicked row for the context menu.
             rowIndex = e.RowIndex
             ContextMenuStrip1.Show(e.Location)

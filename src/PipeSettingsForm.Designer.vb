@@ -1,0 +1,72 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class PipeSettingsForm
+    Inherits System.Windows.Forms.Form
+
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    Private components As System.ComponentModel.IContainer
+
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.LegendHeightTextBox = New System.Windows.Forms.TextBox()
+        Me.Label2 = New System.Windows.Forms.Label()
+        Me.LegendBlockCountComboBox = New System.Windows.Forms.ComboBox()
+        Me.ButtonOK = New System.Windows.Forms.Button()
+        Me.ButtonCancel = New System.Windows.Forms.Button()
+        Me.SuspendLayout()
+        Me.Label1.AutoSize = True
+        Me.Label1.Location = New System.Drawing.Point(12, 16)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Text = "标注文字"
+        Me.LegendHeightTextBox.Location = New System.Drawing.Point(110, 12)
+        Me.LegendHeightTextBox.Size = New System.Drawing.Size(120, 21)
+        Me.LegendHeightTextBox.Name = "LegendHeightTextBox"
+        Me.Label2.AutoSize = True
+        Me.Label2.Location = New System.Drawing.Point(12, 43)
+        Me.Label2.Name = "Label2"
+        Me.Label2.Text = "比例尺 1:"
+        Me.LegendBlockCountComboBox.Location = New System.Drawing.Point(110, 39)
+        Me.LegendBlockCountComboBox.Size = New System.Drawing.Size(120, 21)
+        Me.LegendBlockCountComboBox.Name = "LegendBlockCountComboBox"
+        Me.LegendBlockCountComboBox.Items.AddRange(New Object() {"500", "1000"})
+        Me.ButtonOK.Location = New System.Drawing.Point(64, 74)
+        Me.ButtonOK.Size = New System.Drawing.Size(80, 25)
+        Me.ButtonOK.Name = "ButtonOK"
+        Me.ButtonOK.Text = "确定"
+        Me.ButtonOK.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.ButtonCancel.Location = New System.Drawing.Point(150, 74)
+        Me.ButtonCancel.Size = New System.Drawing.Size(80, 25)
+        Me.ButtonCancel.Name = "ButtonCancel"
+        Me.ButtonCancel.Text = "取消"
+        Me.ButtonCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.AcceptButton = Me.ButtonOK
+        Me.CancelButton = Me.ButtonCancel
+        Me.ClientSize = New System.Drawing.Size(242, 111)
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.Label1, Me.LegendHeightTextBox, Me.Label2, Me.LegendBlockCountComboBox, Me.ButtonOK,
+            Me.ButtonCancel})
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "PipeSettingsForm"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.Text = "管线图例设置"
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+    End Sub
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents LegendHeightTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents LegendBlockCountComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents ButtonOK As System.Windows.Forms.Button
+    Friend WithEvents ButtonCancel As System.Windows.Forms.Button
+End Class

@@ -1,0 +1,77 @@
+''' <summary>
+''' Project settings (xmsz): the ProjectInfo row of the project database at dbSource, and the
+''' globals that new rows are stamped with: ProjectCode (Prj_No), sunit (TCUnit, the survey unit)
+''' and ProjectName, which ProjectInfo has no column for. With no database only the globals are
+''' set. The command shows the form modeless, so its buttons close it themselves.
+''' </summary>
+Public Class xmsz
+    Public dbSource As String
+    Private Shared ReadOnly Cols As String() = {"Prj_No", "Area", "PCoord", "ECoord", "JSUnit", "KCUnit", "SJUnit",
+        "SGUnit", "TCUnit", "StartDate", "FinishDate", "Principal", "Surveyor", "Checker", "SuperUnit", "Supervisor"}
+    Private hasRow As Boolean
+
+    Private Function OpenDb() As System.Data.OleDb.OleDbConnection
+        If dbSource = "" Then Return Nothing
+        Dim cn As New System.Data.OleDb.OleDbConnection("provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & dbSource)
+        Try
+            cn.Open()
+        Catch
+            cn.ConnectionString = "provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & dbSource
+            Try
+                cn.Open()
+            Catch
+                Return Nothing
+            End Try
+        End Try
+        Return cn
+    End Function
+
+    Private Sub xmsz_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ProjectNameTextBox.Text = ProjectName
+        Prj_NoTextBox.Text = ProjectCode
+        TCUnitTextBox.Text = sunit
+        Dim cn As System.Data.OleDb.OleDbConnection = OpenDb()
+        If cn Is Nothing Then Return
+        Dim dt As New System.Data.DataTable
+        Dim da As New System.Data.OleDb.OleDbDataAdapter("select * from ProjectInfo", cn)
+        da.Fill(dt)
+        cn.Close()
+        hasRow = dt.Rows.Count > 0
+        If Not hasRow Then Return
+        For Each c As String In Cols
+            Dim v As Object = dt.Rows(0)(c)
+            If TypeOf v Is Date Then v = CDate(v).ToString("yyyy-MM-dd")
+            ' An empty code or unit leaves the current global shown.
+            If v.ToString <> "" Then Controls(c & "TextBox").Text = v.ToString
+        Next
+    End Sub
+
+    Private Sub ButtonOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonOK.Click
+        ProjectName = ProjectNameTextBox.Text
+        ProjectCode = Prj_NoTextBox.Text
+        sunit = TCUnitTextBox.Text
+        Dim cn As System.Data.OleDb.OleDbConnection = OpenDb()
+        If cn IsNot Nothing Then
+            Dim sql As String
+            If hasRow Then
+                sql = "update ProjectInfo set " & String.Join("=?,", Cols) & "=?"
+            Else
+                sql = "insert into ProjectInfo (" & String.Join(",", Cols) & ") values (" &
+                    String.Join(",", System.Linq.Enumerable.Repeat("?", Cols.Length)) & ")"
+            End If
+            Dim cmd As New System.Data.OleDb.OleDbCommand(sql, cn)
+            For Each c As String In Cols
+                Dim t As String = Controls(c & "TextBox").Text
+                ' An empty date is stored as null, not as empty text.
+                cmd.Parameters.AddWithValue("?", If(t = "" And c.EndsWith("Date"), CObj(DBNull.Value), t))
+            Next
+            cmd.ExecuteNonQuery()
+            cn.Close()
+        End If
+        Close()
+    End Sub
+
+    Private Sub ButtonCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonCancel.Click
+        Close()
+    End Sub
+End Class

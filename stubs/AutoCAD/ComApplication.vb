@@ -1,0 +1,225 @@
+' Part of the AutoCAD stand-in (acad.exe), COM automation API: AcadApplication, its documents and its menus.
+' The COM objects are views on the managed documents of Autodesk.AutoCAD.ApplicationServices.
+Namespace AutoCAD
+
+    Public Class AcadApplication
+        Private Shared ReadOnly Views As New Dictionary(Of Autodesk.AutoCAD.ApplicationServices.Document, AcadDocument)
+        Private Shared ReadOnly Groups As New AcadMenuGroups
+        Friend Shared ReadOnly Bar As New AcadMenuBar
+
+        ' One AcadDocument per managed document, so its selection sets last as long as the drawing.
+        Friend Function View(doc As Autodesk.AutoCAD.ApplicationServices.Document) As AcadDocument
+            If doc Is Nothing Then Return Nothing
+            If Not Views.ContainsKey(doc) Then Views(doc) = New AcadDocument(Me, doc)
+            Return Views(doc)
+        End Function
+
+        Friend Sub Forget(doc As Autodesk.AutoCAD.ApplicationServices.Document)
+            Views.Remove(doc)
+        End Sub
+
+        Public Property ActiveDocument As AcadDocument
+            Get
+                Return View(Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument)
+            End Get
+            Set(value As AcadDocument)
+                Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument = value.Doc
+            End Set
+        End Property
+
+        Public ReadOnly Property Application As AcadApplication
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Public ReadOnly Property Documents As AcadDocuments
+            Get
+                Return New AcadDocuments(Me)
+            End Get
+        End Property
+
+        Public ReadOnly Property MenuGroups As AcadMenuGroups
+            Get
+                Return Groups
+            End Get
+        End Property
+
+        Public ReadOnly Property MenuBar As AcadMenuBar
+            Get
+                Return Bar
+            End Get
+        End Property
+
+        ' The add-in reaches these two through AcadApplication where it means the managed Application
+        ' (the acadApp alias is shadowed by Module1.acadapp), so they hand on to it.
+        Public Function ShowModalDialog(form As System.Windows.Forms.Form) As System.Windows.Forms.DialogResult
+            Return Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(form)
+        End Function
+
+        Public ReadOnly Property DocumentManager As Autodesk.AutoCAD.ApplicationServices.DocumentCollection
+            Get
+                Return Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager
+            End Get
+        End Property
+
+        ' The stand-in draws nothing on screen: redraws and zooms change nothing.
+        Public Sub Update()
+        End Sub
+
+        Public Sub ZoomExtents()
+        End Sub
+
+        Public Sub ZoomScaled(scale As Double, scaleType As AcZoomScaleType)
+        End Sub
+
+        Public Sub ZoomWindow(lowerLeft As Object, upperRight As Object)
+        End Sub
+    End Class
+
+    Public Class AcadDocuments
+        Private ReadOnly App As AcadApplication
+
+        Friend Sub New(app As AcadApplication)
+            Me.App = app
+        End Sub
+
+        ' Opens the drawing file and makes it the active document, as AutoCAD does.
+        Public Function Open(name As String, Optional [ReadOnly] As Object = False, Optional password As Object = Nothing) As AcadDocument
+            Dim dm = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager
+            Dim doc = Autodesk.AutoCAD.ApplicationServices.DocumentCollectionExtension.Open(dm, name, CBool([ReadOnly]))
+            dm.MdiActiveDocument = doc
+            Return App.View(doc)
+        End Function
+
+        Public Function Add(Optional template As Object = Nothing) As AcadDocument
+            Dim dm = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager
+            Return App.View(Autodesk.AutoCAD.ApplicationServices.DocumentCollectionExtension.Add(dm, If(template, "")))
+        End Function
+    End Class
+
+    ' AutoCAD loads the ACAD and CUSTOM customization groups at start.
+    Public Class AcadMenuGroups
+        Private ReadOnly Items As New List(Of AcadMenuGroup) From {New AcadMenuGroup("ACAD"), New AcadMenuGroup("CUSTOM")}
+
+        Default Public ReadOnly Property Item(index As Object) As AcadMenuGroup
+            Get
+                If TypeOf index Is String Then Return Items.Find(Function(g) String.Equals(g.Name, index, StringComparison.OrdinalIgnoreCase))
+                Return Items(CInt(index))
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return Items.Count
+            End Get
+        End Property
+    End Class
+
+    Public Class AcadMenuGroup
+        Public ReadOnly Property Name As String
+        Public ReadOnly Property Menus As New AcadPopupMenus
+
+        Friend Sub New(name As String)
+            Me.Name = name
+        End Sub
+    End Class
+
+    Public Class AcadPopupMenus
+        Private ReadOnly Items As New List(Of AcadPopupMenu)
+
+        Public Function Add(menuName As String) As AcadPopupMenu
+            Dim m As New AcadPopupMenu(menuName)
+            Items.Add(m)
+            Return m
+        End Function
+
+        Default Public ReadOnly Property Item(index As Integer) As AcadPopupMenu
+            Get
+                Return Items(index)
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return Items.Count
+            End Get
+        End Property
+    End Class
+
+    ' A menu keeps its items (label, macro, submenu; a separator has an empty label) so they can be read back.
+    Public Class AcadPopupMenu
+        Private ReadOnly Items As New List(Of AcadPopupMenuItem)
+        Public ReadOnly Property Name As String
+
+        Friend Sub New(name As String)
+            Me.Name = name
+        End Sub
+
+        ' An index past the end appends, as in AutoCAD.
+        Private Function Put(index As Object, it As AcadPopupMenuItem) As AcadPopupMenuItem
+            Items.Insert(Math.Min(Math.Max(CInt(index), 0), Items.Count), it)
+            Return it
+        End Function
+
+        Public Function AddMenuItem(index As Object, label As String, macro As String) As AcadPopupMenuItem
+            Return Put(index, New AcadPopupMenuItem(label, macro, Nothing))
+        End Function
+
+        Public Function AddSubMenu(index As Object, label As String) As AcadPopupMenu
+            Return Put(index, New AcadPopupMenuItem(label, "", New AcadPopupMenu(label))).SubMenu
+        End Function
+
+        Public Function AddSeparator(index As Object) As AcadPopupMenuItem
+            Return Put(index, New AcadPopupMenuItem("", "", Nothing))
+        End Function
+
+        Public Sub InsertInMenuBar(index As Object)
+            AcadApplication.Bar.Insert(CInt(index), Me)
+        End Sub
+
+        Default Public ReadOnly Property Item(index As Integer) As AcadPopupMenuItem
+            Get
+                Return Items(index)
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return Items.Count
+            End Get
+        End Property
+    End Class
+
+    Public Class AcadPopupMenuItem
+        Public ReadOnly Property Label As String
+        Public ReadOnly Property Macro As String
+        Public ReadOnly Property SubMenu As AcadPopupMenu
+
+        Friend Sub New(label As String, macro As String, subMenu As AcadPopupMenu)
+            Me.Label = label : Me.Macro = macro : Me.SubMenu = subMenu
+        End Sub
+    End Class
+
+    Public Class AcadMenuBar
+        Private ReadOnly Items As New List(Of AcadPopupMenu)
+
+        Friend Sub Insert(index As Integer, menu As AcadPopupMenu)
+            Items.Remove(menu)
+            Items.Insert(Math.Min(Math.Max(index, 0), Items.Count), menu)
+        End Sub
+
+        Default Public ReadOnly Property Item(index As Integer) As AcadPopupMenu
+            Get
+                Return Items(index)
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return Items.Count
+            End Get
+        End Property
+    End Class
+
+End Namespace

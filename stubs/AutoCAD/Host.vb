@@ -1,0 +1,325 @@
+' Part of the AutoCAD stand-in (host program): stands in for AutoCAD's command line. acad.exe <add-in.dll>
+' loads the add-in as NETLOAD does (its <CommandMethod>s, its IExtensionApplication), then runs the typed lines
+' as commands. Modal forms shown while the add-in's code runs are printed and answered from the input lines
+' (or by DialogHandler in tests).
+Imports System.Windows.Forms
+Imports Autodesk.AutoCAD.Runtime
+
+Namespace AcadStandIn
+
+    Public Module Host
+        Public Input As IO.TextReader = Console.In
+        Public Output As IO.TextWriter = Console.Out
+        ' When set, gets every modal form first; True means it answered (and closed) the form.
+        Public DialogHandler As Func(Of Form, Boolean)
+
+        Private ReadOnly Commands As New Dictionary(Of String, Reflection.MethodInfo)(StringComparer.OrdinalIgnoreCase)
+        Private ReadOnly Apps As New List(Of IExtensionApplication)
+        Private ReadOnly Loaded As New HashSet(Of Reflection.Assembly)
+        Private ReadOnly Queue As New Text.StringBuilder()
+        Private ReadOnly Answering As New HashSet(Of Form)
+        Private quitting As Boolean
+        ' AutoCAD's own commands that the add-in sends; the stand-in does not rebuild them.
+        Private ReadOnly AcadCommands As New HashSet(Of String)({"ZOOM", "Z", "TRIM", "ERASE", "COPYBASE", "PASTECLIP", "PASTEORIG", "SCALE", "AI_SELALL"}, StringComparer.OrdinalIgnoreCase)
+
+        <STAThread>
+        Public Sub Main(args As String())
+            If args.Length = 0 Then
+                Output.WriteLine("usage: acad.exe <add-in.dll>")
+                Return
+            End If
+            Load(args(0))
+            Do
+                Dim line = Input.ReadLine()
+                If line Is Nothing Then
+                    Quit()
+                    Exit Do
+                End If
+                RunLine(line)
+            Loop Until quitting
+        End Sub
+
+        Public Sub Load(addinPath As String)
+            Load(Reflection.Assembly.LoadFrom(addinPath))
+        End Sub
+
+        ' Registers the assembly's commands, then creates its IExtensionApplication class and calls Initialize.
+        Public Sub Load(asm As Reflection.Assembly)
+            If Not Loaded.Add(asm) Then Return
+            Dim dm = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager
+            Dim types As Type()
+            Try
+                types = asm.GetTypes()
+            Catch ex As Reflection.ReflectionTypeLoadException
+                types = ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
+            End Try
+            Const all = Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Static Or Reflection.BindingFlags.DeclaredOnly
+            For Each t In types
+                For Each m In t.GetMethods(all)
+                    For Each a As CommandMethodAttribute In m.GetCustomAttributes(GetType(CommandMethodAttribute), False)
+                        Commands(a.GlobalName) = m
+                    Next
+                Next
+            Next
+            For Each t In types.Where(Function(x) x.IsClass AndAlso Not x.IsAbstract AndAlso GetType(IExtensionApplication).IsAssignableFrom(x))
+                Execute(Sub()
+                            Dim app = CType(Activator.CreateInstance(t, True), IExtensionApplication)
+                            Apps.Add(app)
+                            app.Initialize()
+                        End Sub)
+            Next
+            Drain()
+        End Sub
+
+        ' Runs the commands of one typed line, then what they queued with SendStringToExecute / SendCommand.
+        Public Sub RunLine(line As String)
+            quitting = False
+            Run(line)
+            Drain()
+        End Sub
+
+        Public Sub Enqueue(text As String)
+            Queue.Append(text)
+        End Sub
+
+        ' Calls Terminate, as AutoCAD does when it quits.
+        Public Sub Quit()
+            quitting = True
+            For Each a In Apps
+                Execute(AddressOf a.Terminate)
+            Next
+        End Sub
+
+        ' Runs add-in code as a command runs: modal forms are answered, an exception is printed.
+        Public Sub Execute(action As Action)
+            Dim watcher = Watch()
+            Try
+                action()
+            Catch ex As Reflection.TargetInvocationException When ex.InnerException IsNot Nothing
+                Output.WriteLine("[Exception] " & ex.InnerException.ToString())
+            Catch ex As System.Exception
+                Output.WriteLine("[Exception] " & ex.ToString())
+            Finally
+                watcher.Dispose()
+            End Try
+        End Sub
+
+        ' Shows a prompt and reads its answer; Nothing when cancelled (empty line, *Cancel*, end of input).
+        Public Function Ask(prompt As String) As String
+            Output.WriteLine(If(prompt, "").Trim())
+            Dim s = Input.ReadLine()
+            If s Is Nothing OrElse s.Trim() = "" OrElse s.Trim().ToUpper() = "*CANCEL*" Then Return Nothing
+            Return s
+        End Function
+
+        Private Sub Drain()
+            Do While Queue.Length > 0 AndAlso Not quitting
+                Dim s = Queue.ToString()
+                Queue.Clear()
+                Run(s)
+            Loop
+        End Sub
+
+        ' Space and Enter end a word, as on AutoCAD's command line; "_" and "." before a name are dropped.
+        Private Sub Run(text As String)
+            Dim words = text.Split({" "c, ControlChars.Tab, ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
+            Dim i = 0
+            Do While i < words.Length AndAlso Not quitting
+                Dim name = CommandName(words(i))
+                i += 1
+                If Commands.ContainsKey(name) Then
+                    RunCommand(name)
+                ElseIf name.ToUpper() = "SAVEAS" Then
+                    SaveAs(String.Join(" ", words.Skip(i)))
+                    Exit Do
+                ElseIf name.ToUpper() = "QUIT" Then
+                    Quit()
+                ElseIf AcadCommands.Contains(name) Then
+                    Dim args As New List(Of String)
+                    Do While i < words.Length AndAlso Not IsCommand(words(i))
+                        args.Add(words(i))
+                        i += 1
+                    Loop
+                    Output.WriteLine(("[AutoCAD command not rebuilt] " & name.ToUpper() & " " & String.Join(" ", args)).Trim())
+                Else
+                    Output.WriteLine("Unknown command """ & name.ToUpper() & """.")
+                End If
+            Loop
+        End Sub
+
+        Private Function CommandName(word As String) As String
+            Return word.TrimStart("_"c, "."c)
+        End Function
+
+        Private Function IsCommand(word As String) As Boolean
+            Dim n = CommandName(word)
+            Return Commands.ContainsKey(n) OrElse AcadCommands.Contains(n) OrElse n.ToUpper() = "SAVEAS" OrElse n.ToUpper() = "QUIT"
+        End Function
+
+        ' AutoCAD makes one instance of a command's class per document, on the command's first use there.
+        Private Sub RunCommand(name As String)
+            Dim m = Commands(name)
+            Dim doc = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
+            Output.WriteLine("Command: " & name)
+            Execute(Sub()
+                        Dim target As Object = Nothing
+                        If Not m.IsStatic AndAlso Not doc.CommandObjects.TryGetValue(m.DeclaringType, target) Then
+                            target = Activator.CreateInstance(m.DeclaringType, True)
+                            doc.CommandObjects(m.DeclaringType) = target
+                        End If
+                        m.Invoke(target, Nothing)
+                    End Sub)
+        End Sub
+
+        Private Sub SaveAs(path As String)
+            If path = "" Then path = Ask("File name")
+            If path Is Nothing Then Return
+            Dim doc = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
+            Execute(Sub()
+                        doc.Database.SaveAs(path.Trim(), Autodesk.AutoCAD.DatabaseServices.DwgVersion.AC1027)
+                        doc.Rename(path.Trim())
+                        Output.WriteLine("Saved " & path.Trim())
+                    End Sub)
+        End Sub
+
+        ' A timer on this thread ticks inside the message loop of any modal form and answers the topmost one;
+        ' while it does, a fresh timer watches for forms that the answer opens in turn.
+        Private Function Watch() As Timer
+            Dim t As New Timer() With {.Interval = 100}
+            AddHandler t.Tick, Sub()
+                                   Dim f = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Modal AndAlso x.Visible AndAlso Not Answering.Contains(x))
+                                   If f Is Nothing Then Return
+                                   t.Stop()
+                                   Answering.Add(f)
+                                   Dim inner = Watch()
+                                   Try
+                                       Answer(f)
+                                   Finally
+                                       inner.Dispose()
+                                       Answering.Remove(f)
+                                       t.Start()
+                                   End Try
+                               End Sub
+            t.Start()
+            Return t
+        End Function
+
+        Private Sub Answer(f As Form)
+            Dim text = MessageText(f)
+            If text IsNot Nothing Then Output.WriteLine("[MsgBox] " & text)
+            Dim fd = TryCast(Field(f, "owner"), FileDialog)
+            If fd IsNot Nothing Then Output.WriteLine("[FileDialog] " & fd.Title & " (" & fd.Filter & ")")
+            If DialogHandler IsNot Nothing AndAlso DialogHandler(f) Then Return
+            Answer(f, Function() Input.ReadLine())
+        End Sub
+
+        ' Answers form f from the given lines, as from typed input.
+        Public Sub Answer(f As Form, ParamArray lines As String())
+            Dim q As New Queue(Of String)(lines)
+            Answer(f, Function() If(q.Count > 0, q.Dequeue(), Nothing))
+        End Sub
+
+        ' The text of a message box; Nothing for any other form.
+        Public Function MessageText(f As Form) As String
+            Return TryCast(Field(f, "msgbox_text"), String)
+        End Function
+
+        ' A message box takes a button word (empty line: its first button); a file dialog takes a path (empty:
+        ' Cancel), typed into it before its accept button is pressed; other forms take ControlName=value lines,
+        ' then a button name, OK or Cancel (an empty line or the end of input: Cancel).
+        Private Sub Answer(f As Form, read As Func(Of String))
+            If MessageText(f) IsNot Nothing Then
+                Dim buttons = CType(Field(f, "buttons"), Button()).Where(Function(b) b IsNot Nothing).ToArray()
+                If buttons.Length > 1 Then Output.WriteLine("[" & String.Join("/", buttons.Select(Function(b) b.Text)) & "]")
+                Do
+                    Dim a = If(read(), "").Trim()
+                    Dim b = If(a = "", buttons(0), buttons.FirstOrDefault(Function(x) x.Text.Replace("&", "").Equals(a, StringComparison.OrdinalIgnoreCase)))
+                    If b IsNot Nothing Then
+                        b.PerformClick()
+                        Return
+                    End If
+                Loop
+            End If
+            Dim fd = TryCast(Field(f, "owner"), FileDialog)
+            If fd IsNot Nothing Then
+                Dim path = If(read(), "").Trim()
+                If path = "" Then
+                    CType(Field(fd, "cancelButton"), Button).PerformClick()
+                Else
+                    CType(Field(fd, "fileNameComboBox"), ComboBox).Text = path
+                    CType(Field(fd, "openSaveButton"), Button).PerformClick()
+                End If
+                Return
+            End If
+            Output.WriteLine("[Form] " & f.Name & " """ & f.Text & """")
+            For Each c In Inputs(f)
+                Output.WriteLine("  " & c.Name & " " & c.GetType().Name & If(TypeOf c Is Button, " """ & c.Text & """", "=" & Value(c)))
+            Next
+            Do
+                Dim a = If(read(), "").Trim()
+                Dim eq = a.IndexOf("="c)
+                Dim c = If(eq > 0, Find(f, a.Substring(0, eq)), Find(f, a))
+                If eq > 0 AndAlso c IsNot Nothing Then
+                    SetValue(c, a.Substring(eq + 1))
+                ElseIf TypeOf c Is Button Then
+                    CType(c, Button).PerformClick()
+                    Return
+                ElseIf a.ToUpper() = "OK" Then
+                    f.DialogResult = DialogResult.OK
+                    Return
+                ElseIf a = "" OrElse a.ToUpper() = "CANCEL" Then
+                    f.DialogResult = DialogResult.Cancel
+                    Return
+                Else
+                    Output.WriteLine("No control " & a)
+                End If
+            Loop
+        End Sub
+
+        Private Function Field(o As Object, name As String) As Object
+            Dim t = o.GetType()
+            Do While t IsNot Nothing
+                Dim fi = t.GetField(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+                If fi IsNot Nothing Then Return fi.GetValue(o)
+                t = t.BaseType
+            Loop
+            Return Nothing
+        End Function
+
+        Private Function Find(f As Form, name As String) As Control
+            Return If(name = "", Nothing, f.Controls.Find(name, True).FirstOrDefault())
+        End Function
+
+        Private Function Inputs(parent As Control) As IEnumerable(Of Control)
+            Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) If(TypeOf c Is TextBoxBase OrElse TypeOf c Is ListControl OrElse TypeOf c Is ButtonBase OrElse TypeOf c Is NumericUpDown OrElse TypeOf c Is DateTimePicker, {c}, Inputs(c)))
+        End Function
+
+        Private Function Value(c As Control) As String
+            If TypeOf c Is CheckBox Then Return CStr(CType(c, CheckBox).Checked)
+            If TypeOf c Is RadioButton Then Return CStr(CType(c, RadioButton).Checked)
+            If TypeOf c Is ListBox Then Return """" & CType(c, ListBox).Text & """ (" & CType(c, ListBox).Items.Count & " items)"
+            If TypeOf c Is ComboBox Then Return """" & c.Text & """ (" & CType(c, ComboBox).Items.Count & " items)"
+            Return """" & c.Text & """"
+        End Function
+
+        Private Sub SetValue(c As Control, v As String)
+            Dim yes = {"1", "TRUE", "YES", "Y"}.Contains(v.Trim().ToUpper())
+            If TypeOf c Is CheckBox Then
+                CType(c, CheckBox).Checked = yes
+            ElseIf TypeOf c Is RadioButton Then
+                CType(c, RadioButton).Checked = yes
+            ElseIf TypeOf c Is NumericUpDown Then
+                CType(c, NumericUpDown).Value = CDec(v)
+            ElseIf TypeOf c Is DateTimePicker Then
+                CType(c, DateTimePicker).Value = CDate(v)
+            ElseIf TypeOf c Is ListBox Then
+                CType(c, ListBox).SelectedIndex = CType(c, ListBox).FindStringExact(v)
+            ElseIf TypeOf c Is ComboBox AndAlso CType(c, ComboBox).FindStringExact(v) >= 0 Then
+                CType(c, ComboBox).SelectedIndex = CType(c, ComboBox).FindStringExact(v)
+            Else
+                c.Text = v
+            End If
+        End Sub
+    End Module
+
+End Namespace
