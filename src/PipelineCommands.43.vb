@@ -13,7 +13,7 @@ Partial Public Class PipelineCommands
     ''' Writes a pipeline code into the Code field of every point and line row in the survey
     ''' database. The codes come from the gxdbm and gxbm tables of GXSJBZK_SZ.MDB under syspath.
     ''' </summary>
-    <CommandMethod("bzgxbm1")>
+    <CommandMethod("bzgxbm")>
     Public Sub bzgxbm1()
         If SurveyDbPath = "" Then
             MsgBox("没有连接数据库!")

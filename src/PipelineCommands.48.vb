@@ -10,7 +10,7 @@ Imports System.Math
 Partial Public Class PipelineCommands
     Implements Autodesk.AutoCAD.Runtime.IExtensionApplication
     '横断面命令
-    <CommandMethod("hzdmt")> _
+    <CommandMethod("hdm")> _
     Public Sub hzdmt()
         Dim frm As New PipelineTools.dmtForm
         If frm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then

@@ -68,9 +68,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return Obj?.Db
             End Get
         End Property
-        Public Function GetObject(mode As OpenMode) As DBObject
-            Return Obj.Db.TransactionManager.GetObject(Me, mode)
-        End Function
         Public Shared Operator =(a As ObjectId, b As ObjectId) As Boolean
             Return a.Obj Is b.Obj
         End Operator
@@ -170,8 +167,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
         Public Sub UpgradeOpen()
             Touch()
-        End Sub
-        Public Sub DowngradeOpen()
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
@@ -298,7 +293,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend ReadOnly Objects As New Dictionary(Of Long, DBObject)
         Friend NextHandle As Long = 1
         Private tables As SymbolTable()
-        Private nod As DBDictionary
         Public ReadOnly Property TransactionManager As New TransactionManager()
         Public Property Clayer As ObjectId
         Public Property Textstyle As ObjectId
@@ -320,8 +314,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             For Each t In tables
                 Register(t, Nothing)
             Next
-            nod = New DBDictionary()
-            Register(nod, Nothing)
             Clayer = ObjectId.Null
             Textstyle = ObjectId.Null
         End Sub
@@ -389,16 +381,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public ReadOnly Property LinetypeTableId As ObjectId
             Get
                 Return Linetypes.ObjectId
-            End Get
-        End Property
-        Public ReadOnly Property RegAppTableId As ObjectId
-            Get
-                Return RegApps.ObjectId
-            End Get
-        End Property
-        Public ReadOnly Property NamedObjectsDictionaryId As ObjectId
-            Get
-                Return nod.ObjectId
             End Get
         End Property
         Public ReadOnly Property CurrentSpaceId As ObjectId

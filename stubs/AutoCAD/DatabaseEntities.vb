@@ -138,7 +138,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property TextString As String = ""
         Public Property Height As Double = 2.5
         Public Property Rotation As Double
-        Public Property WidthFactor As Double = 1
         Public Property HorizontalMode As TextHorizontalMode
         Public Property VerticalMode As TextVerticalMode
         Public Property TextStyleId As ObjectId
@@ -148,11 +147,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 HorizontalMode = CType(value - AttachmentPoint.BaseLeft, TextHorizontalMode)
                 VerticalMode = TextVerticalMode.TextBase
             End Set
-        End Property
-        Public ReadOnly Property TextStyleName As String
-            Get
-                Return StyleName
-            End Get
         End Property
         Friend ReadOnly Property StyleName As String
             Get
@@ -168,7 +162,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Overrides ReadOnly Property DxfName As String = "TEXT"
         ' The text's box: wide characters count one height, others 0.7 of it.
         Friend Overrides Function Points() As IEnumerable(Of Point3d)
-            Dim w = TextString.Sum(Function(ch) If(AscW(ch) > 255, 1.0, 0.7)) * Height * WidthFactor
+            Dim w = TextString.Sum(Function(ch) If(AscW(ch) > 255, 1.0, 0.7)) * Height
             Dim aligned = HorizontalMode <> TextHorizontalMode.TextLeft OrElse VerticalMode <> TextVerticalMode.TextBase
             Dim p = If(aligned AndAlso HorizontalMode <> TextHorizontalMode.TextAlign AndAlso HorizontalMode <> TextHorizontalMode.TextFit, AlignmentPoint, Position)
             Dim dx = If(HorizontalMode = TextHorizontalMode.TextCenter OrElse HorizontalMode = TextHorizontalMode.TextMid, -w / 2, If(HorizontalMode = TextHorizontalMode.TextRight, -w, 0))

@@ -69,7 +69,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property Color As Colors.Color = Colors.Color.FromColorIndex(Colors.ColorMethod.ByAci, 7)
         Public Property IsOff As Boolean
         Public Property IsFrozen As Boolean
-        Public Property IsLocked As Boolean
     End Class
 
     Partial Public Class TextStyleTableRecord
@@ -140,18 +139,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             newValue.Owner = Me
             Return If(Db Is Nothing, ObjectId.Null, Db.Register(newValue, Me))
         End Function
-        Public Function GetAt(key As String) As ObjectId
-            If Not Entries.ContainsKey(key) Then Throw New AcEx("eKeyNotFound")
-            Return Entries(key).ObjectId
-        End Function
-        Public Function Contains(key As String) As Boolean
-            Return Entries.ContainsKey(key)
-        End Function
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Entries.Count
-            End Get
-        End Property
         Friend Overrides Sub RemoveChild(o As DBObject)
             MyBase.RemoveChild(o)
             For Each k In Entries.Where(Function(kv) kv.Value Is o).Select(Function(kv) kv.Key).ToList()

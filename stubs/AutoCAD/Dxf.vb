@@ -36,7 +36,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                         P(w, 0, Kinds(k)) : P(w, 5, r.Handle) : P(w, 2, r.Name)
                         If TypeOf r Is LayerTableRecord Then
                             Dim l = CType(r, LayerTableRecord), idx = If(l.Color.ColorMethod = Colors.ColorMethod.ByColor, 7, CInt(l.Color.ColorIndex))
-                            P(w, 70, If(l.IsFrozen, 1, 0) Or If(l.IsLocked, 4, 0)) : P(w, 62, If(l.IsOff, -idx, idx))
+                            P(w, 70, If(l.IsFrozen, 1, 0)) : P(w, 62, If(l.IsOff, -idx, idx))
                             If l.Color.ColorMethod = Colors.ColorMethod.ByColor Then P(w, 420, Rgb(l.Color))
                             P(w, 6, "Continuous")
                         Else
@@ -79,7 +79,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 ElseIf TypeOf e Is DBText Then
                     Dim t = CType(e, DBText)
                     Pt(w, 10, t.Position) : P(w, 40, t.Height) : P(w, 1, t.TextString) : P(w, 50, t.Rotation * 180 / Math.PI)
-                    P(w, 41, t.WidthFactor) : P(w, 7, t.StyleName) : P(w, 72, CInt(t.HorizontalMode)) : Pt(w, 11, t.AlignmentPoint)
+                    P(w, 7, t.StyleName) : P(w, 72, CInt(t.HorizontalMode)) : Pt(w, 11, t.AlignmentPoint)
                     If TypeOf e Is AttributeDefinition Then
                         Dim a = CType(e, AttributeDefinition)
                         P(w, 3, a.Prompt) : P(w, 2, a.Tag) : P(w, 74, CInt(t.VerticalMode))
@@ -160,7 +160,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                         Next
                     Case "ENDSEC", "TABLE", "ENDTAB", "EOF"
                     Case "LAYER"
-                        Dim c = g.I(62), l As New LayerTableRecord() With {.IsOff = c < 0, .IsFrozen = (g.I(70) And 1) <> 0, .IsLocked = (g.I(70) And 4) <> 0}
+                        Dim c = g.I(62), l As New LayerTableRecord() With {.IsOff = c < 0, .IsFrozen = (g.I(70) And 1) <> 0}
                         l.Color = If(g.S(420) <> "", Colors.Color.FromRgb(CByte(g.I(420) >> 16 And 255), CByte(g.I(420) >> 8 And 255), CByte(g.I(420) And 255)),
                                      Colors.Color.FromColorIndex(Colors.ColorMethod.ByAci, CShort(Math.Abs(c))))
                         AddRecord(db, db.Layers, l, g)
@@ -225,7 +225,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                         t = New DBText() With {.VerticalMode = CType(g.I(73), TextVerticalMode)}
                     End If
                     t.Position = g.Pt(10) : t.Height = g.D(40) : t.TextString = g.S(1) : t.Rotation = g.D(50) * Math.PI / 180
-                    t.WidthFactor = g.D(41, 1) : t.HorizontalMode = CType(g.I(72), TextHorizontalMode) : t.AlignmentPoint = g.Pt(11)
+                    t.HorizontalMode = CType(g.I(72), TextHorizontalMode) : t.AlignmentPoint = g.Pt(11)
                     If db.Styles.Has(g.S(7)) Then t.TextStyleId = db.Styles(g.S(7))
                     e = t
                 Case "LWPOLYLINE"

@@ -9,7 +9,6 @@ Imports AcadStandIn
 Namespace Autodesk.AutoCAD.EditorInput
 
     Public Enum PromptStatus
-        None = 5000
         OK = 5100
         Cancel = -5002
         [Error] = -5001

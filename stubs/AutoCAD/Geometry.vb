@@ -27,9 +27,6 @@ Namespace Autodesk.AutoCAD.Geometry
                 Return Item(i)
             End Get
         End Property
-        Public Function ToArray() As Double()
-            Return {X, Y, Z}
-        End Function
         Public Function DistanceTo(p As Point3d) As Double
             Return Math.Sqrt((p.X - X) ^ 2 + (p.Y - Y) ^ 2 + (p.Z - Z) ^ 2)
         End Function
@@ -108,20 +105,12 @@ Namespace Autodesk.AutoCAD.Geometry
                 Return If(m, {1.0, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1})
             End Get
         End Property
-        Public Shared ReadOnly Property Identity As Matrix3d
-            Get
-                Return New Matrix3d({1.0, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1})
-            End Get
-        End Property
         Public Shared Function Displacement(v As Vector3d) As Matrix3d
             Return New Matrix3d({1.0, 0, 0, v.X, 0, 1, 0, v.Y, 0, 0, 1, v.Z, 0, 0, 0, 1})
         End Function
         Public Shared Function Rotation(angle As Double, axis As Vector3d, center As Point3d) As Matrix3d
             Dim a = If(axis.Z < 0, -angle, angle), c = Math.Cos(a), s = Math.Sin(a)
             Return Displacement(center - Point3d.Origin) * New Matrix3d({c, -s, 0, 0, s, c, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1}) * Displacement(Point3d.Origin - center)
-        End Function
-        Public Shared Function Scaling(factor As Double, center As Point3d) As Matrix3d
-            Return Displacement(center - Point3d.Origin) * New Matrix3d({factor, 0, 0, 0, 0, factor, 0, 0, 0, 0, factor, 0, 0, 0, 0, 1}) * Displacement(Point3d.Origin - center)
         End Function
         Public Shared Operator *(a As Matrix3d, b As Matrix3d) As Matrix3d
             Dim r(15) As Double, x = a.D, y = b.D

@@ -46,7 +46,6 @@ Namespace AcadStandIn
         ' Registers the assembly's commands, then creates its IExtensionApplication class and calls Initialize.
         Public Sub Load(asm As Reflection.Assembly)
             If Not Loaded.Add(asm) Then Return
-            Dim dm = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager
             Dim types As Type()
             Try
                 types = asm.GetTypes()
@@ -207,7 +206,7 @@ Namespace AcadStandIn
         Private Sub Answer(f As Form)
             Dim text = MessageText(f)
             If text IsNot Nothing Then Output.WriteLine("[MsgBox] " & text)
-            Dim fd = TryCast(Field(f, "owner"), FileDialog)
+            Dim fd = FileDialogOf(f)
             If fd IsNot Nothing Then Output.WriteLine("[FileDialog] " & fd.Title & " (" & fd.Filter & ")")
             If DialogHandler IsNot Nothing AndAlso DialogHandler(f) Then Return
             Answer(f, Function() Input.ReadLine())
@@ -224,23 +223,30 @@ Namespace AcadStandIn
             Return TryCast(Field(f, "msgbox_text"), String)
         End Function
 
-        ' A message box takes a button word (empty line: its first button); a file dialog takes a path (empty:
+        ' The Open/Save file dialog that Mono shows in form f; Nothing for any other form.
+        Public Function FileDialogOf(f As Form) As FileDialog
+            Return TryCast(Field(f, "owner"), FileDialog)
+        End Function
+
+        ' A message box takes a button word (an empty line, or any line when it has one button: its first button); a file dialog takes a path (empty:
         ' Cancel), typed into it before its accept button is pressed; other forms take ControlName=value lines,
         ' then a button name, OK or Cancel (an empty line or the end of input: Cancel).
         Private Sub Answer(f As Form, read As Func(Of String))
             If MessageText(f) IsNot Nothing Then
                 Dim buttons = CType(Field(f, "buttons"), Button()).Where(Function(b) b IsNot Nothing).ToArray()
-                If buttons.Length > 1 Then Output.WriteLine("[" & String.Join("/", buttons.Select(Function(b) b.Text)) & "]")
+                Dim choices = "[" & String.Join("/", buttons.Select(Function(b) b.Text)) & "]"
+                If buttons.Length > 1 Then Output.WriteLine(choices)
                 Do
                     Dim a = If(read(), "").Trim()
-                    Dim b = If(a = "", buttons(0), buttons.FirstOrDefault(Function(x) x.Text.Replace("&", "").Equals(a, StringComparison.OrdinalIgnoreCase)))
+                    Dim b = If(a = "" OrElse buttons.Length = 1, buttons(0), buttons.FirstOrDefault(Function(x) x.Text.Replace("&", "").Equals(a, StringComparison.OrdinalIgnoreCase)))
                     If b IsNot Nothing Then
                         b.PerformClick()
                         Return
                     End If
+                    Output.WriteLine(choices)
                 Loop
             End If
-            Dim fd = TryCast(Field(f, "owner"), FileDialog)
+            Dim fd = FileDialogOf(f)
             If fd IsNot Nothing Then
                 Dim path = If(read(), "").Trim()
                 If path = "" Then

@@ -5,9 +5,6 @@ Namespace Autodesk.AutoCAD.Windows
     Public Enum DockSides
         None = 0
         Left = &H1000
-        Right = &H2000
-        Top = &H4000
-        Bottom = &H8000
     End Enum
 
     Public Class PaletteSet

@@ -4,10 +4,6 @@ Namespace Autodesk.AutoCAD.Runtime
 
     Public Enum CommandFlags
         Modal = 0
-        Transparent = 1
-        UsePickSet = 2
-        Redraw = 4
-        NoMultiple = 32
         Session = &H200000
     End Enum
 

@@ -10,11 +10,14 @@ Namespace Global.System.Data.OleDb
         Private Const Opt As RegexOptions = RegexOptions.IgnoreCase Or RegexOptions.Singleline
         Private Shared ReadOnly InsertIn As New Regex("^\s*insert\s+into\s+(\[?\w+\]?\s*(\([^)]*\))?)\s*in\s+'((?:[^']|'')*)'\s*(select\b.*)$", Opt)
         Private Shared ReadOnly UpdateTwo As New Regex("^\s*update\s+(\w+)\s*,\s*(\w+)\s+set\s+(.+?)\s+where\s+(.+)$", Opt)
+        ' a & b, where a and b are names or function calls: Jet joins them as text, Null as ''.
+        Private Const Operand = "(\[[^\]]*\]|\w+(?:\s*\((?>[^()]+|\((?<d>)|\)(?<-d>))*(?(d)(?!))\))?)"
+        Private Shared ReadOnly JoinText As New Regex(Operand & "\s*&\s*" & Operand, Opt)
         Private Shared ReadOnly AlterColumn As New Regex("^\s*alter\s+table\s+(\S+)\s+alter\s+column\s+(\S+)\s+(\w+)\s*(?:\(\s*(\d+)\s*\))?\s*$", Opt)
 
         Shared Sub New()
-            For Each t In {GetType(JLeft), GetType(JRight), GetType(JLen), GetType(JIsNumeric), GetType(JInStr), GetType(JCStr), GetType(JCInt), GetType(JCDate), GetType(JAtn), GetType(JSqr)}
-                Mono.Data.Sqlite.SqliteFunction.RegisterFunction(t)
+            For Each fn In {GetType(JCat), GetType(JLeft), GetType(JRight), GetType(JLen), GetType(JIsNumeric), GetType(JInStr), GetType(JCStr), GetType(JCInt), GetType(JCDate), GetType(JAtn), GetType(JSqr)}
+                Mono.Data.Sqlite.SqliteFunction.RegisterFunction(fn)
             Next
         End Sub
 
@@ -76,7 +79,9 @@ Namespace Global.System.Data.OleDb
                                                                   s = Regex.Replace(s, "\bleft\s*\(", "jleft(", Opt)
                                                                   s = Regex.Replace(s, "\bright\s*\(", "jright(", Opt)
                                                                   s = Regex.Replace(s, "\bqdh\s*\+\s*zdh\b", "qdh || zdh", Opt)
-                                                                  s = s.Replace("&", "||")
+                                                                  Do While JoinText.IsMatch(s)
+                                                                      s = JoinText.Replace(s, "jcat($1,$2)", 1)
+                                                                  Loop
                                                                   s = Regex.Replace(s, "([\w\.\[\]]+)\s*=\s*CDate\(", "CDate($1)=CDate(", Opt)
                                                                   Return Regex.Replace(s, "\?", Function(q)
                                                                                                      n += 1
@@ -165,7 +170,17 @@ Namespace Global.System.Data.OleDb
                 Return Run(args)
             End Function
 
-            Protected MustOverride Function Run(a() As Object) As Object
+            Protected Overridable Function Run(a() As Object) As Object
+                Return Nothing
+            End Function
+        End Class
+
+        <Mono.Data.Sqlite.SqliteFunction(Name:="jcat", Arguments:=2, FuncType:=Mono.Data.Sqlite.FunctionType.Scalar)>
+        Friend Class JCat : Inherits JetFunction
+            Public Overrides Function Invoke(args() As Object) As Object
+                If args.All(Function(a) TypeOf a Is DBNull) Then Return DBNull.Value
+                Return String.Concat(args.Select(Function(a) If(TypeOf a Is DBNull, "", Convert.ToString(a))))
+            End Function
         End Class
 
         <Mono.Data.Sqlite.SqliteFunction(Name:="jleft", Arguments:=2, FuncType:=Mono.Data.Sqlite.FunctionType.Scalar)>
@@ -193,9 +208,6 @@ Namespace Global.System.Data.OleDb
         Friend Class JIsNumeric : Inherits JetFunction
             Public Overrides Function Invoke(args() As Object) As Object
                 Return If(Microsoft.VisualBasic.Information.IsNumeric(args(0)), 1, 0)
-            End Function
-            Protected Overrides Function Run(a() As Object) As Object
-                Return Nothing
             End Function
         End Class
 
