@@ -193,6 +193,8 @@ Namespace AcadStandIn
                                    Dim inner = Watch()
                                    Try
                                        Answer(f)
+                                   Catch ex As System.Exception
+                                       Output.WriteLine("[Exception] " & ex.ToString())
                                    Finally
                                        inner.Dispose()
                                        Answering.Remove(f)
@@ -228,9 +230,10 @@ Namespace AcadStandIn
             Return TryCast(Field(f, "owner"), FileDialog)
         End Function
 
-        ' A message box takes a button word (an empty line, or any line when it has one button: its first button); a file dialog takes a path (empty:
-        ' Cancel), typed into it before its accept button is pressed; other forms take ControlName=value lines,
-        ' then a button name, OK or Cancel (an empty line or the end of input: Cancel).
+        ' A message box takes a button word (an empty line, or any line when it has one button: its first
+        ' button); a file dialog takes a path (empty: Cancel), typed into it before its accept button is pressed;
+        ' other forms take ControlName=value lines, then a button name, or OK / Cancel (Enter / Esc: the form's
+        ' accept / cancel button, else that dialog result; an empty line or the end of input is Cancel).
         Private Sub Answer(f As Form, read As Func(Of String))
             If MessageText(f) IsNot Nothing Then
                 Dim buttons = CType(Field(f, "buttons"), Button()).Where(Function(b) b IsNot Nothing).ToArray()
@@ -262,19 +265,28 @@ Namespace AcadStandIn
                 Output.WriteLine("  " & c.Name & " " & c.GetType().Name & If(TypeOf c Is Button, " """ & c.Text & """", "=" & Value(c)))
             Next
             Do
-                Dim a = If(read(), "").Trim()
+                Dim a = read()
+                If a Is Nothing Then
+                    f.DialogResult = DialogResult.Cancel
+                    Return
+                End If
+                a = a.Trim()
                 Dim eq = a.IndexOf("="c)
                 Dim c = If(eq > 0, Find(f, a.Substring(0, eq)), Find(f, a))
                 If eq > 0 AndAlso c IsNot Nothing Then
-                    SetValue(c, a.Substring(eq + 1))
+                    Try
+                        SetValue(c, a.Substring(eq + 1))
+                    Catch ex As System.Exception
+                        Output.WriteLine(ex.Message)
+                    End Try
                 ElseIf TypeOf c Is Button Then
                     CType(c, Button).PerformClick()
                     Return
                 ElseIf a.ToUpper() = "OK" Then
-                    f.DialogResult = DialogResult.OK
+                    If f.AcceptButton IsNot Nothing Then f.AcceptButton.PerformClick() Else f.DialogResult = DialogResult.OK
                     Return
                 ElseIf a = "" OrElse a.ToUpper() = "CANCEL" Then
-                    f.DialogResult = DialogResult.Cancel
+                    If f.CancelButton IsNot Nothing Then f.CancelButton.PerformClick() Else f.DialogResult = DialogResult.Cancel
                     Return
                 Else
                     Output.WriteLine("No control " & a)

@@ -1,0 +1,130 @@
+Partial Public Class PipelineCommands
+
+    ''' <summary>
+    ''' 图形分幅 (menu "_gxff _gxffzs"): writes, for each distinct Point.MapCode, the entities in or
+    ''' crossing its 500 m square to datamulu\MapCode.dwg, the sheet gxffzs then opens and finishes.
+    ''' </summary>
+    <Autodesk.AutoCAD.Runtime.CommandMethod("gxff")> _
+    Public Sub gxff()
+        Dim cn As System.Data.OleDb.OleDbConnection = OpenSurveyDb()
+        If cn Is Nothing Then Exit Sub
+        Dim ds As New System.Data.DataSet
+        Call New System.Data.OleDb.OleDbDataAdapter("select distinct mapcode from point", cn).Fill(ds)
+        cn.Close()
+        Dim db As Autodesk.AutoCAD.DatabaseServices.Database = Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.WorkingDatabase
+        Dim ed As Autodesk.AutoCAD.EditorInput.Editor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
+        ' The crossing selection sees only what is in view, as in gxffzs.
+        acadapp = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication
+        acadapp.ZoomExtents()
+        Try
+            For Each r As System.Data.DataRow In ds.Tables(0).Rows
+                Dim code As String = r("mapcode").ToString
+                If code <> "" Then
+                    ' The square exactly as gxffzs computes tfxx (PipelineCommands.29.vb).
+                    Dim x As Long = (CLng(Left(code, 3)) + 160) * 500, y As Long = (CLng(Right(code, 2)) + 16) * 500
+                    copyent(New Autodesk.AutoCAD.Geometry.Point3d(x, y, 0), New Autodesk.AutoCAD.Geometry.Point3d(x + 500, y + 500, 0), db, ed, datamulu & "\" & code & ".dwg")
+                End If
+            Next
+            ed.WriteMessage(vbLf & "图形分幅完毕")
+        Catch ex As System.Exception
+            MsgBox(ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' 管线点线正式编号: the numbers rktokey builds (PipelineCommands.38.vb), on the open project:
+    ''' Point pxdh/dh, Line qdh/zdh/pxdh/Gxbh, Lno as the GXLine classes build it, Gxzsbh = Lno.
+    ''' </summary>
+    <Autodesk.AutoCAD.Runtime.CommandMethod("bzzsdxh")> _
+    Public Sub bzzsdxh()
+        Dim cn As System.Data.OleDb.OleDbConnection = OpenSurveyDb()
+        If cn Is Nothing Then Exit Sub
+        Try
+            For Each s As String In New String() {"update Point set pxdh = [type] & right([Exp_No],6)", "update Point set dh = [type] & CSTR(CInt(right([Exp_No],6)))", _
+                "update line,point set line.qdh = point.dh where line.S_Point =point.Exp_no", "update line,point set line.zdh = point.dh where line.E_Point =point.Exp_no", _
+                "update line,point set line.pxdh = point.pxdh where line.S_Point =point.Exp_no", "update line set Gxbh = [qdh] & [zdh]"}
+                Call New System.Data.OleDb.OleDbCommand(s, cn).ExecuteNonQuery()
+            Next
+            ' Lno = Type & Prj_No & the last six characters of S_Point and of E_Point, only when both
+            ' are longer than six (GXLine.15.vb:171-181); otherwise Lno stays.
+            Dim lines As New System.Data.DataTable
+            Call New System.Data.OleDb.OleDbDataAdapter("select ID,Type,Prj_No,S_Point,E_Point from Line", cn).Fill(lines)
+            For Each r As System.Data.DataRow In lines.Rows
+                Dim sp As String = r("S_Point").ToString, ep As String = r("E_Point").ToString
+                If sp.Length > 6 And ep.Length > 6 Then
+                    Dim cmd As New System.Data.OleDb.OleDbCommand("update Line set Lno = ? where ID = ?", cn)
+                    cmd.Parameters.AddWithValue("@Lno", r("Type").ToString & r("Prj_No").ToString & Right(sp, 6) & Right(ep, 6))
+                    cmd.Parameters.AddWithValue("@ID", r("ID"))
+                    cmd.ExecuteNonQuery()
+                End If
+            Next
+            Call New System.Data.OleDb.OleDbCommand("update Line set Gxzsbh = [Lno]", cn).ExecuteNonQuery()
+            MsgBox("管线点线正式编号完毕")
+        Catch ex As System.Exception
+            MsgBox(ex.Message)
+        Finally
+            cn.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' 管线点线连接码: gxct reads ljm as a whole number (序号) into each entity. Points joined by
+    ''' lines (S_Point/E_Point = Exp_No) form one network; its points and lines share the network's
+    ''' number, counted 1, 2, ... in order of point ID.
+    ''' </summary>
+    <Autodesk.AutoCAD.Runtime.CommandMethod("bzdxljm")> _
+    Public Sub bzdxljm()
+        Dim cn As System.Data.OleDb.OleDbConnection = OpenSurveyDb()
+        If cn Is Nothing Then Exit Sub
+        Try
+            Dim pts As New System.Data.DataTable, lines As New System.Data.DataTable
+            Call New System.Data.OleDb.OleDbDataAdapter("select ID,Exp_No from Point order by ID", cn).Fill(pts)
+            Call New System.Data.OleDb.OleDbDataAdapter("select ID,S_Point,E_Point from Line order by ID", cn).Fill(lines)
+            Dim up As New System.Collections.Generic.Dictionary(Of String, String)(System.StringComparer.OrdinalIgnoreCase)
+            Dim num As New System.Collections.Generic.Dictionary(Of String, Long)(System.StringComparer.OrdinalIgnoreCase)
+            For Each r As System.Data.DataRow In lines.Rows
+                up(LjmRoot(up, r("S_Point").ToString)) = LjmRoot(up, r("E_Point").ToString)
+            Next
+            For Each t As System.Data.DataTable In New System.Data.DataTable() {pts, lines}
+                For Each r As System.Data.DataRow In t.Rows
+                    Dim k As String = LjmRoot(up, r(1).ToString)
+                    If Not num.ContainsKey(k) Then num(k) = num.Count + 1
+                    Dim cmd As New System.Data.OleDb.OleDbCommand("update " & If(t Is pts, "Point", "Line") & " set ljm = ? where ID = ?", cn)
+                    cmd.Parameters.AddWithValue("@ljm", num(k))
+                    cmd.Parameters.AddWithValue("@ID", r("ID"))
+                    cmd.ExecuteNonQuery()
+                Next
+            Next
+            MsgBox("管线点线连接码完毕")
+        Catch ex As System.Exception
+            MsgBox(ex.Message)
+        Finally
+            cn.Close()
+        End Try
+    End Sub
+
+    Private Shared Function LjmRoot(ByVal up As System.Collections.Generic.Dictionary(Of String, String), ByVal k As String) As String
+        If Not up.ContainsKey(k) Then up(k) = k
+        Do While up(k) <> k
+            k = up(k)
+        Loop
+        Return k
+    End Function
+
+    ' The project database as gxffzs opens it: ACE, then Jet; Nothing when neither opens.
+    Private Function OpenSurveyDb() As System.Data.OleDb.OleDbConnection
+        If SurveyDbPath = "" Then Return Nothing
+        Dim cn As New System.Data.OleDb.OleDbConnection("provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & SurveyDbPath)
+        Try
+            cn.Open()
+        Catch
+            cn.ConnectionString = "provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & SurveyDbPath
+            Try
+                cn.Open()
+            Catch
+                Return Nothing
+            End Try
+        End Try
+        Return cn
+    End Function
+End Class
