@@ -475,7 +475,7 @@ Partial Public Class PipelineCommands
                             CaoH = dh
                             Try
                                 If dh.IndexOf("-") <> -1 Then
-                                    CaoH = Mid(dh, 1, CaoH.IndexOf("-") - 1)
+                                    CaoH = Mid(dh, 1, CaoH.IndexOf("-"))
                                 End If
                                 CHAO = Right(dh, dh.Length - CaoH.Length)
                             Catch
@@ -495,12 +495,12 @@ Partial Public Class PipelineCommands
                             Dim Ddh As String
                             Dim xu As String
                             Try
-                                Ddh = Mid(CaoH, 1, CaoH.Length - n - 1)
-                                If Chr(CInt(Left(Ddh, 1))) > "@"c Then
+                                Ddh = Mid(CaoH, 1, CaoH.Length - n)
+                                If Left(Ddh, 1) > "@"c Then
                                     Ddh = "0" & Ddh
                                 End If
                                 Ddh = Right(Ddh, Ddh.Length - 1) + Left(Ddh, 1)
-                                xu = Mid(CaoH, CaoH.Length - n, n)
+                                xu = Mid(CaoH, CaoH.Length - n + 1, n)
                                 ' Pads xu with zeros so that Ddh and xu together take 7
                                 ' characters. For example, Ddh "1A" and xu "5" give "1A00005". A
                                 ' Ddh longer than 7 makes Right get a negative length and throw.

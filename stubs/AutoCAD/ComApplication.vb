@@ -3,8 +3,9 @@
 Namespace AutoCAD
 
     Public Class AcadApplication
-        Private Shared ReadOnly Views As New Dictionary(Of Autodesk.AutoCAD.ApplicationServices.Document, AcadDocument)
-        Private Shared ReadOnly Groups As New AcadMenuGroups
+        Private ReadOnly Views As New Dictionary(Of Autodesk.AutoCAD.ApplicationServices.Document, AcadDocument)
+        Private ReadOnly Groups As New AcadMenuGroups
+        ' The session's one menu bar (popup menus insert themselves into it).
         Friend Shared ReadOnly Bar As New AcadMenuBar
 
         ' One AcadDocument per managed document, so its selection sets last as long as the drawing.
@@ -87,9 +88,7 @@ Namespace AutoCAD
         ' Opens the drawing file and makes it the active document, as AutoCAD does.
         Public Function Open(name As String, Optional [ReadOnly] As Object = False, Optional password As Object = Nothing) As AcadDocument
             Dim dm = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager
-            Dim doc = Autodesk.AutoCAD.ApplicationServices.DocumentCollectionExtension.Open(dm, name, CBool([ReadOnly]))
-            dm.MdiActiveDocument = doc
-            Return App.View(doc)
+            Return App.View(Autodesk.AutoCAD.ApplicationServices.DocumentCollectionExtension.Open(dm, name, CBool([ReadOnly])))
         End Function
 
         Public Function Add(Optional template As Object = Nothing) As AcadDocument
@@ -100,51 +99,24 @@ Namespace AutoCAD
 
     ' AutoCAD loads the ACAD and CUSTOM customization groups at start.
     Public Class AcadMenuGroups
-        Private ReadOnly Items As New List(Of AcadMenuGroup) From {New AcadMenuGroup("ACAD"), New AcadMenuGroup("CUSTOM")}
+        Private ReadOnly Items As New List(Of AcadMenuGroup) From {New AcadMenuGroup(), New AcadMenuGroup()}
 
-        Default Public ReadOnly Property Item(index As Object) As AcadMenuGroup
+        Default Public ReadOnly Property Item(index As Integer) As AcadMenuGroup
             Get
-                If TypeOf index Is String Then Return Items.Find(Function(g) String.Equals(g.Name, index, StringComparison.OrdinalIgnoreCase))
-                Return Items(CInt(index))
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
+                Return Items(index)
             End Get
         End Property
     End Class
 
     Public Class AcadMenuGroup
-        Public ReadOnly Property Name As String
         Public ReadOnly Property Menus As New AcadPopupMenus
-
-        Friend Sub New(name As String)
-            Me.Name = name
-        End Sub
     End Class
 
+    ' A menu made here shows only once it is inserted in the menu bar.
     Public Class AcadPopupMenus
-        Private ReadOnly Items As New List(Of AcadPopupMenu)
-
         Public Function Add(menuName As String) As AcadPopupMenu
-            Dim m As New AcadPopupMenu(menuName)
-            Items.Add(m)
-            Return m
+            Return New AcadPopupMenu(menuName)
         End Function
-
-        Default Public ReadOnly Property Item(index As Integer) As AcadPopupMenu
-            Get
-                Return Items(index)
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
     End Class
 
     ' A menu keeps its items (label, macro, submenu; a separator has an empty label) so they can be read back.

@@ -355,12 +355,6 @@ Namespace AutoCAD
             End Get
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Ids().Count
-            End Get
-        End Property
-
         ' Adding a name that exists gives the existing record.
         Public Function Add(name As String) As T
             For Each id In Ids()

@@ -31,12 +31,6 @@ Namespace AutoCAD
             End Get
         End Property
 
-        Public ReadOnly Property Handle As String
-            Get
-                Return Change(Function(o) o.Handle.ToString())
-            End Get
-        End Property
-
         ' The add-in reads and writes TextString through AcadObject; it reaches the text of a text entity.
         Public Property TextString As String
             Get

@@ -119,31 +119,22 @@ Namespace Global.System.Data.OleDb
             Return GetType(Object)
         End Function
 
-        ' A stored value in the column's type: text that does not convert (Jet would have refused it) is Null.
+        ' A stored value in the column's type. Dates are read from their text (Mono.Data.Sqlite reads only ISO dates).
         Friend Shared Function ColumnValue(r As Data.Common.DbDataReader, i As Integer, t As Type) As Object
             If r.IsDBNull(i) Then Return DBNull.Value
-            Dim v = RawValue(r, i)
             If t Is GetType(Date) Then
-                Dim d = ToDate(v)
+                Dim d As Date?
+                Try
+                    d = ToDate(r.GetString(i))
+                Catch ex As InvalidCastException
+                    d = ToDate(r.GetDouble(i))
+                End Try
                 Return If(d.HasValue, CObj(d.Value), DBNull.Value)
             End If
+            Dim v = r.GetValue(i)
             If TypeOf v Is Long AndAlso CLng(v) >= Integer.MinValue AndAlso CLng(v) <= Integer.MaxValue Then v = CInt(v)
             If t Is GetType(Object) OrElse t Is v.GetType() Then Return v
-            If t Is GetType(String) Then Return Convert.ToString(v)
-            If TypeOf v Is String AndAlso Not Microsoft.VisualBasic.Information.IsNumeric(v) Then Return DBNull.Value
             Return Convert.ChangeType(v, t)
-        End Function
-
-        Private Shared Function RawValue(r As Data.Common.DbDataReader, i As Integer) As Object
-            Try
-                Return r.GetString(i)
-            Catch ex As InvalidCastException
-            End Try
-            Try
-                Return r.GetInt64(i)
-            Catch ex As InvalidCastException
-                Return r.GetDouble(i)
-            End Try
         End Function
 
         Private Shared Function ToDate(v As Object) As Date?

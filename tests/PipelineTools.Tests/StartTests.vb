@@ -3,7 +3,7 @@ Public Class StartTests
     Public Sub InitializeBuildsMenuAndPaletteAndReportsNoLicence()
         Start()
         Dim app = CType(Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication, AutoCAD.AcadApplication)
-        Dim menu = app.MenuGroups.Item(1).Menus.Item(0)
+        Dim menu = app.MenuBar.Item(app.MenuBar.Count - 1)
         Assert.Equal("KEY管线成图系统", menu.Name)
         Dim labels As New List(Of String)
         For i = 0 To menu.Count - 1
