@@ -12,8 +12,8 @@ Friend Class CrossSectionDrawer
     Private cly As String
     Private bty As String
     Private jcy As String
-    Private m_horizontalScale As Double '横断面图垂直比例尺
-    Private m_verticalScacle As Double '横断面图水平比例尺
+    Private m_horizontalScale As Double '横断面图水平比例尺
+    Private m_verticalScacle As Double '横断面图垂直比例尺
     Private hScale, vScale As Double '水平等比例，画图所用比例
     Private minScale As Double
     Private road_Coordinates As IList(Of Double()) '路中线断点坐标和高程信息，用于画地面线
@@ -198,8 +198,8 @@ Friend Class CrossSectionDrawer
             RaiseEvent DrawText(rangeString, rangeCenterX, leftBottomY + 3.7 * vScale, lenX, leftBottomY + 3.7 * vScale, 0.6 * vScale, Me.font, 0, 0, 0, 0)
 
             RaiseEvent DrawText("比例尺：", lenX - 3.5 * hScale, leftBottomY + drawHeight - 3 * vScale, lenX - 2 * hScale, leftBottomY + drawHeight - 3 * vScale, 0.6 * vScale, Me.font, 0, 0, 0, 0)
-            RaiseEvent DrawText("水平：" & m_verticalScacle, lenX - 0.5 * hScale, leftBottomY + drawHeight - 2.25 * vScale, lenX + 0.5 * hScale, leftBottomY + drawHeight - 2.25 * vScale, 0.6 * vScale, Me.font, 0, 0, 0, 0)
-            RaiseEvent DrawText("垂直：" & m_horizontalScale, lenX - 0.5 * hScale, leftBottomY + drawHeight - 3.75 * vScale, lenX + 0.5 * hScale, leftBottomY + drawHeight - 3.75 * vScale, 0.6 * vScale, Me.font, 0, 0, 0, 0)
+            RaiseEvent DrawText("水平：" & m_horizontalScale, lenX - 0.5 * hScale, leftBottomY + drawHeight - 2.25 * vScale, lenX + 0.5 * hScale, leftBottomY + drawHeight - 2.25 * vScale, 0.6 * vScale, Me.font, 0, 0, 0, 0)
+            RaiseEvent DrawText("垂直：" & m_verticalScacle, lenX - 0.5 * hScale, leftBottomY + drawHeight - 3.75 * vScale, lenX + 0.5 * hScale, leftBottomY + drawHeight - 3.75 * vScale, 0.6 * vScale, Me.font, 0, 0, 0, 0)
 
 
             RaiseEvent DrawText("横断面图", lenX - 2 * hScale, leftBottomY + drawHeight + 0.5 * vScale, lenX, leftBottomY + drawHeight + 0.5 * vScale, vScale, Me.font, 0, 0, 0, 0)

@@ -32,6 +32,10 @@ Partial Public Class PipelineCommands
 
         Dim sqlstr As String
         Dim sqlcmd As OleDbCommand
+        ' Earlier findings of this check are removed first, as the other checks do.
+        sqlcmd = New OleDbCommand("delete * from err where Errtype = ?", conn2)
+        sqlcmd.Parameters.AddWithValue("?", mtitle)
+        sqlcmd.ExecuteNonQuery()
 
         ' Distinct ZType and Feature pairs mean each combination is looked up once. Only when a
         ' pair is missing are its Point rows fetched. One bad pair then yields one err row per
@@ -787,7 +791,7 @@ Partial Public Class PipelineCommands
             Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
-                sqlstr = "select * from PointPosition where bm = ?"
+                sqlstr = "select * from DataSource where bm = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", DataSource)
                 res3 = New System.Data.DataTable()
@@ -827,7 +831,7 @@ Partial Public Class PipelineCommands
             Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
-                sqlstr = "select * from PointPosition where bm = ?"
+                sqlstr = "select * from DataSource where bm = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", DataSource)
                 res3 = New System.Data.DataTable()

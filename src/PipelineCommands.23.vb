@@ -58,9 +58,9 @@ Partial Public Class PipelineCommands
                         ' The first two characters are dropped and the rest is read as a number.
                         ' For example, "JS12" gives 12.
                         section_num = CLng(Microsoft.VisualBasic.Right(sName, Len(sName) - 2))
-                        ' The number is padded to six digits, so "JS12" becomes
-                        ' "JS2015B00801000012".
-                        aname = Microsoft.VisualBasic.Left(sName, 2) & "2015B00801" & section_num.ToString("000000")
+                        ' The number is padded to six digits after the open project's code, so
+                        ' "JS12" becomes "JS2016B00801000012" in project 2016B00801.
+                        aname = Microsoft.VisualBasic.Left(sName, 2) & ProjectCode & section_num.ToString("000000")
                         Dim pointsql As String
                         ' OleDb parameters are positional, so the name given to AddWithValue is
                         ' ignored. Only the order of parameters matters.

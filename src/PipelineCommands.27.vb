@@ -311,7 +311,7 @@ Partial Public Class PipelineCommands
             Dim dh As String, x, y As Double
             For i As Integer = 0 To dt1.Rows.Count - 1
                 y = Convert.ToDouble(dt1.Rows(i)("Y")) : x = Convert.ToDouble(dt1.Rows(i)("X"))
-                If Point_Rgn(y, x, pointlist1) Then
+                If Point_Rgn(x, y, pointlist1) Then
                     dh = dt1.Rows(i)("dh").ToString
                     '需要更新的
                     Try

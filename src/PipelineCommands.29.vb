@@ -172,16 +172,16 @@ Partial Public Class PipelineCommands
                             ' Slots 1-3 hold the row with Y-1, slots 4-5 the same row, and slots
                             ' 6-8 the row with Y+1, each ordered X-1, X, X+1. For "01215", slot 1
                             ' is "01114" and slot 8 is "01316".
-                            tkmc(1) = Right("00" & CInt(Left(tkmc(0), 3)) - 1, 3) & Right(CInt(Right(tkmc(0), 2)) - 1, 2)
+                            tkmc(1) = Right("00" & CInt(Left(tkmc(0), 3)) - 1, 3) & Right("00" & CInt(Right(tkmc(0), 2)) - 1, 2)
 
-                            tkmc(2) = Left(tkmc(0), 3) & Right(CInt(Right(tkmc(0), 2)) - 1, 2)
-                            tkmc(3) = Right("00" & CInt(Left(tkmc(0), 3)) + 1, 3) & Right(CInt(Right(tkmc(0), 2)) - 1, 2)
+                            tkmc(2) = Left(tkmc(0), 3) & Right("00" & CInt(Right(tkmc(0), 2)) - 1, 2)
+                            tkmc(3) = Right("00" & CInt(Left(tkmc(0), 3)) + 1, 3) & Right("00" & CInt(Right(tkmc(0), 2)) - 1, 2)
                             tkmc(4) = Right("00" & CStr(CInt(Left(tkmc(0), 3)) - 1), 3) & Right(tkmc(0), 2)
                             tkmc(5) = Right("00" & CStr(CInt(Left(tkmc(0), 3)) + 1), 3) & Right(tkmc(0), 2)
-                            tkmc(6) = Right("00" & CInt(Left(tkmc(0), 3)) - 1, 3) & Right(CInt(Right(tkmc(0), 2)) + 1, 2)
+                            tkmc(6) = Right("00" & CInt(Left(tkmc(0), 3)) - 1, 3) & Right("00" & CInt(Right(tkmc(0), 2)) + 1, 2)
 
-                            tkmc(7) = Left(tkmc(0), 3) & Right(CInt(Right(tkmc(0), 2)) + 1, 2)
-                            tkmc(8) = Right("00" & CInt(Left(tkmc(0), 3)) + 1, 3) & Right(CInt(Right(tkmc(0), 2)) + 1, 2)
+                            tkmc(7) = Left(tkmc(0), 3) & Right("00" & CInt(Right(tkmc(0), 2)) + 1, 2)
+                            tkmc(8) = Right("00" & CInt(Left(tkmc(0), 3)) + 1, 3) & Right("00" & CInt(Right(tkmc(0), 2)) + 1, 2)
                             tfzb(0) = tfxx(ii, 0)
                             tfzb(1) = tfxx(ii, 1)
                             tfzb(2) = tfxx(ii, 2)

@@ -113,6 +113,7 @@ Partial Public Class PipelineCommands
         ' arrd is Long, so corner values stored here are rounded to whole units. The frame
         ' polyline is built from these, while ptc keeps the values as read.
         ReDim arrd(r10 - 1, 4)
+        Dim sheets() As String = IO.File.ReadAllLines(gxfftxtwj)
         Try
             FileOpen(1, gxfftxtwj, Microsoft.VisualBasic.OpenMode.Input)
             Do While Not EOF(1) '循环读取txt文件中的每一行信息，直到文件尾
@@ -213,18 +214,16 @@ Partial Public Class PipelineCommands
                         ' Neighbour numbers sit in three rows 4 units apart above the frame, at x
                         ' offsets 2, 9.5 and 17. The middle of the centre row stays empty; ns(0)
                         ' is the sheet's own number.
+                        ReDim ns(8)
                         ns(0) = arrd(r, 4)
-                        ' & binds looser than -, so this is "00" & (n - 2). Right keeps three
-                        ' characters: sheet 7 gives "005", sheet 1 gives "0-1", and for sheet 1234
-                        ' ns(5) gives "235".
-                        ns(1) = Right("00" & CDbl(ns(0)) - 2, 3)
-                        ns(2) = Right("00" & CDbl(ns(0)) - 1, 3)
-                        ns(3) = Right("00" & ns(0), 3)
-                        ns(4) = Right("00" & CDbl(ns(0)) - 1, 3)
-                        ns(5) = Right("00" & CDbl(ns(0)) + 1, 3)
-                        ns(6) = Right("00" & ns(0), 3)
-                        ns(7) = Right("00" & CDbl(ns(0)) + 1, 3)
-                        ns(8) = Right("00" & CDbl(ns(0)) + 2, 3)
+                        ' Each slot takes the number of the listed sheet lying next to this one on
+                        ' that side (ns(1) below left ... ns(8) above right), else it stays empty.
+                        For Each other As String In sheets
+                            If other = "" Then Exit For
+                            Dim o As Object = Split(other, ",")
+                            Dim k As Integer = Array.IndexOf(New String() {"-1,-1", "0,-1", "1,-1", "-1,0", "1,0", "-1,1", "0,1", "1,1"}, Math.Round((o(1) - a) / (b - a)) & "," & Math.Round((o(2) - c) / (d - c)))
+                            If k >= 0 Then ns(k + 1) = o(0)
+                        Next
                         wo(0) = arrd(r, 0)
                         wo(1) = arrd(r, 1)
                         wo(2) = arrd(r, 2)

@@ -164,7 +164,7 @@ Partial Public Class PipelineCommands
             mytk(0) = 0 : mytkdata(0) = "Text"
             mytk(1) = 8 : mytkdata(1) = "TK"
 
-            ssety = acaddoc.SelectionSets.Add("TK2")
+            ssety = mydoc.SelectionSets.Add("TK2")
 
 
             ' The pasted title band is searched from +180 to +330 and +520 to +530. Its

@@ -31,12 +31,12 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
         End Try
 
         Dim strsql As String
-        strsql = "select distinct type from Line"
+        strsql = "select ID from Line where FlowDir='+'"
         Dim adp As New OleDb.OleDbDataAdapter(strsql, conn)
         Dim ds As New DataSet
         adp.Fill(ds)
-        ' This is the number of distinct Line types. It is saved to ProjectInfo.PLNumber at the
-        ' end.
+        ' The number of pipe segments (one '+' row each). It is saved to ProjectInfo.PLNumber at
+        ' the end.
         Dim plNumber As Long = ds.Tables(0).Rows.Count
 
 
@@ -195,7 +195,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
             If mytype = "AcDbLine" Then
                 Dim stpoint = lineobj.StartPoint
                 Dim endpoint = lineobj.EndPoint
-                Dim [ctype] As String = SelectedEntity.layername
+                Dim [ctype] As String = lineobj.Layer
                 ' Only layers whose name ends in "LINE", in any case, are summed. The key is the
                 ' full layer name.
                 If Right([ctype], 4).ToUpper = "LINE" Then

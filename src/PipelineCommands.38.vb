@@ -266,7 +266,7 @@ Partial Public Class PipelineCommands
 
                 '------------为圆管中心添加注释-----------------
                 '圆管单线编号20110810
-                cmd4 = "update line set BZJD=" + (Math.PI * 3 \ 2).ToString.Trim + ",LXJD=" + (Math.PI * 3 \ 2).ToString.Trim + " where STARTY=ENDY and STARTX>ENDX"
+                cmd4 = "update line set BZJD=" + (Math.PI * 3 / 2).ToString.Trim + ",LXJD=" + (Math.PI * 3 / 2).ToString.Trim + " where STARTY=ENDY and STARTX>ENDX"
                 cmd1 = New OleDbCommand(cmd4, con1)
                 cmd1.ExecuteNonQuery()
                 cmd4 = "update line set BZJD=" + (Math.PI / 2).ToString.Trim + ",LXJD=" + (Math.PI / 2).ToString.Trim + " where STARTY=ENDY and STARTX<ENDX"

@@ -161,7 +161,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
                     Dim bzdws As String = ""
                     ' The whole sheet uses the Belong of the first matching row, in PXDH,DH
                     ' order, as its owner.
-                    mysql3 = "select * from Point where " & sqldd & " and (Belong<>'' or Belong is not null or Belong<>'无') order by PXDH,DH"
+                    mysql3 = "select * from Point where " & sqldd & " and (Belong<>'' and Belong is not null and Belong<>'无') order by PXDH,DH"
                     Dim bzdwdta As New OleDbDataAdapter(mysql3, con)
                     Dim bzdwdt As New System.Data.DataTable
                     bzdwdta.Fill(bzdwdt)

@@ -120,7 +120,7 @@ Partial Public Class PipelineCommands
                 ' start at row 3, hence k7 = 3.
                 ss.RepeatingRows = New NPOI.SS.Util.CellRangeAddress(0, 2, 0, 18)
                 Dim belong As String = ""
-                sql = "select * from Point where Type = ? and (Belong<>'' or Belong is not null or Belong<>'无') order by PXDH,DH"
+                sql = "select * from Point where Type = ? and (Belong<>'' and Belong is not null and Belong<>'无') order by PXDH,DH"
                 Dim da5 As New OleDbDataAdapter(sql, Con_Access)
                 da5.SelectCommand.Parameters.AddWithValue("@Type", GZname)
                 Dim dt5 As New DataTable

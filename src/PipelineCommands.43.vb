@@ -169,7 +169,7 @@ Partial Public Class PipelineCommands
                         pxdh = "040601"
                     ElseIf ztype = "RQ" Then
                         pxdh = "050601"
-                    ElseIf ztype = "GD" Then
+                    ElseIf ztype = "DL" Then
                         pxdh = "010901"
                     ElseIf ztype = "TX" Then
                         pxdh = "020701"

@@ -64,7 +64,10 @@ Partial Public Class PipelineCommands
 
         FileCopy(syspath & "\gxsystem\" & "Szrkwj.mdb", filestr)  '复制入库数据库
 
-        conn1.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & SurveyDbPath
+        ' The column changes below run on a copy of the survey database, as in scrkwj.
+        Dim tempmdb As String = syspath + "\gxsystem\tempDC.mdb"
+        IO.File.Copy(SurveyDbPath, tempmdb, True)
+        conn1.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & tempmdb
         conn1.Open()
 
         conn2.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & filestr
@@ -180,7 +183,7 @@ Partial Public Class PipelineCommands
                     Dim saveok1 = conn3.ExecuteNonQuery
                     ' Every row of the target table is stamped, not only the rows just inserted.
                     sjfff = "update " + name + " set Updatetime=?"
-                    Dim cmdsjk6 As New OleDbCommand(sjfff, conn1)
+                    Dim cmdsjk6 As New OleDbCommand(sjfff, conn2)
                     cmdsjk6.Parameters.AddWithValue("@time", CStr(zxten1))
                     Dim resu11 = cmdsjk6.ExecuteNonQuery
                 End If
@@ -214,7 +217,7 @@ Partial Public Class PipelineCommands
                     End If
 
                     sjfff = "update " + name + " set Updatetime=?"
-                    Dim cmdsjk6 As New OleDbCommand(sjfff, conn1)
+                    Dim cmdsjk6 As New OleDbCommand(sjfff, conn2)
                     cmdsjk6.Parameters.AddWithValue("@time", CStr(zxten1))
                     Dim resu11 = cmdsjk6.ExecuteNonQuery
                 End If
@@ -263,6 +266,7 @@ Partial Public Class PipelineCommands
 
         conn1.Close()
         conn2.Close()
+        IO.File.Delete(tempmdb)
         MsgBox("输出入库文件mdb完成!")
     End Sub
 

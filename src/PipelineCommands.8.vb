@@ -201,8 +201,9 @@ Partial Public Class PipelineCommands
                 Try
                     Try
                         dh = zdjcds.Tables(0).Rows(i)("dh").ToString
-                        ' If any of y, x or h is null, all three keep the previous row's values,
-                        ' or 0 for the first row. The block and label are then placed there.
+                        ' If any of y, x or h is null, all three are 0, not the previous row's
+                        ' values. The block and label are then placed there.
+                        y = 0 : x = 0 : h = 0
                         If Not IsDBNull(zdjcds.Tables(0).Rows(i)("y")) And Not IsDBNull(zdjcds.Tables(0).Rows(i)("x")) And Not IsDBNull(zdjcds.Tables(0).Rows(i)("h")) Then
                             y = zdjcds.Tables(0).Rows(i)("y")
                             x = zdjcds.Tables(0).Rows(i)("x")

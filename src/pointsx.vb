@@ -217,8 +217,8 @@ Public Class pointsx
                 pspos(0) = liney
                 pspos(1) = linex
                 ' AcadText AddText takes the string, the insertion point and the height in that
-                ' order. So Module1.PSize is the text placed and 1 is its height.
-                Dim text As AutoCAD.AcadText = acaddoc.ModelSpace.AddText(Module1.PSize, pspos, 1)
+                ' order. So the line's size is the text placed and 1 is its height.
+                Dim text As AutoCAD.AcadText = acaddoc.ModelSpace.AddText(管线.管径或断面尺寸, pspos, 1)
                 text.Rotation = jd
             ElseIf TypeOf selectobj Is GXLine.PSLine Then
                 Dim 管线 As GXLine.PSLine = selectobj
@@ -258,7 +258,7 @@ Public Class pointsx
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_T(管线.管线类别))
                 pspos(0) = liney
                 pspos(1) = linex
-                Dim text As AutoCAD.AcadText = acaddoc.ModelSpace.AddText(Module1.PSize, pspos, 1)
+                Dim text As AutoCAD.AcadText = acaddoc.ModelSpace.AddText(管线.管径或断面尺寸, pspos, 1)
                 text.Rotation = jd
             ElseIf TypeOf selectobj Is GXLine.DLLine Then
                 Dim 管线 As GXLine.DLLine = selectobj
@@ -294,7 +294,7 @@ Public Class pointsx
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_T(管线.管线类别))
                 pspos(0) = liney
                 pspos(1) = linex
-                Dim text As AutoCAD.AcadText = acaddoc.ModelSpace.AddText(Module1.PSize, pspos, 1)
+                Dim text As AutoCAD.AcadText = acaddoc.ModelSpace.AddText(管线.管径或断面尺寸, pspos, 1)
                 text.Rotation = jd
             ElseIf TypeOf selectobj Is GXLine.TXLine Then
                 Dim 管线 As GXLine.TXLine = selectobj
@@ -330,7 +330,7 @@ Public Class pointsx
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_T(管线.管线类别))
                 pspos(0) = liney
                 pspos(1) = linex
-                Dim text As AutoCAD.AcadText = acaddoc.ModelSpace.AddText(Module1.PSize, pspos, 1)
+                Dim text As AutoCAD.AcadText = acaddoc.ModelSpace.AddText(管线.管径或断面尺寸, pspos, 1)
                 text.Rotation = jd
             ElseIf TypeOf selectobj Is GXLine.RQLine Then
                 Dim 管线 As GXLine.RQLine = selectobj
@@ -366,7 +366,7 @@ Public Class pointsx
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_T(管线.管线类别))
                 pspos(0) = liney
                 pspos(1) = linex
-                Dim text As AutoCAD.AcadText = acaddoc.ModelSpace.AddText(Module1.PSize, pspos, 1)
+                Dim text As AutoCAD.AcadText = acaddoc.ModelSpace.AddText(管线.管径或断面尺寸, pspos, 1)
                 text.Rotation = jd
             ElseIf TypeOf selectobj Is GXLine.GYLine Then
                 Dim 管线 As GXLine.GYLine = selectobj
@@ -402,7 +402,7 @@ Public Class pointsx
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_T(管线.管线类别))
                 pspos(0) = liney
                 pspos(1) = linex
-                Dim text As AutoCAD.AcadText = acaddoc.ModelSpace.AddText(Module1.PSize, pspos, 1)
+                Dim text As AutoCAD.AcadText = acaddoc.ModelSpace.AddText(管线.管径或断面尺寸, pspos, 1)
                 text.Rotation = jd
             ElseIf TypeOf selectobj Is GXLine.QTLine Then
                 Dim 管线 As GXLine.QTLine = selectobj
@@ -438,7 +438,7 @@ Public Class pointsx
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_T(管线.管线类别))
                 pspos(0) = liney
                 pspos(1) = linex
-                Dim text As AutoCAD.AcadText = acaddoc.ModelSpace.AddText(Module1.PSize, pspos, 1)
+                Dim text As AutoCAD.AcadText = acaddoc.ModelSpace.AddText(管线.管径或断面尺寸, pspos, 1)
                 text.Rotation = jd
             End If
             ' Clearing add makes the next save an update and lets delete run again.
@@ -718,7 +718,7 @@ Public Class pointsx
             Dim Y As Double = pt.Coordinate(1)
             Dim X As Double = pt.Coordinate(0)
             ' Picking for either coordinate name fills both values from the one point; the start
-            ' of a line works the same way.
+            ' and the end of a line work the same way.
             If clickStatus = "X坐标" Or clickStatus = "Y坐标" Then
                 Dim selectobj As Object = PropertyGrid1.SelectedObject
                 If TypeOf selectobj Is GXPoint.GSPoint Then          '钢塑管
@@ -781,7 +781,7 @@ Public Class pointsx
                     管线.起点X = Math.Round(Y, 3)
                     管线.起点Y = Math.Round(X, 3)
                 End If
-            ElseIf clickStatus = "终点X" Then
+            ElseIf clickStatus = "终点X" Or clickStatus = "终点Y" Then
                 Dim selectobj As Object = PropertyGrid1.SelectedObject
                 If TypeOf selectobj Is GXLine.GSLine Then
                     Dim 管线 As GXLine.GSLine = selectobj
@@ -902,33 +902,33 @@ Public Class pointsx
                     管线.起点预编点号 = ""
                     管线.终点预编点号 = ""
                 ElseIf TypeOf selectobj Is GXLine.PSLine Then
-                    Dim 管线 As GXLine.GSLine = selectobj
-                    管线.DataRecord = Nothing
+                    Dim 管线 As GXLine.PSLine = selectobj
+                    管线.DataRow = Nothing
                     管线.起点预编点号 = ""
                     管线.终点预编点号 = ""
                 ElseIf TypeOf selectobj Is GXLine.DLLine Then
-                    Dim 管线 As GXLine.GSLine = selectobj
-                    管线.DataRecord = Nothing
+                    Dim 管线 As GXLine.DLLine = selectobj
+                    管线.LineRow = Nothing
                     管线.起点预编点号 = ""
                     管线.终点预编点号 = ""
                 ElseIf TypeOf selectobj Is GXLine.TXLine Then
-                    Dim 管线 As GXLine.GSLine = selectobj
-                    管线.DataRecord = Nothing
+                    Dim 管线 As GXLine.TXLine = selectobj
+                    管线.LineRow = Nothing
                     管线.起点预编点号 = ""
                     管线.终点预编点号 = ""
                 ElseIf TypeOf selectobj Is GXLine.RQLine Then
-                    Dim 管线 As GXLine.GSLine = selectobj
-                    管线.DataRecord = Nothing
+                    Dim 管线 As GXLine.RQLine = selectobj
+                    管线.ProjectRow = Nothing
                     管线.起点预编点号 = ""
                     管线.终点预编点号 = ""
                 ElseIf TypeOf selectobj Is GXLine.GYLine Then
-                    Dim 管线 As GXLine.GSLine = selectobj
-                    管线.DataRecord = Nothing
+                    Dim 管线 As GXLine.GYLine = selectobj
+                    管线.Row = Nothing
                     管线.起点预编点号 = ""
                     管线.终点预编点号 = ""
                 ElseIf TypeOf selectobj Is GXLine.QTLine Then
-                    Dim 管线 As GXLine.GSLine = selectobj
-                    管线.DataRecord = Nothing
+                    Dim 管线 As GXLine.QTLine = selectobj
+                    管线.Row = Nothing
                     管线.起点预编点号 = ""
                     管线.终点预编点号 = ""
                 End If

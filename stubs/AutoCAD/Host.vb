@@ -304,8 +304,10 @@ Namespace AcadStandIn
             Return Nothing
         End Function
 
+        ' An unnamed control (as in InputBox) goes by its type name, e.g. TextBox=3.
         Private Function Find(f As Form, name As String) As Control
-            Return If(name = "", Nothing, f.Controls.Find(name, True).FirstOrDefault())
+            If name = "" Then Return Nothing
+            Return If(f.Controls.Find(name, True).FirstOrDefault(), Inputs(f).FirstOrDefault(Function(c) c.Name = "" AndAlso c.GetType().Name.Equals(name, StringComparison.OrdinalIgnoreCase)))
         End Function
 
         Private Function Inputs(parent As Control) As IEnumerable(Of Control)

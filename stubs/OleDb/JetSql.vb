@@ -133,6 +133,7 @@ Namespace Global.System.Data.OleDb
             End If
             Dim v = r.GetValue(i)
             If TypeOf v Is Long AndAlso CLng(v) >= Integer.MinValue AndAlso CLng(v) <= Integer.MaxValue Then v = CInt(v)
+            If TypeOf v Is Single Then v = r.GetDouble(i) ' Mono.Data.Sqlite hands REAL columns out as Single
             If t Is GetType(Object) OrElse t Is v.GetType() Then Return v
             Return Convert.ChangeType(v, t)
         End Function
@@ -152,13 +153,28 @@ Namespace Global.System.Data.OleDb
             Return d.ToString(If(d.TimeOfDay.Ticks = 0, "yyyy-M-d", "yyyy-M-d H:mm:ss"), Globalization.CultureInfo.InvariantCulture)
         End Function
 
+        ' An error in a Jet function must not cross SQLite's native frames (under Mono the process then hangs at
+        ' exit): the function keeps it and gives Null, and the statement throws it once SQLite has returned.
+        <ThreadStatic> Private Shared Failure As System.Exception
+
+        Friend Shared Sub ThrowFailure()
+            Dim f = Failure
+            Failure = Nothing
+            If f IsNot Nothing Then Throw f
+        End Sub
+
         ' Jet's functions. Null in gives Null out.
         Friend MustInherit Class JetFunction
             Inherits Mono.Data.Sqlite.SqliteFunction
 
             Public Overrides Function Invoke(args() As Object) As Object
                 If args.Any(Function(a) a Is Nothing OrElse TypeOf a Is DBNull) Then Return DBNull.Value
-                Return Run(args)
+                Try
+                    Return Run(args)
+                Catch ex As System.Exception
+                    If Failure Is Nothing Then Failure = ex
+                    Return DBNull.Value
+                End Try
             End Function
 
             Protected Overridable Function Run(a() As Object) As Object

@@ -37,10 +37,7 @@ Namespace Global.System.Data.OleDb
         ' Lists the user tables in column TABLE_NAME.
         Public Function GetOleDbSchemaTable(schema As Guid, restrictions As Object()) As DataTable
             Dim dt As New DataTable("Tables")
-            Dim cmd As New OleDbCommand("select name as TABLE_NAME, 'TABLE' as TABLE_TYPE from sqlite_master where type='table' and name not like 'sqlite!_%' escape '!'", Me)
-            Using r = cmd.Prepare().ExecuteReader()
-                dt.Load(r)
-            End Using
+            Call New OleDbDataAdapter("select name as TABLE_NAME, 'TABLE' as TABLE_TYPE from sqlite_master where type='table' and name not like 'sqlite!_%' escape '!'", Me).Fill(dt)
             Return dt
         End Function
     End Class
@@ -98,19 +95,24 @@ Namespace Global.System.Data.OleDb
         Public Function ExecuteNonQuery() As Integer
             Dim target = JetSql.InsertInTarget(CommandText)
             Using cmd = Prepare()
-                If target Is Nothing Then Return cmd.ExecuteNonQuery()
+                If target Is Nothing Then Return Checked(cmd.ExecuteNonQuery())
                 Using att = Connection.Sqlite.CreateCommand()
                     att.CommandText = "attach database @f as jetin"
                     att.Parameters.AddWithValue("@f", JetSql.FindFile(target))
                     att.ExecuteNonQuery()
                     Try
-                        Return cmd.ExecuteNonQuery()
+                        Return Checked(cmd.ExecuteNonQuery())
                     Finally
                         att.CommandText = "detach database jetin"
                         att.ExecuteNonQuery()
                     End Try
                 End Using
             End Using
+        End Function
+
+        Private Shared Function Checked(n As Integer) As Integer
+            JetSql.ThrowFailure()
+            Return n
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -141,25 +143,33 @@ Namespace Global.System.Data.OleDb
             Return Fill(ds.Tables(name))
         End Function
 
-        ' Appends the rows, the columns typed as Jet gives them (see JetSql.ColumnType).
+        ' Appends the rows, typed as Jet gives them. A closed connection is opened for the Fill and closed again.
         Public Function Fill(dt As DataTable) As Integer
-            Using cmd = SelectCommand.Prepare(), r = cmd.ExecuteReader()
-                Dim names = JetSql.ColumnNames(r, SelectCommand.CommandText)
-                For i = 0 To names.Length - 1
-                    If Not dt.Columns.Contains(names(i)) Then dt.Columns.Add(names(i), JetSql.ColumnType(r.GetDataTypeName(i)))
-                Next
-                Dim n = 0
-                While r.Read()
-                    Dim row = dt.NewRow()
+            Dim conn = SelectCommand.Connection
+            Dim wasClosed = conn IsNot Nothing AndAlso conn.Sqlite Is Nothing
+            If wasClosed Then conn.Open()
+            Try
+                Using cmd = SelectCommand.Prepare(), r = cmd.ExecuteReader()
+                    Dim names = JetSql.ColumnNames(r, SelectCommand.CommandText)
                     For i = 0 To names.Length - 1
-                        Dim col = dt.Columns(names(i))
-                        row(col) = JetSql.ColumnValue(r, i, col.DataType)
+                        If Not dt.Columns.Contains(names(i)) Then dt.Columns.Add(names(i), JetSql.ColumnType(r.GetDataTypeName(i)))
                     Next
-                    dt.Rows.Add(row)
-                    n += 1
-                End While
-                Return n
-            End Using
+                    Dim n = 0
+                    While r.Read()
+                        Dim row = dt.NewRow()
+                        For i = 0 To names.Length - 1
+                            Dim col = dt.Columns(names(i))
+                            row(col) = JetSql.ColumnValue(r, i, col.DataType)
+                        Next
+                        dt.Rows.Add(row)
+                        n += 1
+                    End While
+                    JetSql.ThrowFailure()
+                    Return n
+                End Using
+            Finally
+                If wasClosed Then conn.Close()
+            End Try
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
