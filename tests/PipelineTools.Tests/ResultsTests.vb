@@ -195,6 +195,8 @@ Public Class ResultsTests
         Assert.Contains(String.Join(Environment.NewLine, "项目管线的总长度：75.5 米", "项目附属物总个数为：4"), report)
         Assert.Contains(String.Join(Environment.NewLine, "  给水的总长度：30 米", "  给水，管径DN100的长度：10 米", "  给水，管径DN150的长度：20 米"), report)
         Assert.Contains(String.Join(Environment.NewLine, "  雨水总附属物个数为：2", "  雨水，雨水井的个数：1", "  雨水，雨水篦的个数：1"), report)
+        SurveyDbPath = Path.Combine(datamulu, "none.mdb")
+        Assert.Contains("[MsgBox] 打开数据库失败", Run("_gjfswtj ", ""))
     End Sub
 
     <Fact>
