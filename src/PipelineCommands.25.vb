@@ -270,7 +270,7 @@ Public Sub hzlg()
                 ' The label sits 0.6 * bizhi from the midpoint, perpendicular to the line. For
                 ' example, from (0,0) to (10,0) with bizhi 0.5 gives ang 0 and a label at (5,
                 ' 0.3).
-                If ang < 1.5707963 Or ang > 1.5 * 3.1415926 Then
+                If ang <= 1.5707963 Or ang > 1.5 * 3.1415926 Then
                     jlx = (x2 + x1) / 2 - 0.6 * bizhi * Math.Sin(ang)
                     jly = (y2 + y1) / 2 + 0.6 * bizhi * Math.Cos(ang)
                 End If

@@ -339,7 +339,7 @@ Public Class ImportDrawingTests
         NewProject()
         Run("_zjgxtc ")
         SetActiveLayer("YL")
-        Run("_hzlg ", "LegendHeightTextBox=DN300", "LegendBlockCountComboBox=1000", "ButtonOK", "2", "500,800", "7", "520,800", "")
+        Run("_hzlg ", "LegendHeightTextBox=DN300", "LegendBlockCountComboBox=1000", "ButtonOK", "2", "500,800", "7", "520,800", "7", "520,820", "")
         Assert.Equal({"DN300", "1000"}, {LegendHeight, LegendBlockCount.ToString})
         Dim ents = SavedEntities()
         Assert.Contains("INSERT|YL|PS_JCJ|500,800", ents)
@@ -347,6 +347,7 @@ Public Class ImportDrawingTests
         Assert.Contains("INSERT|YL|PS_LX|510,800", ents)
         Assert.Contains("LINE|YL||500,800", ents)
         Assert.Contains("TEXT|YL|DN300|510,800.6", ents)
+        Assert.Contains(ents, Function(e) e.StartsWith("TEXT|YL|DN300|519.4"))
         SetActiveLayer("0")
         Assert.Contains("[MsgBox] 请选择管线图层!", Run("_hzlg ", ""))
     End Sub
