@@ -462,8 +462,10 @@ Public Class EditingToolsTests
         combo.SelectedIndex = 1
         EdPress(f, "ToolStripButton2")
         Assert.Empty(EdRows(db, "select * from Line where qdh='JS2' and zdh='JS3'"))
+        Query(db, "update Line set lxjd=1.2 where qdh='JS2' and zdh='JS4'")
         EdPress(f, "ToolStripButton3")
         Assert.Equal({"JS4,JS2,1000,2060,1000,2030"}, EdRows(db, "select qdh,zdh,startx,starty,endx,endy from Line where qdh='JS4'"))
+        Assert.Equal(-1.9416, CDbl(Query(db, "select lxjd from Line where qdh='JS4'").Rows(0)(0)), 6)
         f.Close()
     End Sub
 End Class
