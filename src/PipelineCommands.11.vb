@@ -92,7 +92,7 @@ Partial Public Class PipelineCommands
             Try
                 ' Results are appended under file number 1. Each run is bracketed by timestamp
                 ' lines written here and in the Finally block.
-                FileOpen(1, datamulu & "\点特征方向数检查.txt", Microsoft.VisualBasic.OpenMode.Append)
+                FileOpen(1, datamulu & "\点特征和方向数检查.txt", Microsoft.VisualBasic.OpenMode.Append)
                 PrintLine(1, "")
                 PrintLine(1, "******************" & DateTime.Now.ToString & "*****************")
             Catch EX As Exception

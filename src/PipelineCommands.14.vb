@@ -115,7 +115,7 @@ Partial Public Class PipelineCommands
 
                 ' File number 1 is opened for append, so each run adds a block framed by two
                 ' timestamp lines instead of replacing the log.
-                FileOpen(1, datamulu & "\数据完整性检查.txt", Microsoft.VisualBasic.OpenMode.Append)
+                FileOpen(1, datamulu & "\管线完整性检查.txt", Microsoft.VisualBasic.OpenMode.Append)
                 PrintLine(1, "")
                 PrintLine(1, "**********" & System.DateTime.Now.ToString & "*********")
             Catch ex As System.Exception

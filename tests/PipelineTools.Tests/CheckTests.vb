@@ -96,13 +96,13 @@ Public Class CheckTests
     <InlineData("psdljc", "排水倒流", "排水倒流检查", "update Line set Type='YS' where qdh in ('JS2','JS3');update Line set endbottom=9.5 where qdh='JS2' and zdh='JS3';update Line set endbottom=null where qdh='JS1'",
         "001,JS2,JS3,排水倒流 9.00->9.50倒流0.50m")>
     <InlineData("gxdjjjc", "管线点间距", "管线点间距检查", "update Line set PipeLength=80.04 where Gxbh in ('JS1JS2','JS2JS1')", "001,JS1,JS2,长度80.0m管线点间距超长")>
-    <InlineData("dtzfxsjc", "点特征方向数", "点特征方向数检查", "update Point set Feature='三通' where DH='JS2';update Point set Feature='井边点' where DH='JS3'",
+    <InlineData("dtzfxsjc", "点特征方向数", "点特征和方向数检查", "update Point set Feature='三通' where DH='JS2';update Point set Feature='井边点' where DH='JS3'",
         "001,JS2,,三通 2个方向，点特征与方向数不符|002,JS3,,井边点 1个方向，点特征与方向数不符")>
     <InlineData("wfjlyzxjc", "往返记录一致性", "往返记录一致性检查", "update Line set PSize='DN200',CabNum=2 where qdh='JS2' and zdh='JS3'",
         "001,JS2,JS3,断面尺寸往返不一致|002,JS2,JS3,电缆根数往返不一致|003,JS3,JS2,断面尺寸往返不一致|004,JS3,JS2,电缆根数往返不一致")>
     <InlineData("tdwdhjc", "同点位点号", "同点位点号检查", "insert into Point(DH,Pxdh,Type,X,Y) values('JS4','JS4','JS',1040,2040),('JS5','JS5','JS',0,0),('JS6','JS6','JS',0,0)",
         "001,JS3,JS4,同点位点号|002,JS4,JS3,同点位点号")>
-    <InlineData("sjwzxjc", "数据完整性", "数据完整性检查", "update Point set Address=null where DH='JS2';update Line set Material='' where qdh='JS1'",
+    <InlineData("sjwzxjc", "数据完整性", "管线完整性检查", "update Point set Address=null where DH='JS2';update Line set Material='' where qdh='JS1'",
         "001,JS2,,没有道路名称|002,JS1,JS2,没有管线材料")>
     <InlineData("sjgfxjc", "数据规范性", "管线规范性检查", "update Point set WellShape='三角形' where DH='JS1';update Line set EmBed='埋地' where qdh='JS1'",
         "001,JS1,JS2,管线埋设方式不规范：埋地|002,JS1,JS2,井盖形状不规范：三角形")>
