@@ -105,6 +105,7 @@ INSERT INTO jkfs(mingcheng,bm,gxzl) VALUES
 ('粘接','5','PS'),('其它','6','PS'),('焊接','1','RQ'),('热熔','2','RQ'),('法兰连接','3','RQ'),('其它','4','RQ');
 CREATE TABLE jsunit(ID INTEGER PRIMARY KEY AUTOINCREMENT, mingcheng TEXT COLLATE NOCASE, bm TEXT COLLATE NOCASE);
 CREATE TABLE tcunit(ID INTEGER PRIMARY KEY AUTOINCREMENT, mingcheng TEXT COLLATE NOCASE, bm TEXT COLLATE NOCASE);
+INSERT INTO tcunit(bm) VALUES('T004');
 CREATE TABLE status(ID INTEGER PRIMARY KEY AUTOINCREMENT, mingcheng TEXT COLLATE NOCASE, bm TEXT COLLATE NOCASE);
 INSERT INTO status(mingcheng,bm) VALUES
 ('新建','0'),('改建','1'),('扩建','2'),('报废','3');

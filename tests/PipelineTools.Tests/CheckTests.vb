@@ -129,6 +129,15 @@ Public Class CheckTests
         Next
     End Sub
 
+    ' The imports stamp every row with the default survey unit code (LastPRJInfo's T004): sjhlxjc knows it.
+    <Fact>
+    Public Sub SjhlxjcAcceptsTheDefaultSurveyUnit()
+        Dim db = ChkProject()
+        ChkSql(db, "update Line set SUnit='T004';update Point set SUnit='T004'")
+        Run("_sjhlxjc ", "")
+        Assert.Empty(ChkFindings("数据合理性"))
+    End Sub
+
     ' A point number stored twice in ZB gets a C_TGKZD block and a "<dh>_重号" text where each of its rows lies;
     ' a row with no coordinates is marked at 0,0,0, not at the previous row's place.
     <Fact>
