@@ -39,7 +39,14 @@ Namespace AcadStandIn
             Loop Until quitting
         End Sub
 
+        ' Like NETLOAD, the add-in's own folder is searched for the assemblies it needs.
         Public Sub Load(addinPath As String)
+            Dim dir = IO.Path.GetDirectoryName(IO.Path.GetFullPath(addinPath))
+            AddHandler AppDomain.CurrentDomain.AssemblyResolve,
+                Function(s, e)
+                    Dim f = IO.Path.Combine(dir, New Reflection.AssemblyName(e.Name).Name & ".dll")
+                    Return If(IO.File.Exists(f), Reflection.Assembly.LoadFrom(f), Nothing)
+                End Function
             Load(Reflection.Assembly.LoadFrom(addinPath))
         End Sub
 
