@@ -129,7 +129,7 @@ Namespace AutoCAD
         End Property
 
         ' A cancelled prompt fails the COM call, as in AutoCAD (the add-in tests for this number).
-        Private Shared Function Cancelled(method As String) As Exception
+        Private Shared Function Cancelled(method As String) As System.Exception
             Return New System.Runtime.InteropServices.COMException("Method '" & method & "' of object 'IAcadUtility' failed", -2147352567)
         End Function
 

@@ -1,8 +1,6 @@
 ' Part of the AutoCAD stand-in (acad.exe): stands in for Autodesk.AutoCAD.DatabaseServices, the drawing
 ' database: object ids and handles, transactions that undo on abort, the database with its symbol tables,
 ' and the copying of drawings and blocks between databases (Insert, Wblock, WblockCloneObjects).
-Imports Autodesk.AutoCAD.Geometry
-Imports AcEx = Autodesk.AutoCAD.Runtime.Exception
 
 Namespace Autodesk.AutoCAD.DatabaseServices
 

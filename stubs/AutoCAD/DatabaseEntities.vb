@@ -1,7 +1,6 @@
 ' Part of the AutoCAD stand-in (acad.exe): stands in for the Autodesk.AutoCAD.DatabaseServices entities
 ' (lines, circles, points, text, attribute definitions, polylines, block references) with their extents,
 ' transformation and block explosion.
-Imports Autodesk.AutoCAD.Geometry
 
 Namespace Autodesk.AutoCAD.DatabaseServices
 

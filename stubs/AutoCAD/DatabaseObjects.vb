@@ -1,6 +1,5 @@
 ' Part of the AutoCAD stand-in (acad.exe): stands in for Autodesk.AutoCAD.DatabaseServices symbol tables,
 ' block records, dictionaries and data tables.
-Imports AcEx = Autodesk.AutoCAD.Runtime.Exception
 
 Namespace Autodesk.AutoCAD.DatabaseServices
 

@@ -1,7 +1,6 @@
 ' Part of the AutoCAD stand-in (acad.exe): drawings on disk. AutoCAD's .dwg files are stood in for by ASCII
 ' DXF (whatever the file is named): layers, text styles, line types, block definitions and entities with
 ' their handles, written by Database.SaveAs and read back by Database.ReadDwgFile.
-Imports Autodesk.AutoCAD.Geometry
 
 Namespace Autodesk.AutoCAD.DatabaseServices
 

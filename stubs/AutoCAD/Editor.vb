@@ -2,9 +2,6 @@
 ' line editor. Messages go to the host's output; prompts take their answers from the host's input lines
 ' (point "x,y[,z]", text as typed, entity handle in hex, selection as handles or a window "x1,y1 x2,y2");
 ' an empty line or *Cancel* cancels.
-Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.AutoCAD.Geometry
-Imports AcadStandIn
 
 Namespace Autodesk.AutoCAD.EditorInput
 

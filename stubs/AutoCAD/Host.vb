@@ -2,8 +2,6 @@
 ' loads the add-in as NETLOAD does (its <CommandMethod>s, its IExtensionApplication), then runs the typed lines
 ' as commands. Modal forms shown while the add-in's code runs are printed and answered from the input lines
 ' (or by DialogHandler in tests).
-Imports System.Windows.Forms
-Imports Autodesk.AutoCAD.Runtime
 
 Namespace AcadStandIn
 

@@ -1,8 +1,6 @@
 ' Part of the Access stand-in (System.Data.OleDb over SQLite): the Jet SQL the add-in sends, rewritten
 ' where SQLite reads it differently or not at all; Jet's functions as SQLite functions; Jet's column types
 ' and date text; file names found whatever their case and slashes.
-Imports System.Linq
-Imports System.Text.RegularExpressions
 
 Namespace Global.System.Data.OleDb
 
