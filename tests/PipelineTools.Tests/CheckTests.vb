@@ -12,29 +12,18 @@ Public Module CheckTestData
     End Function
 
     Public Sub ChkPoint(db As String, dh As String, x As Double, y As Double, feature As String)
-        ChkSql(db, "insert into Point(DH,Exp_No,Pxdh,Type,ZType,X,Y,High,Feature,Address,PointPosition,Belong,SUnit,status,DataSource) values(?,?,?,'JS','GS',?,?,10,?,'中山路','人行道','无','无','新建','探测')", dh, dh, dh, x, y, feature)
+        Exec(db, "insert into Point(DH,Exp_No,Pxdh,Type,ZType,X,Y,High,Feature,Address,PointPosition,Belong,SUnit,status,DataSource) values(?,?,?,'JS','GS',?,?,10,?,'中山路','人行道','无','无','新建','探测')", dh, dh, dh, x, y, feature)
     End Sub
 
     ' A pipe as the add-in stores it: the '+' row a -> b and the '-' row b -> a, coordinates from the points.
     Public Sub ChkPipe(db As String, a As String, b As String)
         For Each r In {({a, b, "+"}), ({b, a, "-"})}
-            ChkSql(db, "insert into Line(qdh,zdh,Gxbh,Pxdh,Type,ZType,startx,starty,endx,endy,startbottom,endbottom,PSize,Material,EmBed,Belong,SUnit,status,DataSource,MDate,SDate,FlowDir,PipeLength) " &
+            Exec(db, "insert into Line(qdh,zdh,Gxbh,Pxdh,Type,ZType,startx,starty,endx,endy,startbottom,endbottom,PSize,Material,EmBed,Belong,SUnit,status,DataSource,MDate,SDate,FlowDir,PipeLength) " &
                  "select ?,?,?,?,'JS','GS',p.X,p.Y,q.X,q.Y,9,9,'DN100','PE','直埋','无','无','新建','探测','2020-1-1','2020-1-1',?,30 from Point p, Point q where p.DH=? and q.DH=?",
                  r(0), r(1), r(0) & r(1), r(0), r(2), r(0), r(1))
         Next
     End Sub
 
-    Public Sub ChkSql(db As String, sql As String, ParamArray values As Object())
-        Using c As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & db)
-            c.Open()
-            Using cmd As New Mono.Data.Sqlite.SqliteCommand(sql, c)
-                For Each v In values
-                    cmd.Parameters.Add(New Mono.Data.Sqlite.SqliteParameter() With {.Value = v})
-                Next
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
 
     Public ReadOnly Property ChkErrorDb As String
         Get
@@ -112,7 +101,7 @@ Public Class CheckTests
         "001,JS2,,夹角(3.142弧度/180.00度)，点特征应改为直线点|002,JS3,,夹角(2.356弧度/135.00度)，点特征不应为直线点")>
     Public Sub CheckReportsExactlyItsFaults(cmd As String, errtype As String, logName As String, faults As String, expected As String)
         Dim db = ChkProject()
-        ChkSql(db, faults)
+        Exec(db, faults)
         Run("_" & cmd & " ", "")
         Dim printed = Run("_" & cmd & " ", "")
         Dim rows = expected.Split("|"c)
@@ -133,7 +122,7 @@ Public Class CheckTests
     <Fact>
     Public Sub SjhlxjcAcceptsTheDefaultSurveyUnit()
         Dim db = ChkProject()
-        ChkSql(db, "update Line set SUnit='T004';update Point set SUnit='T004'")
+        Exec(db, "update Line set SUnit='T004';update Point set SUnit='T004'")
         Run("_sjhlxjc ", "")
         Assert.Empty(ChkFindings("数据合理性"))
     End Sub
@@ -143,7 +132,7 @@ Public Class CheckTests
     <Fact>
     Public Sub SjcfjcMarksEachDuplicateControlPoint()
         Dim db = ChkProject()
-        ChkSql(db, "insert into ZB(DH,X,Y,H) values('K7',3000,4000,5),('K7',null,null,null),('K8',1,2,3)")
+        Exec(db, "insert into ZB(DH,X,Y,H) values('K7',3000,4000,5),('K7',null,null,null),('K8',1,2,3)")
         Run("_sjcfjc ")
         Assert.Equal({New Autodesk.AutoCAD.Geometry.Point3d(4000, 3000, 5), New Autodesk.AutoCAD.Geometry.Point3d(0, 0, 0)}, ChkTexts("K7_重号"))
         Assert.Empty(ChkTexts("K8_重号"))
@@ -154,12 +143,12 @@ Public Class CheckTests
     <Fact>
     Public Sub GxzhxjcRunsAllChecksAndShowsAllFindings()
         Dim db = ChkProject()
-        ChkSql(ChkErrorDb, "insert into err(Errtype,IID,QDH) values('往返记录','009','OLD')")
+        Exec(ChkErrorDb, "insert into err(Errtype,IID,QDH) values('往返记录','009','OLD')")
         Dim printed = Run("_gxzhxjc ", "")
         Assert.Equal(0L, Query(ChkErrorDb, "select count(*) from err").Rows(0)(0))
         Assert.Empty(ChkShown())
         Assert.Contains("Command: sjzhxjc", printed)
-        ChkSql(db, "update Point set Feature='三通' where DH='JS2';delete from Line where qdh='JS3'")
+        Exec(db, "update Point set Feature='三通' where DH='JS2';delete from Line where qdh='JS3'")
         Run("_gxzhxjc ", "")
         Assert.Equal({"001,JS2,JS3,少往返记录", "001,JS2,,三通 2个方向，点特征与方向数不符", "002,JS3,,终止点 0个方向，点特征与方向数不符",
                       "001,JS2,,夹角(3.142弧度/180.00度)，点特征应改为直线点"}, ChkShown())
@@ -171,7 +160,7 @@ Public Class CheckTests
     <Fact>
     Public Sub JcszSetsTheLimitsOfPsdljcAndGxdjjjc()
         Dim db = ChkProject()
-        ChkSql(db, "update Line set Type='YS',endbottom=9.5,PipeLength=80 where qdh='JS2' and zdh='JS3'")
+        Exec(db, "update Line set Type='YS',endbottom=9.5,PipeLength=80 where qdh='JS2' and zdh='JS3'")
         Try
             Run("_jcsz ", "PipeSlopeLimitTextBox=0.6", "PipeLengthToleranceTextBox=100", "Cancel")
             Assert.Equal(0.3, PipeSlopeLimit)
@@ -189,7 +178,7 @@ Public Class CheckTests
     <Fact>
     Public Sub JcckTogglesThePaletteTheChecksRefresh()
         Dim db = ChkProject()
-        ChkSql(db, "delete from Line where qdh='JS3'")
+        Exec(db, "delete from Line where qdh='JS3'")
         Run("_qcsycwb _jcck ")
         Assert.True(SecondPalette.Visible)
         Run("_wfjljc ")
@@ -203,7 +192,7 @@ Public Class CheckTests
     <Fact>
     Public Sub ErrorfrmListsZoomsOpensTheLogAndDeletes()
         Dim db = ChkProject()
-        ChkSql(db, "delete from Line where qdh='JS3';update Point set Feature='三通' where DH='JS2'")
+        Exec(db, "delete from Line where qdh='JS3';update Point set Feature='三通' where DH='JS2'")
         Run("_wfjljc _dtzfxsjc ", "")
         Dim combo = CType(ChkControl("ComboBox1"), System.Windows.Forms.ComboBox)
         Dim list = CType(ChkControl("ListBox1"), System.Windows.Forms.ListBox)

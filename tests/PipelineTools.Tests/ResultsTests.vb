@@ -10,7 +10,7 @@ Public Module ResultsTestData
                        ({"YS2", "YS", "PS", "130", "220", "直线点", "雨水篦", "01206", "明显", "R01"}),
                        ({"GD1", "GD", "DL", "100", "240", "拐点", "", "01205", "隐蔽", "无"}),
                        ({"GD2", "GD", "DL", "115.5", "240", "直线点", "", "01205", "隐蔽", "E01"})}
-            ResultsExec(db, "insert into Point(DH,Exp_No,Pxdh,Type,ZType,X,Y,High,Feature,Subsid,MapCode,Visibility,Belong,MDate) values(?,?,?,?,?,?,?,10.5,?,?,?,?,?,'2020-05-06')",
+            Exec(db, "insert into Point(DH,Exp_No,Pxdh,Type,ZType,X,Y,High,Feature,Subsid,MapCode,Visibility,Belong,MDate) values(?,?,?,?,?,?,?,10.5,?,?,?,?,?,'2020-05-06')",
                         p(0), p(0), p(0), p(1), p(2), CDbl(p(3)), CDbl(p(4)), p(5), p(6), p(7), p(8), p(9))
         Next
         ResultsPipe(db, "JS1", "JS2", "DN100")
@@ -23,23 +23,12 @@ Public Module ResultsTestData
     ' A pipe as the add-in stores it: the '+' row a -> b and the '-' row b -> a, length and coordinates from the points.
     Public Sub ResultsPipe(db As String, a As String, b As String, size As String)
         For Each r In {({a, b, "+"}), ({b, a, "-"})}
-            ResultsExec(db, "insert into Line(qdh,zdh,S_Point,E_Point,Type,ZType,startx,starty,endx,endy,S_Deep,E_Deep,PSize,Material,EmBed,Belong,FlowDir,PipeLength,MDate,MapCode) " &
+            Exec(db, "insert into Line(qdh,zdh,S_Point,E_Point,Type,ZType,startx,starty,endx,endy,S_Deep,E_Deep,PSize,Material,EmBed,Belong,FlowDir,PipeLength,MDate,MapCode) " &
                  "select ?,?,?,?,p.Type,p.ZType,p.X,p.Y,q.X,q.Y,1.2,1.4,?,'PE','直埋',p.Belong,?,abs(q.X-p.X),'2020-05-06',p.MapCode from Point p, Point q where p.DH=? and q.DH=?",
                  r(0), r(1), r(0), r(1), size, r(2), r(0), r(1))
         Next
     End Sub
 
-    Public Sub ResultsExec(db As String, sql As String, ParamArray values As Object())
-        Using c As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & db)
-            c.Open()
-            Using cmd As New Mono.Data.Sqlite.SqliteCommand(sql, c)
-                For Each v In values
-                    cmd.Parameters.Add(New Mono.Data.Sqlite.SqliteParameter() With {.Value = v})
-                Next
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
 
     ' The cgsz dialog answered: the given flags, the sheet folder, area and title, then its OK or 其他汇总表 button.
     Public Function CgbAnswers(dir As String, flags As String, button As String) As String()
@@ -71,16 +60,16 @@ Public Class ResultsTests
     <Fact>
     Public Sub GxsxdhTurnsAttributeTextsIntoCodes()
         Dim db = ResultsProject()
-        ResultsExec(db, "update Line set DataSource='探测', Interface='其它', LLong='长输', Plan='按规划', status='改建', SType='预埋', Belong='市水务集团', SUnit='某施工队' where ZType='PS'")
-        ResultsExec(db, "update Line set Interface='焊接', Belong='某公司', SUnit='T01' where ZType='GS'")
-        ResultsExec(db, "update Point set PointPosition='车行道', Interface='热熔', Belong='市水务集团' where DH='YS1'")
+        Exec(db, "update Line set DataSource='探测', Interface='其它', LLong='长输', Plan='按规划', status='改建', SType='预埋', Belong='市水务集团', SUnit='某施工队' where ZType='PS'")
+        Exec(db, "update Line set Interface='焊接', Belong='某公司', SUnit='T01' where ZType='GS'")
+        Exec(db, "update Point set PointPosition='车行道', Interface='热熔', Belong='市水务集团' where DH='YS1'")
         ' The unit codes come from jsunit/tcunit of a copy of the reference database.
         Dim sys = Path.Combine(Path.GetDirectoryName(db), "sys")
         Directory.CreateDirectory(Path.Combine(sys, "gxsystem"))
         Dim std = Path.Combine(sys, "gxsystem", "GXSJBZK_SZ.mdb")
         File.Copy(Path.Combine(syspath, "gxsystem", "GXSJBZK_SZ.mdb"), std)
-        ResultsExec(std, "insert into jsunit(mingcheng,bm) values('市水务集团','W09')")
-        ResultsExec(std, "insert into tcunit(mingcheng,bm) values('某施工队','T01')")
+        Exec(std, "insert into jsunit(mingcheng,bm) values('市水务集团','W09')")
+        Exec(std, "insert into tcunit(mingcheng,bm) values('某施工队','T01')")
         Dim saved = syspath
         syspath = sys
         Try
@@ -160,9 +149,9 @@ Public Class ResultsTests
     <Fact>
     Public Sub GxgzlReportsLengthsAndPointsAndFillsProjectInfo()
         Dim db = ResultsProject()
-        ResultsExec(db, "insert into ProjectInfo(Prj_No) values('P1')")
+        Exec(db, "insert into ProjectInfo(Prj_No) values('P1')")
         ' A segment with a zero coordinate is not counted in the lengths.
-        ResultsExec(db, "update Line set startx=0 where qdh='GD1'")
+        Exec(db, "update Line set startx=0 where qdh='GD1'")
         Run("_gxgzl ")
         Dim report = File.ReadAllText(Path.Combine(datamulu, "统计工作量.txt"))
         Assert.Contains("JS 长度：30.00 米" & vbCrLf & "YS 长度：30.00 米" & vbCrLf & "总长度：60.00 米", report)
@@ -203,7 +192,7 @@ Public Class ResultsTests
     Public Sub DcgxcdWritesOneRowPerSegment()
         Dim db = ResultsProject()
         ' A segment without a length leaves its row empty.
-        ResultsExec(db, "update Line set PipeLength=null where qdh='YS1'")
+        Exec(db, "update Line set PipeLength=null where qdh='YS1'")
         Assert.Contains("[MsgBox] 导出完毕", Run("_dcgxcd ", ""))
         Dim sh = ReadBook(Path.Combine(datamulu, "管线长度.xls")).GetSheet("管线长度")
         Assert.Equal({"0=管线类型|1=起点点号|2=终点点号|3=长度", "0=JS|1=JS1|2=JS2|3=10.00", "0=JS|1=JS2|2=JS3|3=20.00", "", "0=GD|1=GD1|2=GD2|3=15.50"},

@@ -25,7 +25,7 @@ Public Class SheetsExchangeTests
     <Fact>
     Public Sub GxffxjFinishesTheDrawingAtTheLastSheetAndClosesIt()
         Dim db = SheetsExchangeData.SxProject()
-        SheetsExchangeData.SxExec(db, "delete from Point where MapCode=''")
+        Exec(db, "delete from Point where MapCode=''")
         Dim app = CType(Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication, AutoCAD.AcadApplication)
         Dim before = app.ActiveDocument
         app.Documents.Add()
@@ -125,15 +125,15 @@ Public Class SheetsExchangeTests
             Dim db = SheetsExchangeData.SxProject()
             Dim rules = {Path.Combine(syspath, "gxsystem", "GXSJBZK_SZ.mdb"), Path.Combine(syspath, "gxsystem", "error.mdb")}
             For Each r In rules
-                SheetsExchangeData.SxExec(r, "insert into ToSZCAD(TbName,fieldName,att,cz) values('Point','Note','varchar(2)','change'),('Point','DH',null,'delete')")
+                Exec(r, "insert into ToSZCAD(TbName,fieldName,att,cz) values('Point','Note','varchar(2)','change'),('Point','DH',null,'delete')")
             Next
-            SheetsExchangeData.SxExec(db, "update Point set Note='井盖破损'")
+            Exec(db, "update Point set Note='井盖破损'")
             Try
                 Dim o = Run(cmd)
                 Assert.Contains("[MsgBox] 输出入库文件mdb完成!", o)
             Finally
                 For Each r In rules
-                    SheetsExchangeData.SxExec(r, "delete from ToSZCAD")
+                    Exec(r, "delete from ToSZCAD")
                 Next
             End Try
             Dim rk = Path.Combine(datamulu, "project_rk.mdb")
@@ -166,7 +166,7 @@ Public Class SheetsExchangeTests
         Assert.Equal(9.1, CDbl(l("startbottom")), 6)
         Assert.Equal(9.4, CDbl(l("startcrow")), 6)
         ' A line whose end point lies due south of its start gets the label angle 3π/2.
-        SheetsExchangeData.SxExec(rk, "update JSPoint set X=9600, Y=86400 where Exp_No='JS000003'")
+        Exec(rk, "update JSPoint set X=9600, Y=86400 where Exp_No='JS000003'")
         Run("_rktokey ", "")
         Assert.Equal(Math.PI * 3 / 2, CDbl(Query(target, "select BZJD from Line where S_Point='JS000002'").Rows(0)(0)), 6)
         ' A storage file that is not there is refused.
@@ -179,12 +179,12 @@ Public Class SheetsExchangeTests
         Dim db = NewProject()
         Dim old = Path.Combine(datamulu, "old.mdb")
         File.Copy(db, old)
-        SheetsExchangeData.SxExec(old, "create table GXD(CG_WTBH text, CG_PXDH text, CG_GXZL text, CG_X real, CG_Y real, CG_DMGC real, CG_DTZ text, CG_FSW text, CG_GXCL text, CG_QSDW text, CG_MSRQ text, CG_TFBH text, CG_DCRQ text, CG_BZ text)")
-        SheetsExchangeData.SxExec(old, "create table GX(管线号 text, 起点号 text, 终点号 text, 管线种类 text, 材质 text, 断面尺寸 text, 埋设方式 text, 长度 real, 起X real, 起Y real, 起Z real, 终X real, 终Y real, 终Z real, 流向角度 real, 标角度 real, 标X real, 标Y real, 埋深 real, 终埋深 real)")
+        Exec(old, "create table GXD(CG_WTBH text, CG_PXDH text, CG_GXZL text, CG_X real, CG_Y real, CG_DMGC real, CG_DTZ text, CG_FSW text, CG_GXCL text, CG_QSDW text, CG_MSRQ text, CG_TFBH text, CG_DCRQ text, CG_BZ text)")
+        Exec(old, "create table GX(管线号 text, 起点号 text, 终点号 text, 管线种类 text, 材质 text, 断面尺寸 text, 埋设方式 text, 长度 real, 起X real, 起Y real, 起Z real, 终X real, 终Y real, 终Z real, 流向角度 real, 标角度 real, 标X real, 标Y real, 埋深 real, 终埋深 real)")
         ' The same point twice is taken once.
-        SheetsExchangeData.SxExec(old, "insert into GXD values('JS1','JS000001','JS',9700,86100,10.5,'','检修井','','','','01203','','')," &
+        Exec(old, "insert into GXD values('JS1','JS000001','JS',9700,86100,10.5,'','检修井','','','','01203','','')," &
                                      "('JS2','JS000002','JS',9700,86400,10.7,'','检修井','','','','01203','',''),('JS2','JS000002','JS',9700,86400,10.7,'','检修井','','','','01203','','')")
-        SheetsExchangeData.SxExec(old, "insert into GX values('JS1JS2','JS1','JS2','JS','铸铁','300','直埋',300,9700,86100,10.5,9700,86400,10.7,0,0,0,0,1.2,1.2)")
+        Exec(old, "insert into GX values('JS1JS2','JS1','JS2','JS','铸铁','300','直埋',300,9700,86100,10.5,9700,86400,10.7,0,0,0,0,1.2,1.2)")
         SurveyDbPath = old
         SurveyDbName = "old.mdb"
         Assert.Contains("[MsgBox] 转换mdb完成!", Run("_OLDTONEW ", ""))
@@ -198,7 +198,7 @@ Public Class SheetsExchangeTests
     <Fact>
     Public Sub BzzsdxhGivesFormalNumbersAndBzdxljmConnectionCodes()
         Dim db = SheetsExchangeData.SxProject()
-        SheetsExchangeData.SxExec(db, "insert into Point(Exp_No,Type,X,Y) values('YS000099','YS',9900,86450)")
+        Exec(db, "insert into Point(Exp_No,Type,X,Y) values('YS000099','YS',9900,86450)")
         Assert.Contains("[MsgBox] 管线点线正式编号完毕", Run("_bzzsdxh ", ""))
         Assert.Equal("JS2", Query(db, "select dh from Point where Exp_No='JS000002'").Rows(0)(0))
         Assert.Equal("JS000002", Query(db, "select pxdh from Point where Exp_No='JS000002'").Rows(0)(0))
@@ -236,28 +236,17 @@ Public Module SheetsExchangeData
         For Each p In {({"JS000001", "JS", "9700", "86100", "10.5", "01203"}), ({"JS000002", "JS", "9700", "86400", "10.7", "01203"}),
                        ({"JS000003", "JS", "9700", "86700", "10.9", "01303"}), ({"YS000011", "YS", "9800", "86100", "10.4", "01203"}),
                        ({"YS000012", "YS", "9800", "86300", "10.6", ""})}
-            SxExec(db, "insert into Point(Prj_No,Exp_No,Type,ZType,X,Y,High,MapCode,Feature) values('P1',?,?,?,?,?,?,?,'')", p(0), p(1), If(p(1) = "JS", "JS", "PS"), p(2), p(3), p(4), p(5))
+            Exec(db, "insert into Point(Prj_No,Exp_No,Type,ZType,X,Y,High,MapCode,Feature) values('P1',?,?,?,?,?,?,?,'')", p(0), p(1), If(p(1) = "JS", "JS", "PS"), p(2), p(3), p(4), p(5))
         Next
         For Each l In {({"JS000001", "JS000002", "JS", "300", "1.2"}), ({"JS000002", "JS000003", "JS", "300", "1.3"}), ({"YS000011", "YS000012", "YS", "500", "2.0"})}
-            SxExec(db, "insert into Line(Prj_No,S_Point,E_Point,Type,PSize,S_Deep,E_Deep,FlowDir,Material,EmBed) values('P1',?,?,?,?,?,?,'+','铸铁','直埋')", l(0), l(1), l(2), l(3), l(4), l(4))
+            Exec(db, "insert into Line(Prj_No,S_Point,E_Point,Type,PSize,S_Deep,E_Deep,FlowDir,Material,EmBed) values('P1',?,?,?,?,?,?,'+','铸铁','直埋')", l(0), l(1), l(2), l(3), l(4), l(4))
         Next
-        SxExec(db, "update Line set startx=(select X from Point where Exp_No=S_Point), starty=(select Y from Point where Exp_No=S_Point), starth=(select High from Point where Exp_No=S_Point)," &
+        Exec(db, "update Line set startx=(select X from Point where Exp_No=S_Point), starty=(select Y from Point where Exp_No=S_Point), starth=(select High from Point where Exp_No=S_Point)," &
                  " endx=(select X from Point where Exp_No=E_Point), endy=(select Y from Point where Exp_No=E_Point), endh=(select High from Point where Exp_No=E_Point)")
-        SxExec(db, "update Line set startbottom=starth-S_Deep-PSize/1000.0, startcrow=starth-S_Deep, endbottom=endh-E_Deep-PSize/1000.0, endcrow=endh-E_Deep, PipeLength=abs(endy-starty)")
+        Exec(db, "update Line set startbottom=starth-S_Deep-PSize/1000.0, startcrow=starth-S_Deep, endbottom=endh-E_Deep-PSize/1000.0, endcrow=endh-E_Deep, PipeLength=abs(endy-starty)")
         Return db
     End Function
 
-    Public Sub SxExec(db As String, sql As String, ParamArray values As Object())
-        Using c As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & db)
-            c.Open()
-            Using cmd As New Mono.Data.Sqlite.SqliteCommand(sql, c)
-                For Each v In values
-                    cmd.Parameters.Add(New Mono.Data.Sqlite.SqliteParameter() With {.Value = v})
-                Next
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
 
     ' Writes a drawing file holding the given entities.
     Public Sub SxDrawing(file As String, ParamArray items As Autodesk.AutoCAD.DatabaseServices.Entity())

@@ -43,6 +43,19 @@ Public Module TestHost
         Return db
     End Function
 
+    ' Runs statements on a database file with positional values (writes it behind the add-in's back).
+    Public Sub Exec(db As String, sql As String, ParamArray values As Object())
+        Using c As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & db)
+            c.Open()
+            Using cmd As New Mono.Data.Sqlite.SqliteCommand(sql, c)
+                For Each v In values
+                    cmd.Parameters.Add(New Mono.Data.Sqlite.SqliteParameter() With {.Value = v})
+                Next
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
     ' Runs SQL on a database file (reads or writes it behind the add-in's back).
     Public Function Query(db As String, sql As String) As System.Data.DataTable
         Using c As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & db)
