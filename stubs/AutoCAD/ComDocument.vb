@@ -245,20 +245,10 @@ Namespace AutoCAD
 
     ' A symbol table record seen through COM: layer, text style or line type.
     Public MustInherit Class AcadTableRecord
-        Friend ReadOnly Owner As AcadDocument
-        Friend ReadOnly Id As Autodesk.AutoCAD.DatabaseServices.ObjectId
+        Inherits AcadObject
 
         Friend Sub New(owner As AcadDocument, id As Autodesk.AutoCAD.DatabaseServices.ObjectId)
-            Me.Owner = owner
-            Me.Id = id
-        End Sub
-
-        Friend Function Change(Of T)(action As Func(Of Object, T)) As T
-            Return Com.Change(Owner.Db, Id, action)
-        End Function
-
-        Friend Sub Change(action As Action(Of Object))
-            Com.Change(Owner.Db, Id, action)
+            MyBase.New(owner, id)
         End Sub
 
         Public Property Name As String
