@@ -6,7 +6,7 @@ Partial Public Class PipelineCommands
     ''' </summary>
     <Autodesk.AutoCAD.Runtime.CommandMethod("gxff")> _
     Public Sub gxff()
-        Dim cn As System.Data.OleDb.OleDbConnection = OpenSurveyDb()
+        Dim cn As System.Data.OleDb.OleDbConnection = OpenAccessFile(SurveyDbPath)
         If cn Is Nothing Then Exit Sub
         Dim ds As New System.Data.DataSet
         Call New System.Data.OleDb.OleDbDataAdapter("select distinct mapcode from point", cn).Fill(ds)
@@ -37,7 +37,7 @@ Partial Public Class PipelineCommands
     ''' </summary>
     <Autodesk.AutoCAD.Runtime.CommandMethod("bzzsdxh")> _
     Public Sub bzzsdxh()
-        Dim cn As System.Data.OleDb.OleDbConnection = OpenSurveyDb()
+        Dim cn As System.Data.OleDb.OleDbConnection = OpenAccessFile(SurveyDbPath)
         If cn Is Nothing Then Exit Sub
         Try
             For Each s As String In New String() {"update Point set pxdh = [type] & right([Exp_No],6)", "update Point set dh = [type] & CSTR(CInt(right([Exp_No],6)))", _
@@ -74,7 +74,7 @@ Partial Public Class PipelineCommands
     ''' </summary>
     <Autodesk.AutoCAD.Runtime.CommandMethod("bzdxljm")> _
     Public Sub bzdxljm()
-        Dim cn As System.Data.OleDb.OleDbConnection = OpenSurveyDb()
+        Dim cn As System.Data.OleDb.OleDbConnection = OpenAccessFile(SurveyDbPath)
         If cn Is Nothing Then Exit Sub
         Try
             Dim pts As New System.Data.DataTable, lines As New System.Data.DataTable
@@ -111,14 +111,15 @@ Partial Public Class PipelineCommands
         Return k
     End Function
 
-    ' The project database as gxffzs opens it: ACE, then Jet; Nothing when neither opens.
-    Private Function OpenSurveyDb() As System.Data.OleDb.OleDbConnection
-        If SurveyDbPath = "" Then Return Nothing
-        Dim cn As New System.Data.OleDb.OleDbConnection("provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & SurveyDbPath)
+    ' An Access file opened as gxffzs opens the project: ACE, then Jet; Nothing when no path is given or
+    ' neither opens.
+    Friend Shared Function OpenAccessFile(path As String) As System.Data.OleDb.OleDbConnection
+        If path = "" Then Return Nothing
+        Dim cn As New System.Data.OleDb.OleDbConnection("provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & path)
         Try
             cn.Open()
         Catch
-            cn.ConnectionString = "provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & SurveyDbPath
+            cn.ConnectionString = "provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & path
             Try
                 cn.Open()
             Catch

@@ -10,27 +10,11 @@ Public Class xmsz
         "SGUnit", "TCUnit", "StartDate", "FinishDate", "Principal", "Surveyor", "Checker", "SuperUnit", "Supervisor"}
     Private hasRow As Boolean
 
-    Private Function OpenDb() As System.Data.OleDb.OleDbConnection
-        If dbSource = "" Then Return Nothing
-        Dim cn As New System.Data.OleDb.OleDbConnection("provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & dbSource)
-        Try
-            cn.Open()
-        Catch
-            cn.ConnectionString = "provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & dbSource
-            Try
-                cn.Open()
-            Catch
-                Return Nothing
-            End Try
-        End Try
-        Return cn
-    End Function
-
     Private Sub xmsz_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ProjectNameTextBox.Text = ProjectName
         Prj_NoTextBox.Text = ProjectCode
         TCUnitTextBox.Text = sunit
-        Dim cn As System.Data.OleDb.OleDbConnection = OpenDb()
+        Dim cn As System.Data.OleDb.OleDbConnection = PipelineCommands.OpenAccessFile(dbSource)
         If cn Is Nothing Then Return
         Dim dt As New System.Data.DataTable
         Dim da As New System.Data.OleDb.OleDbDataAdapter("select * from ProjectInfo", cn)
@@ -50,7 +34,7 @@ Public Class xmsz
         ProjectName = ProjectNameTextBox.Text
         ProjectCode = Prj_NoTextBox.Text
         sunit = TCUnitTextBox.Text
-        Dim cn As System.Data.OleDb.OleDbConnection = OpenDb()
+        Dim cn As System.Data.OleDb.OleDbConnection = PipelineCommands.OpenAccessFile(dbSource)
         If cn IsNot Nothing Then
             Dim sql As String
             If hasRow Then
