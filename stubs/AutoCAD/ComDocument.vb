@@ -311,46 +311,45 @@ Namespace AutoCAD
     ' A symbol table seen through COM: Item by name (case-insensitive) or by position, and Add.
     Public MustInherit Class AcadTable(Of T As AcadTableRecord)
         Friend ReadOnly Owner As AcadDocument
+        Private ReadOnly TableId As Autodesk.AutoCAD.DatabaseServices.ObjectId
+        Private ReadOnly NewRecord As Func(Of Autodesk.AutoCAD.DatabaseServices.SymbolTableRecord)
+        Private ReadOnly View As Func(Of AcadDocument, Autodesk.AutoCAD.DatabaseServices.ObjectId, T)
 
-        Friend Sub New(owner As AcadDocument)
+        Friend Sub New(owner As AcadDocument, tableId As Autodesk.AutoCAD.DatabaseServices.ObjectId, newRecord As Func(Of Autodesk.AutoCAD.DatabaseServices.SymbolTableRecord), view As Func(Of AcadDocument, Autodesk.AutoCAD.DatabaseServices.ObjectId, T))
             Me.Owner = owner
+            Me.TableId = tableId
+            Me.NewRecord = newRecord
+            Me.View = view
         End Sub
 
-        Friend MustOverride ReadOnly Property TableId As Autodesk.AutoCAD.DatabaseServices.ObjectId
-        Friend MustOverride Function NewRecord() As Autodesk.AutoCAD.DatabaseServices.SymbolTableRecord
-        Friend MustOverride Function View(id As Autodesk.AutoCAD.DatabaseServices.ObjectId) As T
-
-        Private Function Ids() As List(Of Autodesk.AutoCAD.DatabaseServices.ObjectId)
-            Dim list As New List(Of Autodesk.AutoCAD.DatabaseServices.ObjectId)
+        Private Function Records() As List(Of T)
+            Dim list As New List(Of T)
             Using tr = Owner.Db.TransactionManager.StartTransaction()
                 For Each id As Autodesk.AutoCAD.DatabaseServices.ObjectId In CType(tr.GetObject(TableId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead), Autodesk.AutoCAD.DatabaseServices.SymbolTable)
-                    list.Add(id)
+                    list.Add(View(Owner, id))
                 Next
                 tr.Commit()
             End Using
             Return list
         End Function
 
+        Private Function Find(name As String) As T
+            Return Records().FirstOrDefault(Function(v) String.Equals(v.Name, name, StringComparison.OrdinalIgnoreCase))
+        End Function
+
         Default Public ReadOnly Property Item(index As Object) As T
             Get
-                Dim list = Ids()
-                If TypeOf index Is String Then
-                    For Each id In list
-                        Dim v = View(id)
-                        If String.Equals(v.Name, CStr(index), StringComparison.OrdinalIgnoreCase) Then Return v
-                    Next
-                    Throw New System.Runtime.InteropServices.COMException("Key not found", -2145386476)
-                End If
-                Return View(list(CInt(index)))
+                If Not TypeOf index Is String Then Return Records()(CInt(index))
+                Dim v = Find(CStr(index))
+                If v Is Nothing Then Throw New System.Runtime.InteropServices.COMException("Key not found", -2145386476)
+                Return v
             End Get
         End Property
 
         ' Adding a name that exists gives the existing record.
         Public Function Add(name As String) As T
-            For Each id In Ids()
-                Dim v = View(id)
-                If String.Equals(v.Name, name, StringComparison.OrdinalIgnoreCase) Then Return v
-            Next
+            Dim v = Find(name)
+            If v IsNot Nothing Then Return v
             Using tr = Owner.Db.TransactionManager.StartTransaction()
                 Dim table As Object = tr.GetObject(TableId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite)
                 Dim rec = NewRecord()
@@ -358,7 +357,7 @@ Namespace AutoCAD
                 Dim id As Autodesk.AutoCAD.DatabaseServices.ObjectId = table.Add(rec)
                 tr.AddNewlyCreatedDBObject(rec, True)
                 tr.Commit()
-                Return View(id)
+                Return View(Owner, id)
             End Using
         End Function
     End Class
@@ -367,66 +366,24 @@ Namespace AutoCAD
         Inherits AcadTable(Of AcadLayer)
 
         Friend Sub New(owner As AcadDocument)
-            MyBase.New(owner)
+            MyBase.New(owner, owner.Db.LayerTableId, Function() New Autodesk.AutoCAD.DatabaseServices.LayerTableRecord(), Function(o, id) New AcadLayer(o, id))
         End Sub
-
-        Friend Overrides ReadOnly Property TableId As Autodesk.AutoCAD.DatabaseServices.ObjectId
-            Get
-                Return Owner.Db.LayerTableId
-            End Get
-        End Property
-
-        Friend Overrides Function NewRecord() As Autodesk.AutoCAD.DatabaseServices.SymbolTableRecord
-            Return New Autodesk.AutoCAD.DatabaseServices.LayerTableRecord()
-        End Function
-
-        Friend Overrides Function View(id As Autodesk.AutoCAD.DatabaseServices.ObjectId) As AcadLayer
-            Return New AcadLayer(Owner, id)
-        End Function
     End Class
 
     Public Class AcadTextStyles
         Inherits AcadTable(Of AcadTextStyle)
 
         Friend Sub New(owner As AcadDocument)
-            MyBase.New(owner)
+            MyBase.New(owner, owner.Db.TextStyleTableId, Function() New Autodesk.AutoCAD.DatabaseServices.TextStyleTableRecord(), Function(o, id) New AcadTextStyle(o, id))
         End Sub
-
-        Friend Overrides ReadOnly Property TableId As Autodesk.AutoCAD.DatabaseServices.ObjectId
-            Get
-                Return Owner.Db.TextStyleTableId
-            End Get
-        End Property
-
-        Friend Overrides Function NewRecord() As Autodesk.AutoCAD.DatabaseServices.SymbolTableRecord
-            Return New Autodesk.AutoCAD.DatabaseServices.TextStyleTableRecord()
-        End Function
-
-        Friend Overrides Function View(id As Autodesk.AutoCAD.DatabaseServices.ObjectId) As AcadTextStyle
-            Return New AcadTextStyle(Owner, id)
-        End Function
     End Class
 
     Public Class AcadLineTypes
         Inherits AcadTable(Of AcadLineType)
 
         Friend Sub New(owner As AcadDocument)
-            MyBase.New(owner)
+            MyBase.New(owner, owner.Db.LinetypeTableId, Function() New Autodesk.AutoCAD.DatabaseServices.LinetypeTableRecord(), Function(o, id) New AcadLineType(o, id))
         End Sub
-
-        Friend Overrides ReadOnly Property TableId As Autodesk.AutoCAD.DatabaseServices.ObjectId
-            Get
-                Return Owner.Db.LinetypeTableId
-            End Get
-        End Property
-
-        Friend Overrides Function NewRecord() As Autodesk.AutoCAD.DatabaseServices.SymbolTableRecord
-            Return New Autodesk.AutoCAD.DatabaseServices.LinetypeTableRecord()
-        End Function
-
-        Friend Overrides Function View(id As Autodesk.AutoCAD.DatabaseServices.ObjectId) As AcadLineType
-            Return New AcadLineType(Owner, id)
-        End Function
     End Class
 
 End Namespace
