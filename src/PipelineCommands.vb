@@ -13,7 +13,7 @@ Partial Public Class PipelineCommands
     Dim LicenseToken As String
     Dim randomCode As String
     Private codepath As String = "SOFTWARE\\evlavo\\gx_cad"
-    Private SoftwareInfo As String = "EvlaVo_CAD_V1.0.0.0_2016"
+    Friend SoftwareInfo As String = "EvlaVo_CAD_V1.0.0.0_2016"
     Private SurveyCode As String = ""
     Private OperatorName As String = ""
     Public SheetNumber As String = ""

@@ -35,7 +35,6 @@ Partial Class aboutme
         Me.Label2.Location = New System.Drawing.Point(12, 40)
         Me.Label2.Name = "Label2"
         Me.Label2.Size = New System.Drawing.Size(236, 20)
-        Me.Label2.Text = "EvlaVo_CAD_V1.0.0.0_2016"
         Me.Label2.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
         'Button1
