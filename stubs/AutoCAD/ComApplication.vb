@@ -52,18 +52,6 @@ Namespace AutoCAD
             End Get
         End Property
 
-        ' The add-in reaches these two through AcadApplication where it means the managed Application
-        ' (the acadApp alias is shadowed by Module1.acadapp), so they hand on to it.
-        Public Function ShowModalDialog(form As System.Windows.Forms.Form) As System.Windows.Forms.DialogResult
-            Return Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(form)
-        End Function
-
-        Public ReadOnly Property DocumentManager As Autodesk.AutoCAD.ApplicationServices.DocumentCollection
-            Get
-                Return Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager
-            End Get
-        End Property
-
         ' The stand-in draws nothing on screen: redraws and zooms change nothing.
         Public Sub Update()
         End Sub
@@ -112,65 +100,32 @@ Namespace AutoCAD
         Public ReadOnly Property Menus As New AcadPopupMenus
     End Class
 
-    ' A menu made here shows only once it is inserted in the menu bar.
     Public Class AcadPopupMenus
         Public Function Add(menuName As String) As AcadPopupMenu
-            Return New AcadPopupMenu(menuName)
+            Return New AcadPopupMenu()
         End Function
     End Class
 
-    ' A menu keeps its items (label, macro, submenu; a separator has an empty label) so they can be read back.
+    ' The host shows no menus: a menu made here is only counted in the menu bar once inserted.
     Public Class AcadPopupMenu
-        Private ReadOnly Items As New List(Of AcadPopupMenuItem)
-        Public ReadOnly Property Name As String
-
-        Friend Sub New(name As String)
-            Me.Name = name
-        End Sub
-
-        ' An index past the end appends, as in AutoCAD.
-        Private Function Put(index As Object, it As AcadPopupMenuItem) As AcadPopupMenuItem
-            Items.Insert(Math.Min(Math.Max(CInt(index), 0), Items.Count), it)
-            Return it
-        End Function
-
         Public Function AddMenuItem(index As Object, label As String, macro As String) As AcadPopupMenuItem
-            Return Put(index, New AcadPopupMenuItem(label, macro, Nothing))
+            Return New AcadPopupMenuItem()
         End Function
 
         Public Function AddSubMenu(index As Object, label As String) As AcadPopupMenu
-            Return Put(index, New AcadPopupMenuItem(label, "", New AcadPopupMenu(label))).SubMenu
+            Return New AcadPopupMenu()
         End Function
 
         Public Function AddSeparator(index As Object) As AcadPopupMenuItem
-            Return Put(index, New AcadPopupMenuItem("", "", Nothing))
+            Return New AcadPopupMenuItem()
         End Function
 
         Public Sub InsertInMenuBar(index As Object)
             AcadApplication.Bar.Insert(CInt(index), Me)
         End Sub
-
-        Default Public ReadOnly Property Item(index As Integer) As AcadPopupMenuItem
-            Get
-                Return Items(index)
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
     End Class
 
     Public Class AcadPopupMenuItem
-        Public ReadOnly Property Label As String
-        Public ReadOnly Property Macro As String
-        Public ReadOnly Property SubMenu As AcadPopupMenu
-
-        Friend Sub New(label As String, macro As String, subMenu As AcadPopupMenu)
-            Me.Label = label : Me.Macro = macro : Me.SubMenu = subMenu
-        End Sub
     End Class
 
     Public Class AcadMenuBar
@@ -180,12 +135,6 @@ Namespace AutoCAD
             Items.Remove(menu)
             Items.Insert(Math.Min(Math.Max(index, 0), Items.Count), menu)
         End Sub
-
-        Default Public ReadOnly Property Item(index As Integer) As AcadPopupMenu
-            Get
-                Return Items(index)
-            End Get
-        End Property
 
         Public ReadOnly Property Count As Integer
             Get

@@ -46,11 +46,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return Obj Is Nothing
             End Get
         End Property
-        Public ReadOnly Property IsErased As Boolean
-            Get
-                Return Obj IsNot Nothing AndAlso Obj.IsErased
-            End Get
-        End Property
         Public ReadOnly Property IsValid As Boolean
             Get
                 Return Obj IsNot Nothing AndAlso Obj.Db IsNot Nothing
@@ -401,12 +396,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             TransactionManager.TopTransaction?.AddedObject(o)
             o.OnAdded()
             Return o.ObjectId
-        End Function
-
-        Public Function GetObjectId(createIfNotFound As Boolean, objHandle As Handle, identifier As Integer) As ObjectId
-            Dim o As DBObject = Nothing
-            If Objects.TryGetValue(objHandle.Value, o) Then Return o.ObjectId
-            Throw New AcEx("eUnknownHandle")
         End Function
 
         Public Sub ReadDwgFile(fileName As String, mode As IO.FileShare, allowCPConversion As Boolean, password As String)

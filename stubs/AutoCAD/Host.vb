@@ -219,12 +219,6 @@ Namespace AcadStandIn
             Answer(f, Function() Input.ReadLine())
         End Sub
 
-        ' Answers form f from the given lines, as from typed input.
-        Public Sub Answer(f As Form, ParamArray lines As String())
-            Dim q As New Queue(Of String)(lines)
-            Answer(f, Function() If(q.Count > 0, q.Dequeue(), Nothing))
-        End Sub
-
         ' The text of a message box; Nothing for any other form.
         Public Function MessageText(f As Form) As String
             Return TryCast(Field(f, "msgbox_text"), String)

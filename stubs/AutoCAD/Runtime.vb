@@ -11,13 +11,11 @@ Namespace Autodesk.AutoCAD.Runtime
     Public Class CommandMethodAttribute
         Inherits Attribute
         Public ReadOnly Property GlobalName As String
-        Public ReadOnly Property Flags As CommandFlags
         Public Sub New(name As String)
             GlobalName = name
         End Sub
         Public Sub New(name As String, flags As CommandFlags)
             GlobalName = name
-            Me.Flags = flags
         End Sub
     End Class
 

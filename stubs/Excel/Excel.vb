@@ -45,12 +45,6 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        Public ReadOnly Property Sheets As Sheets
-            Get
-                Return New Sheets(Me)
-            End Get
-        End Property
-
         Public Sub Save()
             Using fs As New System.IO.FileStream(path, System.IO.FileMode.Create)
                 Book.Write(fs)

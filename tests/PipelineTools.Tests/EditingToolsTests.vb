@@ -1,4 +1,4 @@
-' Tests of the editing, sheet, coordinate and drawing tools (issue 10).
+' Tests of the editing, sheet, coordinate and drawing tools (管线编辑).
 Public Module EditingToolsTestData
     ' A new empty drawing made the active one, as File > New does.
     Public Sub EdNewDrawing()
@@ -62,11 +62,11 @@ Public Module EditingToolsTestData
         Dim db = NewProject()
         For Each p In {"JS1,JS,1000,2000,三通", "JS2,JS,1000,2030,直线点", "JS3,JS,1020,2030,预留口", "YS1,YS,1040,2000,雨篦", "YS2,YS,1040,2030,直线点"}
             Dim v = p.Split(","c)
-            Query(db, "INSERT INTO Point(Prj_No,DH,Exp_No,Type,ZType,X,Y,High,Feature) VALUES('" & ProjectCode & "','" & v(0) & "','" & v(1) & ProjectCode & "00000" & v(0).Substring(2) & "','" & v(1) & "','" & Getdalei(v(1)) & "'," & v(2) & "," & v(3) & ",5,'" & v(4) & "')")
+            Exec(db, "INSERT INTO Point(Prj_No,DH,Exp_No,Type,ZType,X,Y,High,Feature) VALUES(?,?,?,?,?,?,?,5,?)", ProjectCode, v(0), v(1) & ProjectCode & "00000" & v(0).Substring(2), v(1), Getdalei(v(1)), CDbl(v(2)), CDbl(v(3)), v(4))
         Next
         For Each l In {"JS1,JS2,+", "JS2,JS1,-", "JS2,JS3,+", "YS1,YS2,+"}
             Dim v = l.Split(","c)
-            Query(db, "INSERT INTO Line(qdh,zdh,Type,ZType,startx,starty,starth,endx,endy,endh,PSize,Material,FlowDir,S_Deep,E_Deep) SELECT a.DH,b.DH,a.Type,a.ZType,a.X,a.Y,a.High,b.X,b.Y,b.High,'200','PE','" & v(2) & "',1,1 FROM Point a, Point b WHERE a.DH='" & v(0) & "' AND b.DH='" & v(1) & "'")
+            Exec(db, "INSERT INTO Line(qdh,zdh,Type,ZType,startx,starty,starth,endx,endy,endh,PSize,Material,FlowDir,S_Deep,E_Deep) SELECT a.DH,b.DH,a.Type,a.ZType,a.X,a.Y,a.High,b.X,b.Y,b.High,'200','PE',?,1,1 FROM Point a, Point b WHERE a.DH=? AND b.DH=?", v(2), v(0), v(1))
         Next
         Return db
     End Function

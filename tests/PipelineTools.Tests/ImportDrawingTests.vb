@@ -1,4 +1,4 @@
-' Data import and automatic drawing (issue 8): gxsjdr, gxsjdrj, clsjdr, gxct, clzdh, clzgc, zjgxtc, hzgx, hzgx1, hzlg, clljgx.
+' Tests of data import and automatic drawing: gxsjdr, gxsjdrj, clsjdr, gxct, clzdh, clzgc, zjgxtc, hzgx, hzgx1, hzlg, clljgx.
 Public Module ImportTestData
     Private ReadOnly Common As String() = {"管线点号", "连接点号", "管线种类", "特征", "附属物", "材质", "管径", "埋深", "埋设方式",
         "埋设日期", "探查日期", "探查方法", "权属单位", "所属道路", "使用状态", "管线位置", "备注", "井深", "井盖尺寸", "井盖形状",

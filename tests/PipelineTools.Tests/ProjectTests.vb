@@ -1,4 +1,4 @@
-' Issue 7: the project, licence and help commands, and the test commands.
+' Tests of the project, licence and help commands (xjxm, dkxm, gxzc, xtzc, xmsz, hbxm, ctsz, aboutme) and the test commands (hello, ABY, ABY1).
 Public Class ProjectTests
     Private Const Refusal As String = "KEY管线成图系统需要授权加密锁开启"
 
@@ -92,7 +92,7 @@ Public Class ProjectTests
         Dim shown As String = Nothing
         Host.DialogHandler = Function(f)
                                  shown = f.Controls.Find("Label2", True)(0).Text
-                                 Host.Answer(f, "OK")
+                                 f.DialogResult = System.Windows.Forms.DialogResult.OK
                                  Return True
                              End Function
         Try

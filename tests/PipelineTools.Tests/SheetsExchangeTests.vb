@@ -1,4 +1,4 @@
-' Map sheets, result drawings, cross-sections and exchange files (issue 12).
+' Tests of map sheets, result drawings, cross-sections and exchange files.
 Public Class SheetsExchangeTests
 
     <Fact>
