@@ -34,7 +34,7 @@ Public Class PaletteControl
             c.Name = Entries(i, 0)
             c.Text = Entries(i, 0)
             c.Tag = Entries(i, 1)
-            c.Width = 160
+            c.Width = 150
             FlowLayoutPanel1.Controls.Add(c)
         Next
     End Sub

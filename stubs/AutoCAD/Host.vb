@@ -1,7 +1,7 @@
 ' Part of the AutoCAD stand-in (host program): stands in for AutoCAD's command line. acad.exe <add-in.dll>
 ' loads the add-in as NETLOAD does (its <CommandMethod>s, its IExtensionApplication), then runs the typed lines
 ' as commands. Modal forms shown while the add-in's code runs are printed and answered from the input lines
-' (or by DialogHandler in tests).
+' (or by DialogHandler in tests); lines that start with "@" reach the open palettes and modeless forms (see Act).
 
 Namespace AcadStandIn
 
@@ -125,7 +125,12 @@ Namespace AcadStandIn
         End Sub
 
         ' Space and Enter end a word, as on AutoCAD's command line; "_" and "." before a name are dropped.
+        ' A line that starts with "@" acts on an open form or palette (see Act).
         Private Sub Run(text As String)
+            If text.TrimStart().StartsWith("@") Then
+                Execute(Sub() Act(text.Trim()))
+                Return
+            End If
             Dim words = text.Split({" "c, ControlChars.Tab, ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
             Dim i = 0
             Do While i < words.Length AndAlso Not quitting
@@ -138,6 +143,10 @@ Namespace AcadStandIn
                     Exit Do
                 ElseIf name.ToUpper() = "QUIT" Then
                     Quit()
+                ElseIf name.ToUpper() = "CLAYER" Then
+                    Dim layer = If(i < words.Length, words(i), Ask("Enter new value for CLAYER"))
+                    i += 1
+                    If layer IsNot Nothing Then Execute(Sub() SetLayer(layer.Trim()))
                 ElseIf AcadCommands.Contains(name) Then
                     Dim args As New List(Of String)
                     Do While i < words.Length AndAlso Not IsCommand(words(i))
@@ -184,6 +193,90 @@ Namespace AcadStandIn
                         doc.Rename(path.Trim())
                         Output.WriteLine("Saved " & path.Trim())
                     End Sub)
+        End Sub
+
+        ' The system variable CLAYER: an existing layer becomes the current one.
+        Private Sub SetLayer(name As String)
+            Dim db = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database
+            If db.Layers.Has(name) Then db.Clayer = db.Layers(name) Else Output.WriteLine("No layer " & name)
+        End Sub
+
+        ' Does to an open form or palette control what a user's mouse and keys do: @click FORM/NAME, @set FORM/NAME=VALUE,
+        ' @prop FORM/PROPERTY=VALUE, @dots FORM/PROPERTY, @dblclick FORM/LIST=ITEM, @rclick FORM/LIST=ITEM, @close FORM.
+        Private Sub Act(line As String)
+            Dim verb = line.Split(" "c)(0).ToUpper()
+            Dim rest = line.Substring(verb.Length).Trim()
+            Dim eq = rest.IndexOf("="c)
+            Dim value = If(eq < 0, "", rest.Substring(eq + 1))
+            If eq >= 0 Then rest = rest.Substring(0, eq)
+            Dim formName = rest.Split("/"c)(0)
+            Dim name = rest.Substring(Math.Min(formName.Length + 1, rest.Length))
+            Dim root = Window(formName)
+            Dim target As Object = root
+            If root Is Nothing Then
+                Output.WriteLine("No open form " & formName)
+                Return
+            ElseIf verb = "@CLICK" Then
+                target = Items(root).FirstOrDefault(Function(x) x.Name = name OrElse x.Text = name)
+            ElseIf verb = "@PROP" OrElse verb = "@DOTS" Then
+                target = All(root).OfType(Of PropertyGrid)().Select(Function(g) CType(Field(g, "root_grid_item"), GridItem)).Where(Function(g) g IsNot Nothing).
+                    SelectMany(AddressOf GridItems).FirstOrDefault(Function(g) g.PropertyDescriptor IsNot Nothing AndAlso (g.PropertyDescriptor.Name = name OrElse g.Label = name))
+            ElseIf verb = "@SET" OrElse verb = "@DBLCLICK" OrElse verb = "@RCLICK" Then
+                target = If(Find(root, name), Items(root).OfType(Of ToolStripControlHost)().FirstOrDefault(Function(h) h.Name = name)?.Control)
+            End If
+            If target Is Nothing Then
+                Output.WriteLine("No control " & name)
+            ElseIf verb = "@CLOSE" Then
+                root.FindForm().Close()
+            ElseIf verb = "@CLICK" Then
+                If TypeOf target Is ToolStripSplitButton Then target.PerformButtonClick() Else target.PerformClick()
+            ElseIf verb = "@SET" Then
+                SetValue(target, value)
+                If TypeOf target Is ComboBox Then Raise(target, "OnSelectionChangeCommitted", EventArgs.Empty)
+            ElseIf verb = "@PROP" Then
+                Dim err As String = Nothing
+                If Not target.SetValue(value, err) Then Output.WriteLine(If(err, name & " is read-only"))
+            ElseIf verb = "@DOTS" Then
+                target.EditValue(Field(Field(target, "property_grid"), "property_grid_view"))
+            ElseIf verb = "@DBLCLICK" OrElse verb = "@RCLICK" Then
+                SetValue(target, value)
+                If target.SelectedIndex < 0 Then
+                    Output.WriteLine("No item " & value)
+                    Return
+                End If
+                Dim r As Drawing.Rectangle = target.GetItemRectangle(target.SelectedIndex)
+                Dim e As New MouseEventArgs(If(verb = "@RCLICK", MouseButtons.Right, MouseButtons.Left), If(verb = "@RCLICK", 1, 2), r.X + r.Width \ 2, r.Y + r.Height \ 2, 0)
+                If verb = "@RCLICK" Then Raise(target, "OnMouseDown", e) Else Raise(target, "OnDoubleClick", e)
+            Else
+                Output.WriteLine("Unknown command """ & verb & """.")
+            End If
+        End Sub
+
+        ' An open form by Name or Text, else a control on an open palette by Name or type name.
+        Private Function Window(name As String) As Control
+            Dim forms = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible).ToList()
+            Return If(forms.LastOrDefault(Function(f) f.Name = name OrElse f.Text = name), forms.SelectMany(Function(f) f.Controls.Cast(Of Control)()).LastOrDefault(Function(c) c.Name = name OrElse c.GetType().Name = name))
+        End Function
+
+        Private Function All(parent As Control) As IEnumerable(Of Control)
+            Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(All(c)))
+        End Function
+
+        ' The buttons of a form or palette control, and the tool-strip items (tool bars, drop-downs, context menus) its
+        ' designer declares.
+        Private Function Items(root As Control) As IEnumerable(Of Object)
+            Return All(root).OfType(Of Button)().Cast(Of Object)().Concat({root}.Concat(All(root)).SelectMany(Function(c) c.GetType().GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Select(Function(fi) fi.GetValue(c))).OfType(Of ToolStripItem)())
+        End Function
+
+        ' The rows of a property grid below item: its categories and their properties (Mono's GridEntry, the context the
+        ' grid gives converters and editors).
+        Private Function GridItems(item As GridItem) As IEnumerable(Of GridItem)
+            Return item.GridItems.Cast(Of GridItem)().SelectMany(Function(g) {g}.Concat(GridItems(g)))
+        End Function
+
+        ' Raises a control's event through its protected On... method, as the control does for a user's action.
+        Private Sub Raise(c As Control, method As String, e As EventArgs)
+            c.GetType().GetMethod(method, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, {e})
         End Sub
 
         ' A timer on this thread ticks inside the message loop of any modal form and answers the topmost one;
@@ -310,7 +403,7 @@ Namespace AcadStandIn
         End Function
 
         ' An unnamed control (as in InputBox) goes by its type name, e.g. TextBox=3.
-        Private Function Find(f As Form, name As String) As Control
+        Private Function Find(f As Control, name As String) As Control
             If name = "" Then Return Nothing
             Return If(f.Controls.Find(name, True).FirstOrDefault(), Inputs(f).FirstOrDefault(Function(c) c.Name = "" AndAlso c.GetType().Name.Equals(name, StringComparison.OrdinalIgnoreCase)))
         End Function
