@@ -32,17 +32,30 @@ Partial Public Class PipelineCommands
     End Sub
 
     ''' <summary>
-    ''' 管线点线正式编号: the numbers rktokey builds (PipelineCommands.38.vb), on the open project:
-    ''' Point pxdh/dh, Line qdh/zdh/pxdh/Gxbh, Lno as the GXLine classes build it, Gxzsbh = Lno.
+    ''' 管线点线正式编号, on the open project: Point Exp_No from DH as zshtoybh builds it
+    ''' (PipelineCommands.23.vb), Line S_Point/E_Point from the Exp_No of its qdh/zdh points, Gxbh,
+    ''' Lno as the GXLine classes build it, Gxzsbh = Lno. DH, qdh, zdh and Pxdh stay.
     ''' </summary>
     <Autodesk.AutoCAD.Runtime.CommandMethod("bzzsdxh")> _
     Public Sub bzzsdxh()
         Dim cn As System.Data.OleDb.OleDbConnection = OpenAccessFile(SurveyDbPath)
         If cn Is Nothing Then Exit Sub
         Try
-            For Each s As String In New String() {"update Point set pxdh = [type] & right([Exp_No],6)", "update Point set dh = [type] & CSTR(CInt(right([Exp_No],6)))", _
-                "update line,point set line.qdh = point.dh where line.S_Point =point.Exp_no", "update line,point set line.zdh = point.dh where line.E_Point =point.Exp_no", _
-                "update line,point set line.pxdh = point.pxdh where line.S_Point =point.Exp_no", "update line set Gxbh = [qdh] & [zdh]"}
+            ' Exp_No = the first two characters of DH, ProjectCode, the number after them as six
+            ' digits ("JS12" gives "JS2016B00801000012"); a DH whose tail is not a number gets none.
+            Dim pts As New System.Data.DataTable
+            Call New System.Data.OleDb.OleDbDataAdapter("select ID,DH from Point", cn).Fill(pts)
+            For Each r As System.Data.DataRow In pts.Rows
+                Dim dh As String = r("DH").ToString
+                If IsNumeric(Mid(dh, 3)) Then
+                    Dim cmd As New System.Data.OleDb.OleDbCommand("update Point set Exp_No = ? where ID = ?", cn)
+                    cmd.Parameters.AddWithValue("@Exp_No", Left(dh, 2) & ProjectCode & CLng(Mid(dh, 3)).ToString("000000"))
+                    cmd.Parameters.AddWithValue("@ID", r("ID"))
+                    cmd.ExecuteNonQuery()
+                End If
+            Next
+            For Each s As String In New String() {"update line,point set line.S_Point = point.Exp_No where line.qdh =point.dh", _
+                "update line,point set line.E_Point = point.Exp_No where line.zdh =point.dh", "update line set Gxbh = [qdh] & [zdh]"}
                 Call New System.Data.OleDb.OleDbCommand(s, cn).ExecuteNonQuery()
             Next
             ' Lno = Type & Prj_No & the last six characters of S_Point and of E_Point, only when both
@@ -68,9 +81,8 @@ Partial Public Class PipelineCommands
     End Sub
 
     ''' <summary>
-    ''' 管线点线连接码: gxct reads ljm as a whole number (序号) into each entity. Points joined by
-    ''' lines (S_Point/E_Point = Exp_No) form one network; its points and lines share the network's
-    ''' number, counted 1, 2, ... in order of point ID.
+    ''' 管线点线连接码: gxct reads ljm as a whole number (序号) into each entity: Point rows are
+    ''' numbered 1, 2, ... and Line rows 1, 2, ..., each in order of ID.
     ''' </summary>
     <Autodesk.AutoCAD.Runtime.CommandMethod("bzdxljm")> _
     Public Sub bzdxljm()
@@ -78,19 +90,12 @@ Partial Public Class PipelineCommands
         If cn Is Nothing Then Exit Sub
         Try
             Dim pts As New System.Data.DataTable, lines As New System.Data.DataTable
-            Call New System.Data.OleDb.OleDbDataAdapter("select ID,Exp_No from Point order by ID", cn).Fill(pts)
-            Call New System.Data.OleDb.OleDbDataAdapter("select ID,S_Point,E_Point from Line order by ID", cn).Fill(lines)
-            Dim up As New System.Collections.Generic.Dictionary(Of String, String)(System.StringComparer.OrdinalIgnoreCase)
-            Dim num As New System.Collections.Generic.Dictionary(Of String, Long)(System.StringComparer.OrdinalIgnoreCase)
-            For Each r As System.Data.DataRow In lines.Rows
-                up(LjmRoot(up, r("S_Point").ToString)) = LjmRoot(up, r("E_Point").ToString)
-            Next
+            Call New System.Data.OleDb.OleDbDataAdapter("select ID from Point order by ID", cn).Fill(pts)
+            Call New System.Data.OleDb.OleDbDataAdapter("select ID from Line order by ID", cn).Fill(lines)
             For Each t As System.Data.DataTable In New System.Data.DataTable() {pts, lines}
                 For Each r As System.Data.DataRow In t.Rows
-                    Dim k As String = LjmRoot(up, r(1).ToString)
-                    If Not num.ContainsKey(k) Then num(k) = num.Count + 1
                     Dim cmd As New System.Data.OleDb.OleDbCommand("update " & If(t Is pts, "Point", "Line") & " set ljm = ? where ID = ?", cn)
-                    cmd.Parameters.AddWithValue("@ljm", num(k))
+                    cmd.Parameters.AddWithValue("@ljm", t.Rows.IndexOf(r) + 1)
                     cmd.Parameters.AddWithValue("@ID", r("ID"))
                     cmd.ExecuteNonQuery()
                 Next
@@ -102,14 +107,6 @@ Partial Public Class PipelineCommands
             cn.Close()
         End Try
     End Sub
-
-    Private Shared Function LjmRoot(ByVal up As System.Collections.Generic.Dictionary(Of String, String), ByVal k As String) As String
-        If Not up.ContainsKey(k) Then up(k) = k
-        Do While up(k) <> k
-            k = up(k)
-        Loop
-        Return k
-    End Function
 
     ' An Access file opened as gxffzs opens the project: ACE, then Jet; Nothing when no path is given or
     ' neither opens.

@@ -195,19 +195,31 @@ Public Class SheetsExchangeTests
         Assert.Equal(86100.0, CDbl(l("starty")))
     End Sub
 
+    ' On an imported project (DH, qdh, zdh filled; Exp_No, S_Point, E_Point empty).
     <Fact>
     Public Sub BzzsdxhGivesFormalNumbersAndBzdxljmConnectionCodes()
-        Dim db = SheetsExchangeData.SxProject()
-        Exec(db, "insert into Point(Exp_No,Type,X,Y) values('YS000099','YS',9900,86450)")
-        Assert.Contains("[MsgBox] 管线点线正式编号完毕", Run("_bzzsdxh ", ""))
-        Assert.Equal("JS2", Query(db, "select dh from Point where Exp_No='JS000002'").Rows(0)(0))
-        Assert.Equal("JS000002", Query(db, "select pxdh from Point where Exp_No='JS000002'").Rows(0)(0))
-        Dim l = Query(db, "select qdh,zdh,Gxbh,Lno,Gxzsbh from Line where S_Point='JS000002'").Rows(0)
-        Assert.Equal({"JS2", "JS3", "JS2JS3", "JSP1000002000003", "JSP1000002000003"}, l.ItemArray.Select(Function(v) v.ToString()).ToArray())
-        Assert.Contains("[MsgBox] 管线点线连接码完毕", Run("_bzdxljm ", ""))
-        ' Two networks (JS, YS) and a point joined to nothing.
-        Assert.Equal({"1", "1", "1", "2", "2", "3"}, Query(db, "select ljm from Point order by ID").Rows.Cast(Of System.Data.DataRow).Select(Function(r) r(0).ToString()).ToArray())
-        Assert.Equal({"1", "1", "2"}, Query(db, "select ljm from Line order by ID").Rows.Cast(Of System.Data.DataRow).Select(Function(r) r(0).ToString()).ToArray())
+        Dim code = ProjectCode
+        ProjectCode = "2016B00801"
+        Try
+            Dim db = ImportedProject()
+            Exec(db, "insert into Point(DH,Pxdh,Type) values('JS3-1','JS00003-1','JS')")
+            Assert.Contains("[MsgBox] 管线点线正式编号完毕", Run("_bzzsdxh ", ""))
+            Dim p = Query(db, "select DH,Pxdh,Exp_No from Point where DH='JS2'").Rows(0)
+            Assert.Equal({"JS2", "JS00002", "JS2016B00801000002"}, p.ItemArray.Select(Function(v) v.ToString()).ToArray())
+            ' A DH whose tail is not a number gets no formal number.
+            Assert.True(IsDBNull(Query(db, "select Exp_No from Point where DH='JS3-1'").Rows(0)(0)))
+            Dim l = Query(db, "select qdh,zdh,S_Point,E_Point,Gxbh,Lno,Gxzsbh from Line where qdh='JS2' and zdh='JS3'").Rows(0)
+            Assert.Equal({"JS2", "JS3", "JS2016B00801000002", "JS2016B00801000003", "JS2JS3", "JS2016B00801000002000003", "JS2016B00801000002000003"}, l.ItemArray.Select(Function(v) v.ToString()).ToArray())
+            ' Every line meets its two points.
+            Assert.Equal(8L, Query(db, "select count(*) from Line where S_Point in (select Exp_No from Point) and E_Point in (select Exp_No from Point)").Rows(0)(0))
+            Assert.Contains("[MsgBox] 管线点线连接码完毕", Run("_bzdxljm ", ""))
+            ' Each table's rows are numbered in ID order.
+            Dim serial = Enumerable.Range(1, 8).Select(Function(i) i.ToString()).ToArray()
+            Assert.Equal(serial, ColumnOf(Query(db, "select ljm from Point order by ID"), "ljm"))
+            Assert.Equal(serial, ColumnOf(Query(db, "select ljm from Line order by ID"), "ljm"))
+        Finally
+            ProjectCode = code
+        End Try
     End Sub
 
     <Fact>
