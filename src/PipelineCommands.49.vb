@@ -7,7 +7,7 @@ Partial Public Class PipelineCommands
     <Autodesk.AutoCAD.Runtime.CommandMethod("gxff")> _
     Public Sub gxff()
         Dim cn As System.Data.OleDb.OleDbConnection = OpenAccessFile(SurveyDbPath)
-        If cn Is Nothing Then Exit Sub
+        If cn Is Nothing Then MsgBox("没有连接数据库!") : Exit Sub
         Dim ds As New System.Data.DataSet
         Call New System.Data.OleDb.OleDbDataAdapter("select distinct mapcode from point", cn).Fill(ds)
         cn.Close()
@@ -39,7 +39,7 @@ Partial Public Class PipelineCommands
     <Autodesk.AutoCAD.Runtime.CommandMethod("bzzsdxh")> _
     Public Sub bzzsdxh()
         Dim cn As System.Data.OleDb.OleDbConnection = OpenAccessFile(SurveyDbPath)
-        If cn Is Nothing Then Exit Sub
+        If cn Is Nothing Then MsgBox("没有连接数据库!") : Exit Sub
         Try
             ' Exp_No = the first two characters of DH, ProjectCode, the number after them as six
             ' digits ("JS12" gives "JS2016B00801000012"); a DH whose tail is not a number gets none.
@@ -87,7 +87,7 @@ Partial Public Class PipelineCommands
     <Autodesk.AutoCAD.Runtime.CommandMethod("bzdxljm")> _
     Public Sub bzdxljm()
         Dim cn As System.Data.OleDb.OleDbConnection = OpenAccessFile(SurveyDbPath)
-        If cn Is Nothing Then Exit Sub
+        If cn Is Nothing Then MsgBox("没有连接数据库!") : Exit Sub
         Try
             Dim pts As New System.Data.DataTable, lines As New System.Data.DataTable
             Call New System.Data.OleDb.OleDbDataAdapter("select ID from Point order by ID", cn).Fill(pts)

@@ -3,6 +3,8 @@ Public Class SheetsExchangeTests
 
     <Fact>
     Public Sub GxffThenGxffzsWriteAndFinishEachSheet()
+        SurveyDbPath = ""
+        Assert.Contains("[MsgBox] 没有连接数据库!", Run("_gxff ", ""))
         SheetsExchangeData.SxProject()
         Run("_gxct ", "")
         Dim o = Run("_gxff _gxffzs ")
@@ -201,6 +203,9 @@ Public Class SheetsExchangeTests
         Dim code = ProjectCode
         ProjectCode = "2016B00801"
         Try
+            SurveyDbPath = ""
+            Assert.Contains("[MsgBox] 没有连接数据库!", Run("_bzzsdxh ", ""))
+            Assert.Contains("[MsgBox] 没有连接数据库!", Run("_bzdxljm ", ""))
             Dim db = ImportedProject()
             Exec(db, "insert into Point(DH,Pxdh,Type) values('JS3-1','JS00003-1','JS')")
             Assert.Contains("[MsgBox] 管线点线正式编号完毕", Run("_bzzsdxh ", ""))
