@@ -10,23 +10,9 @@ Public Class dmtPointInfo
     Public zilei As String
 End Class
 
+' GetIntersection keeps a crossing's DB Y in x and its DB X in y, and picks the order by the section's DB X:
+' the X orders compare y, the Y orders x.
 Public Class PointXCompare
-    Implements System.Collections.Generic.IComparer(Of dmtPointInfo)
-
-    Public Function Compare(a As dmtPointInfo, b As dmtPointInfo) As Integer Implements System.Collections.Generic.IComparer(Of dmtPointInfo).Compare
-        Return a.x.CompareTo(b.x)
-    End Function
-End Class
-
-Public Class PointXCompareDesc
-    Implements System.Collections.Generic.IComparer(Of dmtPointInfo)
-
-    Public Function Compare(a As dmtPointInfo, b As dmtPointInfo) As Integer Implements System.Collections.Generic.IComparer(Of dmtPointInfo).Compare
-        Return b.x.CompareTo(a.x)
-    End Function
-End Class
-
-Public Class PointYCompare
     Implements System.Collections.Generic.IComparer(Of dmtPointInfo)
 
     Public Function Compare(a As dmtPointInfo, b As dmtPointInfo) As Integer Implements System.Collections.Generic.IComparer(Of dmtPointInfo).Compare
@@ -34,11 +20,27 @@ Public Class PointYCompare
     End Function
 End Class
 
-Public Class PointYCompareDesc
+Public Class PointXCompareDesc
     Implements System.Collections.Generic.IComparer(Of dmtPointInfo)
 
     Public Function Compare(a As dmtPointInfo, b As dmtPointInfo) As Integer Implements System.Collections.Generic.IComparer(Of dmtPointInfo).Compare
         Return b.y.CompareTo(a.y)
+    End Function
+End Class
+
+Public Class PointYCompare
+    Implements System.Collections.Generic.IComparer(Of dmtPointInfo)
+
+    Public Function Compare(a As dmtPointInfo, b As dmtPointInfo) As Integer Implements System.Collections.Generic.IComparer(Of dmtPointInfo).Compare
+        Return a.x.CompareTo(b.x)
+    End Function
+End Class
+
+Public Class PointYCompareDesc
+    Implements System.Collections.Generic.IComparer(Of dmtPointInfo)
+
+    Public Function Compare(a As dmtPointInfo, b As dmtPointInfo) As Integer Implements System.Collections.Generic.IComparer(Of dmtPointInfo).Compare
+        Return b.x.CompareTo(a.x)
     End Function
 End Class
 

@@ -113,6 +113,16 @@ Public Class SheetsExchangeTests
         Assert.Contains("给水", t)
         Assert.Contains("雨水", t)
         sheet.Close(False)
+        ' Drawn north to south over the drawn network (gxct loads BLOCK.dwg): the crossings come from the
+        ' section's start, YS 50 m from it and JS 100 m further; the ruler's blocks BC are drawn from 8 m up.
+        sheet = app.Documents.Add()
+        Run("_gxct ", "")
+        Run("_hdm ", "rulerBottomTextBox=8", "OK", "86200,9850", "86200,9650", "87000,9000")
+        t = SheetsExchangeData.SxTexts(sheet)
+        Assert.Contains("50", t)
+        Assert.DoesNotContain("150", t)
+        Assert.Contains("BC", SheetsExchangeData.SxEntities(Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database).OfType(Of Autodesk.AutoCAD.DatabaseServices.BlockReference).Select(Function(b) b.Name))
+        sheet.Close(False)
         ' Without both switches the command ends after the dialog.
         sheet = app.Documents.Add()
         Run("_hdm ", "IsCrossingEnabledCheckBox=False", "OK")
