@@ -375,6 +375,8 @@ Partial Public Class PipelineCommands
                 SecondPalette = New PaletteSet("管线检查错误")
 
                 SecondPalette.Add("", errfrm1)
+                errfrm1.ComboBox1.Text = DuplicateCheckText
+                errfrm1.ComboBox1_SelectionChangeCommitted(New Object, New System.EventArgs)
 
                 SecondPalette.Visible = True
                 SecondPalette.Size = New System.Drawing.Size(180, 600)

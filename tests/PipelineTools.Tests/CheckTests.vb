@@ -174,12 +174,17 @@ Public Class CheckTests
         End Try
     End Sub
 
-    ' jcck shows and hides the palette that the checks refresh (Module1.errfrm1).
+    ' jcck shows and hides the palette that the checks refresh (Module1.errfrm1); a palette it makes anew
+    ' lists what err holds now.
     <Fact>
     Public Sub JcckTogglesThePaletteTheChecksRefresh()
         Dim db = ChkProject()
         Exec(db, "delete from Line where qdh='JS3'")
+        Run("_wfjljc ")
+        SecondPalette.Visible = False
+        SecondPalette = Nothing
         Run("_qcsycwb _jcck ")
+        Assert.Empty(ChkShown())
         Assert.True(SecondPalette.Visible)
         Run("_wfjljc ")
         Assert.Equal({"001,JS2,JS3,少往返记录"}, ChkShown())
