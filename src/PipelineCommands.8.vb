@@ -201,14 +201,12 @@ Partial Public Class PipelineCommands
                 Try
                     Try
                         dh = zdjcds.Tables(0).Rows(i)("dh").ToString
-                        ' If any of y, x or h is null, all three are 0, not the previous row's
-                        ' values. The block and label are then placed there.
+                        ' y, x and h each come from the row, 0 where it is null, not the previous
+                        ' row's value. The block and label are then placed there.
                         y = 0 : x = 0 : h = 0
-                        If Not IsDBNull(zdjcds.Tables(0).Rows(i)("y")) And Not IsDBNull(zdjcds.Tables(0).Rows(i)("x")) And Not IsDBNull(zdjcds.Tables(0).Rows(i)("h")) Then
-                            y = zdjcds.Tables(0).Rows(i)("y")
-                            x = zdjcds.Tables(0).Rows(i)("x")
-                            h = zdjcds.Tables(0).Rows(i)("h")
-                        End If
+                        If Not IsDBNull(zdjcds.Tables(0).Rows(i)("y")) Then y = zdjcds.Tables(0).Rows(i)("y")
+                        If Not IsDBNull(zdjcds.Tables(0).Rows(i)("x")) Then x = zdjcds.Tables(0).Rows(i)("x")
+                        If Not IsDBNull(zdjcds.Tables(0).Rows(i)("h")) Then h = zdjcds.Tables(0).Rows(i)("h")
                         zbs = y & "," & x & "," & h
                         ys = ys + 1
                         PrintLine(1, ys & " 点号 " & dh & " -> " & zbs & " 坐标重复点号")

@@ -128,13 +128,14 @@ Public Class CheckTests
     End Sub
 
     ' A point number stored twice in ZB gets a C_TGKZD block and a "<dh>_重号" text where each of its rows lies;
-    ' a row with no coordinates is marked at 0,0,0, not at the previous row's place.
+    ' a row with no coordinates is marked at 0,0,0, not at the previous row's place; a row without H at its X and Y.
     <Fact>
     Public Sub SjcfjcMarksEachDuplicateControlPoint()
         Dim db = ChkProject()
-        Exec(db, "insert into ZB(DH,X,Y,H) values('K7',3000,4000,5),('K7',null,null,null),('K8',1,2,3)")
+        Exec(db, "insert into ZB(DH,X,Y,H) values('K7',3000,4000,5),('K7',null,null,null),('K7',6000,7000,null),('K8',1,2,3)")
         Run("_sjcfjc ")
-        Assert.Equal({New Autodesk.AutoCAD.Geometry.Point3d(4000, 3000, 5), New Autodesk.AutoCAD.Geometry.Point3d(0, 0, 0)}, ChkTexts("K7_重号"))
+        Assert.Equal({New Autodesk.AutoCAD.Geometry.Point3d(4000, 3000, 5), New Autodesk.AutoCAD.Geometry.Point3d(0, 0, 0), New Autodesk.AutoCAD.Geometry.Point3d(7000, 6000, 0)}, ChkTexts("K7_重号"))
+        Assert.Equal({"001,K7,,4000,3000,5", "002,K7,,0,0,0", "003,K7,,7000,6000,0"}, ChkFindings("重复数据"))
         Assert.Empty(ChkTexts("K8_重号"))
     End Sub
 
