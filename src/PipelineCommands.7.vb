@@ -185,9 +185,10 @@ Partial Public Class PipelineCommands
 
                     End Try
                     qdh = ws_gs.GetRow(i).GetCell(9, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
-                    ' The sentinel stands for "no date". It survives when the cell is neither a
-                    ' date cell nor text that parses as a date. The updates at the end of the
-                    ' method turn it into NULL, so they must run after every sheet is imported.
+                    ' The sentinel stands for "no date"; a blank cell (no date, no text) is given its date,
+                    ' Date.MaxValue. It survives when the cell is neither a date cell nor text that parses
+                    ' as a date. The updates at the end of the method turn it into NULL, so they must run
+                    ' after every sheet is imported.
                     mdate = "9999/12/31"
                     Try
                         ' ToLongDateString formats with the current culture, so the stored text
@@ -200,7 +201,7 @@ Partial Public Class PipelineCommands
                         Try
                             mdate = ws_gs.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                             Dim da As Date
-                            da = Convert.ToDateTime(mdate)
+                            da = If(mdate = "", Date.MaxValue, Convert.ToDateTime(mdate))
                             mdate = da.ToLongDateString
                         Catch
 
@@ -344,7 +345,7 @@ Partial Public Class PipelineCommands
                         Try
                             mdate = ws_mq.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                             Dim da As Date
-                            da = Convert.ToDateTime(mdate)
+                            da = If(mdate = "", Date.MaxValue, Convert.ToDateTime(mdate))
                             mdate = da.ToLongDateString
                         Catch
 
@@ -469,7 +470,7 @@ Partial Public Class PipelineCommands
                         Try
                             mdate = ws_ps.GetRow(i).GetCell(11, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                             Dim da As Date
-                            da = Convert.ToDateTime(mdate)
+                            da = If(mdate = "", Date.MaxValue, Convert.ToDateTime(mdate))
                             mdate = da.ToLongDateString
                         Catch
 
@@ -618,7 +619,7 @@ Partial Public Class PipelineCommands
                         Try
                             mdate = ws_dx.GetRow(i).GetCell(13, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                             Dim da As Date
-                            da = Convert.ToDateTime(mdate)
+                            da = If(mdate = "", Date.MaxValue, Convert.ToDateTime(mdate))
                             mdate = da.ToLongDateString
                         Catch
 
@@ -767,7 +768,7 @@ Partial Public Class PipelineCommands
                         Try
                             mdate = ws_dl.GetRow(i).GetCell(14, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                             Dim da As Date
-                            da = Convert.ToDateTime(mdate)
+                            da = If(mdate = "", Date.MaxValue, Convert.ToDateTime(mdate))
                             mdate = da.ToLongDateString
                         Catch
 
@@ -883,7 +884,7 @@ Partial Public Class PipelineCommands
                         Try
                             mdate = ws_gy.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                             Dim da As Date
-                            da = Convert.ToDateTime(mdate)
+                            da = If(mdate = "", Date.MaxValue, Convert.ToDateTime(mdate))
                             mdate = da.ToLongDateString
                         Catch
 

@@ -172,7 +172,8 @@ Public Class ImportDrawingTests
         s("给水") = New String()() {head, New String() {"J1", "J2", "测绘院", "铸铁", "200", "直埋", "", "阀门", "1.2", "", "2010-05-01", ""},
                            New String() {"J2", "J1", "测绘院", "铸铁", "200", "直埋", "三通", "", "约1米", "", "2010-05-02", ""},
                            New String() {"", "J3", "测绘院", "铸铁", "150", "直埋", "三通", "", "1.3", "", "2010-05-02", ""}}
-        s("煤气") = New String()() {head, New String() {"R1", "R2", "燃气公司", "钢", "100", "直埋", "", "", "0.9", "", "2011-06-01", ""}}
+        ' R1's date cell is blank: stored as null.
+        s("煤气") = New String()() {head, New String() {"R1", "R2", "燃气公司", "钢", "100", "直埋", "", "", "0.9", ""}}
         Dim out = Run("_gxsjdrj ", SurveyXls(s), "")
         Assert.Contains("完毕！", out)
         Dim pts = Query(db, "select DH,Type,ZType,Subsid,cast(MDate as text) as d from Point order by ID")
@@ -181,6 +182,7 @@ Public Class ImportDrawingTests
         Assert.Equal({"GS", "GS", "RQ"}, ColumnOf(pts, "ZType"))
         Assert.Equal("阀门", pts.Rows(0)("Subsid"))
         Assert.Equal(New Date(2010, 5, 1).ToLongDateString(), pts.Rows(0)("d"))
+        Assert.True(IsDBNull(pts.Rows(2)("d")))
         Dim lines = Query(db, "select qdh || '-' || zdh || FlowDir as seg, S_Deep from Line order by ID")
         Assert.Equal({"J1-J2+", "J2-J1+", "J2-J3-", "R1-R2+"}, ColumnOf(lines, "seg"))
         Assert.Equal(-99.0, CDbl(lines.Rows(1)("S_Deep")))
