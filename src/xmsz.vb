@@ -2,7 +2,8 @@
 ''' Project settings (xmsz): the ProjectInfo row of the project database at dbSource, and the
 ''' globals that new rows are stamped with: ProjectCode (Prj_No), sunit (TCUnit, the survey unit)
 ''' and ProjectName, which ProjectInfo has no column for. With no database only the globals are
-''' set. The command shows the form modeless, so its buttons close it themselves.
+''' set. OK also writes them into GXSJBZK_SZ.mdb's LastPRJInfo, which xjxm fills a new project from.
+''' The command shows the form modeless, so its buttons close it themselves.
 ''' </summary>
 Public Class xmsz
     Public dbSource As String
@@ -49,6 +50,20 @@ Public Class xmsz
                 ' An empty date is stored as null, not as empty text.
                 cmd.Parameters.AddWithValue("?", If(t = "" And c.EndsWith("Date"), CObj(DBNull.Value), t))
             Next
+            cmd.ExecuteNonQuery()
+            cn.Close()
+        End If
+        ' The same values into GXSJBZK_SZ.mdb's LastPRJInfo, in the columns xjxm and dkxm fill a new
+        ' project and the globals from.
+        cn = PipelineCommands.OpenAccessFile(syspath & "\gxsystem\GXSJBZK_SZ.mdb")
+        If cn IsNot Nothing Then
+            Dim cmd As New System.Data.OleDb.OleDbCommand("update LastPRJInfo set " & String.Join("=?,", Cols).Replace("JSUnit", "jsdwDM").Replace("TCUnit", "dwmcDM") & "=?,Prj_Name=?,TCUnit=?", cn)
+            For Each c As String In Cols
+                Dim t As String = Controls(c & "TextBox").Text
+                cmd.Parameters.AddWithValue("?", If(t = "" And c.EndsWith("Date"), CObj(DBNull.Value), t))
+            Next
+            cmd.Parameters.AddWithValue("?", ProjectName)
+            cmd.Parameters.AddWithValue("?", sunit)
             cmd.ExecuteNonQuery()
             cn.Close()
         End If

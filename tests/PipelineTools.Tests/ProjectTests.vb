@@ -43,20 +43,36 @@ Public Class ProjectTests
         End Try
     End Sub
 
+    ' The settings go to the project's ProjectInfo and to LastPRJInfo, which xjxm fills the next project from.
     <Fact>
     Public Sub XmszSavesTheProjectSettings()
         Dim db = NewProject()
-        Run("_xmsz ")
-        Dim f = OpenForm(Of xmsz)()
-        f.Prj_NoTextBox.Text = "2020A001"
-        f.AreaTextBox.Text = "南山区"
-        f.StartDateTextBox.Text = ""
-        Host.Execute(Sub() f.ButtonOK.PerformClick())
-        Assert.Equal("2020A001", ProjectCode)
-        Dim row = Query(db, "select Prj_No, Area, StartDate from ProjectInfo").Rows(0)
-        Assert.Equal("2020A001", row("Prj_No"))
-        Assert.Equal("南山区", row("Area"))
-        Assert.True(IsDBNull(row("StartDate")))
+        Dim reference = Path.Combine(syspath, "gxsystem", "GXSJBZK_SZ.mdb"), kept = Path.Combine(datamulu, "kept.mdb")
+        File.Copy(reference, kept)
+        Dim name = ProjectName, unit = sunit
+        Try
+            Run("_xmsz ")
+            Dim f = OpenForm(Of xmsz)()
+            f.Prj_NoTextBox.Text = "2020A001"
+            f.ProjectNameTextBox.Text = "南山管线普查"
+            f.AreaTextBox.Text = "南山区"
+            f.JSUnitTextBox.Text = "J001"
+            f.TCUnitTextBox.Text = "T009"
+            f.StartDateTextBox.Text = ""
+            Host.Execute(Sub() f.ButtonOK.PerformClick())
+            Assert.Equal("2020A001", ProjectCode)
+            Dim row = Query(db, "select Prj_No, Area, StartDate from ProjectInfo").Rows(0)
+            Assert.Equal("2020A001", row("Prj_No"))
+            Assert.Equal("南山区", row("Area"))
+            Assert.True(IsDBNull(row("StartDate")))
+            Dim last = Query(reference, "select Prj_No, Prj_Name, Area, jsdwDM, dwmcDM, TCUnit, StartDate from LastPRJInfo").Rows(0)
+            Assert.Equal({"2020A001", "南山管线普查", "南山区", "J001", "T009", "T009"}, last.ItemArray.Take(6).Select(Function(v) v.ToString()).ToArray())
+            Assert.True(IsDBNull(last("StartDate")))
+        Finally
+            File.Copy(kept, reference, True)
+            ProjectName = name
+            sunit = unit
+        End Try
     End Sub
 
     <Fact>
