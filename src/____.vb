@@ -204,9 +204,9 @@ Public Class 连接关系
                 ' addSY was captured when the direction was copied, so changing the menu
                 ' afterwards does not change what is saved.
                 If addSY Then
-                    ob.InsertDX(connjk, connjcsj, ProjectName, ProjectCode, "+")
-                Else
                     ob.InsertDX(connjk, connjcsj, ProjectName, ProjectCode, "-")
+                Else
+                    ob.InsertDX(connjk, connjcsj, ProjectName, ProjectCode, "+")
                 End If
             ElseIf dalei = "GS" Then
                 Dim ob As GXLine.GSLine
@@ -295,8 +295,8 @@ Public Class 连接关系
         Dim sqlstr As String
         Dim da0 As OleDbDataAdapter
         If dalei = "PS" Then
-            ' With 上游 checked, a "+" row is the template and the save uses "+"; with 下游 checked,
-            ' both use "-".
+            ' With 上游 checked, a "+" row is the template and the save uses "-"; with 下游 checked,
+            ' a "-" row is the template and the save uses "+".
             addSY = 上游ToolStripMenuItem.Checked
             If addSY Then
                 sqlstr = "select * from Line where qdh = ? and Flowdir = '+'"
@@ -529,10 +529,12 @@ Public Class 连接关系
                             v = dt.Rows(l0).Item("startcrow")
 
                         ElseIf lm = "FlowDir" Then
-                            ' Only a "+" direction is flipped, to "-"; any other value is copied
-                            ' unchanged.
+                            ' A "+" direction is flipped to "-" and a "-" to "+"; any other value
+                            ' is copied unchanged.
                             If dt.Rows(l0).Item("FlowDir") = "+" Then
                                 v = "-"
+                            ElseIf dt.Rows(l0).Item("FlowDir") = "-" Then
+                                v = "+"
                             End If
                         ElseIf lm = "lxjd" Then
                             ' Shifts the angle by 3.1416 toward zero. For example, 1.2 becomes

@@ -467,5 +467,19 @@ Public Class EditingToolsTests
         Assert.Equal({"JS4,JS2,1000,2060,1000,2030"}, EdRows(db, "select qdh,zdh,startx,starty,endx,endy from Line where qdh='JS4'"))
         Assert.Equal(-1.9416, CDbl(Query(db, "select lxjd from Line where qdh='JS4'").Rows(0)(0)), 6)
         f.Close()
+        ' A drain point: its '+' row is labelled 下游, a new 上游 row is saved '-', and the reverses flip both ways.
+        Run("_sxcx ", EdBlockAt(2000, 1040))
+        EdPress(PointSettings, "编辑ToolStripMenuItem")
+        f = System.Windows.Forms.Application.OpenForms.OfType(Of 连接关系)().Last()
+        grid = CType(EdMember(f, "PropertyGrid1"), System.Windows.Forms.PropertyGrid)
+        Assert.Equal("下游", CType(EdMember(f, "ToolStripLabel4"), System.Windows.Forms.ToolStripLabel).Text)
+        EdPress(f, "ToolStripSplitButton1")
+        grid.SelectedObject.终点预编点号 = "YS0"
+        grid.SelectedObject.终点X = 1040
+        grid.SelectedObject.终点Y = 1970
+        EdPress(f, "ToolStripButton1")
+        EdPress(f, "ToolStripButton3")
+        Assert.Equal({"YS0,YS1,+", "YS1,YS0,-", "YS1,YS2,+", "YS2,YS1,-"}, EdRows(db, "select qdh,zdh,FlowDir from Line where Type='YS' order by qdh,zdh"))
+        f.Close()
     End Sub
 End Class
