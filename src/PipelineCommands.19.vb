@@ -392,9 +392,8 @@ Partial Public Class PipelineCommands
       
 
         Try
-            ' The loops run r + 1 rows and c + 1 columns.
-            For i = 1 To r + 1
-                For j = 1 To c + 1
+            For i = 1 To r
+                For j = 1 To c
                     Try
                         xyDxt(0) = x1 + (j - 1) * (xround * 500)
                         xyDxt(1) = y1 + (i - 1) * (yround * 500)

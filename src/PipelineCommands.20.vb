@@ -112,10 +112,9 @@ Partial Public Class PipelineCommands
         Catch ex As Exception
         End Try
 
-        ' Both loops run to count + 1, so one more row and column are drawn than the counts above.
-        For J = 1 To dblNumOfYGrids + 1
+        For J = 1 To dblNumOfYGrids
 
-            For i = 1 To dblNumOfXGrids + 1
+            For i = 1 To dblNumOfXGrids
                 Try
                     dblXY(0) = dblXMinimum + (i - 1) * (group1 * 500)
                     dblXY(1) = dblYMinimum + (J - 1) * (group2 * 500)

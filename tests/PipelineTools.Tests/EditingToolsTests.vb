@@ -167,13 +167,13 @@ Public Class EditingToolsTests
     Public Sub PlcrdxtDrawsTheSheetGridAndInsertsEverySheet()
         EdNewDrawing()
         TopoMapFolder = EdTempDir()
-        Dim sheets = {"00203", "00303", "00403", "00204", "00304", "00404"} ' the loops take one more row and column
+        Dim sheets = {"00203", "00303", "00204", "00304"} ' a 2x2 window, and only its sheets on disk
         For Each s In sheets
             EdWriteDxf(Path.Combine(TopoMapFolder, s & ".dwg"), "DXT", "图" & s & "@81000,9500")
         Next
-        Assert.Contains("插入地形图完成!", Run("_plcrdxt ", "1000", "81250,9750", "81750,9800"))
+        Assert.Contains("插入地形图完成!", Run("_plcrdxt ", "1000", "81250,9750", "81750,10100"))
         Assert.Equal(sheets.Concat(sheets.Select(Function(s) "图" & s)).OrderBy(Function(x) x), EdTexts().OrderBy(Function(x) x))
-        Assert.Equal(6, EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.Polyline)().Count(Function(p) p.Layer = "TK" AndAlso p.Closed))
+        Assert.Equal(4, EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.Polyline)().Count(Function(p) p.Layer = "TK" AndAlso p.Closed))
         Assert.Contains("[MsgBox] 请输入正规比例尺", Run("_plcrdxt ", "1500", ""))
     End Sub
 
@@ -182,7 +182,7 @@ Public Class EditingToolsTests
         EdNewDrawing()
         tfhsx = "0"
         Run("_hztfwgsz ", "2000", "81100,9100", "82900,9900")
-        Assert.Equal({"20101", "20102", "20201", "20202", "20301", "20302"}, EdTexts().OrderBy(Function(x) x).ToArray())
+        Assert.Equal({"20101", "20201"}, EdTexts().OrderBy(Function(x) x).ToArray())
         EdNewDrawing()
         Run("_hzzbthwg ", "1000", "81100,9100", "81600,9400")
         tfhsx = "1"
@@ -202,7 +202,7 @@ Public Class EditingToolsTests
         Dim frames = EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.Polyline)().ToList()
         Run("_gxtkzbdt ", EdHx(frames(0)), EdHx(EdTextAt("00202")))
         Run("_gxtkzbdt ", EdHx(frames(1)), EdHx(EdTextAt("00302")))
-        Assert.Contains("请选择文字作为分幅图号", Run("_gxtkzbdt ", EdHx(frames(2)), EdHx(frames(2))))
+        Assert.Contains("请选择文字作为分幅图号", Run("_gxtkzbdt ", EdHx(frames(1)), EdHx(frames(1))))
         Assert.Equal({"00202,81000,9000,81500,9500", "00302,81500,9000,82000,9500"}, File.ReadAllLines(txtwj))
     End Sub
 
