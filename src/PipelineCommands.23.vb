@@ -57,6 +57,7 @@ Partial Public Class PipelineCommands
                         Dim section_num As Long
                         ' The first two characters are dropped and the rest is read as a number.
                         ' For example, "JS12" gives 12.
+                        If Not IsNumeric(Microsoft.VisualBasic.Right(sName, Len(sName) - 2)) Then Continue For
                         section_num = CLng(Microsoft.VisualBasic.Right(sName, Len(sName) - 2))
                         ' The number is padded to six digits after the open project's code, so
                         ' "JS12" becomes "JS2016B00801000012" in project 2016B00801.

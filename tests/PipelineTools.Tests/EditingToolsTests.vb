@@ -325,11 +325,11 @@ Public Class EditingToolsTests
         Query(db, "INSERT INTO Point(DH,Exp_No,Type) VALUES('J101','JS2020A00005000012','JS'),('Y7_1','YS2020A00005000003','YS')")
         Dim src = EdTempDir(), out = EdTempDir()
         EdWriteDxf(Path.Combine(src, "00203.dwg"), "JT", "JS12@1,1", "YS3@2,2", "道路@3,3")
-        EdWriteDxf(Path.Combine(src, "00204.dwg"), "JT", "JS12@1,1", "JS99@2,2")
+        EdWriteDxf(Path.Combine(src, "00204.dwg"), "JT", "JS12@1,1", "JS13/5.30@3,3", "JS99@2,2")
         Assert.Contains("[MsgBox] 完成", Run("_txplclck ", "TopoMapCatalogTextBox=" & src, "dxtlcmlTextBox=" & out, "ButtonZshtoybh", ""))
         For Each f In {"00203", "00204"}
             Autodesk.AutoCAD.ApplicationServices.DocumentCollectionExtension.Open(Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager, Path.Combine(out, f & ".dwg"), False)
-            Assert.Equal(If(f = "00203", {"J101", "Y7", "道路"}, {"J101", "JS99"}), EdTexts().ToArray())
+            Assert.Equal(If(f = "00203", {"J101", "Y7", "道路"}, {"J101", "JS13/5.30", "JS99"}), EdTexts().ToArray())
         Next
         ProjectCode = code
     End Sub
