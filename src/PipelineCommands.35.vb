@@ -843,7 +843,7 @@ Partial Public Class PipelineCommands
                             End Try
                             Dim x_end As Double
                             Try
-                                x_end = dataTemp.Rows(J)("ENDX")
+                                x_end = dataTemp.Rows(J)("STARTX")
                                 If x_end <> 0.0 Then
                                     With xrow1.Cells(15)
                                         .SetCellValue(x_end)
@@ -856,7 +856,7 @@ Partial Public Class PipelineCommands
                             End Try
                             Dim y_end As Double
                             Try
-                                y_end = dataTemp.Rows(J)("ENDY")
+                                y_end = dataTemp.Rows(J)("STARTY")
                                 If y_end <> 0.0 Then
                                     With xrow1.Cells(16)
                                         .SetCellValue(y_end)
@@ -869,7 +869,7 @@ Partial Public Class PipelineCommands
                             End Try
                             Dim HH2 As Double = 0.0
                             Try
-                                HH2 = dataTemp.Rows(J)("ENDH")
+                                HH2 = dataTemp.Rows(J)("STARTH")
                                 If HH2 <> 0.0 Then
                                     With xrow1.Cells(17)
                                         .SetCellValue(HH2)
@@ -910,7 +910,7 @@ Partial Public Class PipelineCommands
                             Dim sdeep As Double = 0.0
                             Try
                                 ' Here this point is the line's end, so E_Deep gives the depth at
-                                ' this point; Edeep reads the same field.
+                                ' this point.
                                 sdeep = dataTemp.Rows(J)("E_Deep")
                                 With xrow1.Cells(21)
                                     .SetCellValue(sdeep)
@@ -923,7 +923,7 @@ Partial Public Class PipelineCommands
                             '|终点埋深
                             Dim Edeep As Double = 0.0
                             Try
-                                Edeep = dataTemp.Rows(J)("E_Deep")
+                                Edeep = dataTemp.Rows(J)("S_Deep")
                             Catch ex As Exception
 
                             End Try

@@ -131,7 +131,7 @@ Public Class ResultsTests
 
     <Fact>
     Public Sub CgbSheetWorkbooksAndTheOtherSummary()
-        Dim dir = Path.GetDirectoryName(ResultsProject())
+        Dim db = ResultsProject(), dir = Path.GetDirectoryName(db)
         SummaryExportPath = Path.Combine(dir, "总成果表.xls")
         Assert.Contains("[MsgBox] 导出分幅成果表完毕", Run("_cgb ", CgbAnswers(dir, "zcgb fswjgCGB ", "ButtonOK")))
         Assert.Equal({"01205.xls", "01206.xls"}, Directory.GetFiles(dir, "*.xls").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
@@ -139,10 +139,14 @@ Public Class ResultsTests
         Run("_cgb ", "Cancel")
         Assert.False(File.Exists(SummaryExportPath))
         File.WriteAllText(SummaryExportPath, "")
+        Exec(db, "update Line set starty=221, starth=12.2, endh=12.25 where qdh='YS1'")
         Assert.Contains("[MsgBox] 导出总成果表完毕", Run("_cgb ", CgbAnswers(dir, "", "ButtonOther")))
         Assert.Equal(Path.Combine(dir, "总成果表_1.xls"), SummaryExportPath)
-        Assert.Equal("0=测区A|2=YS1|3=YS1|4=YS2|5=直埋|6=PE|7=300|8=直线点|9=雨水井|10=100.00|11=220.00|12=10.50|14=9.30|15=130.00|16=220.00|19=-1.40|20=30.00|21=1.20|25=" & New Date(2020, 5, 6).ToShortDateString(),
+        Assert.Equal("0=测区A|2=YS1|3=YS1|4=YS2|5=直埋|6=PE|7=300|8=直线点|9=雨水井|10=100.00|11=220.00|12=10.50|14=9.30|15=130.00|16=220.00|17=12.25|19=10.85|20=30.00|21=1.20|25=" & New Date(2020, 5, 6).ToShortDateString(),
                      RowText(ReadBook(SummaryExportPath).GetSheet("YS"), 3))
+        ' The line arriving at YS2: the far-end columns are YS1's.
+        Assert.Equal("0=测区A|2=YS2|3=YS2|4=YS1|5=直埋|6=PE|7=300|8=直线点|9=雨水篦|10=130.00|11=220.00|12=10.50|14=9.10|15=100.00|16=221.00|17=12.20|19=11.00|20=30.00|21=1.40|25=" & New Date(2020, 5, 6).ToShortDateString(),
+                     RowText(ReadBook(SummaryExportPath).GetSheet("YS"), 4))
         Assert.Equal("0", OtherSummaryFlag)
     End Sub
 
