@@ -177,6 +177,8 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
     '图上统计，用在 未完成的
     <CommandMethod("txgzltj")> _
     Public Sub SummarizeDrawingLines()
+        acadapp = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication
+        acaddoc = acadapp.ActiveDocument
         Application.DoEvents()
         Dim mycommand As New OleDb.OleDbCommand
         Dim czds1 As Integer = 0

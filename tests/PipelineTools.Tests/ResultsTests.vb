@@ -168,11 +168,12 @@ Public Class ResultsTests
     <Fact>
     Public Sub TxgzltjSumsTheDrawingLinesOfEachLineLayer()
         ResultsProject()
-        acaddoc = CType(Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication, AutoCAD.AcadApplication).ActiveDocument
+        Dim doc = CType(Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication, AutoCAD.AcadApplication).ActiveDocument
+        acaddoc = Nothing ' as in a session where no other command has set it
         SelectedEntity = Nothing
         For Each l In {({"QQLINE", "0", "0", "3", "4"}), ({"QQLINE", "10", "0", "10", "2.5"}), ({"ZZLINE", "0", "0", "0", "7"}), ({"ZZ", "0", "0", "9", "0"})}
-            acaddoc.Layers.Add(l(0))
-            acaddoc.ModelSpace.AddLine(New Double() {CDbl(l(1)), CDbl(l(2)), 0}, New Double() {CDbl(l(3)), CDbl(l(4)), 0}).Layer = l(0)
+            doc.Layers.Add(l(0))
+            doc.ModelSpace.AddLine(New Double() {CDbl(l(1)), CDbl(l(2)), 0}, New Double() {CDbl(l(3)), CDbl(l(4)), 0}).Layer = l(0)
         Next
         Run("_txgzltj ")
         Dim report = File.ReadAllText(Path.Combine(datamulu, "图上统计工作量.txt"))
