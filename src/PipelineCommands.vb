@@ -369,7 +369,7 @@ Partial Public Class PipelineCommands
                 ' every type's running number at 1.
                 For ilikust = 1 To 34
                     Dim lstr As String = GetPipeTypeCode(ilikust)
-                    SerialNumberTable.Add(lstr, 1)
+                    SerialNumberTable(lstr) = 1
                 Next
 
             Catch ex As System.Exception
@@ -520,10 +520,10 @@ Partial Public Class PipelineCommands
                     Dim intm As Integer = Convert.ToInt32(mdh.Substring(nums))
                     ' The next number for this type is one past the highest found. For example, a
                     ' highest tail of 0012 gives 13.
-                    SerialNumberTable.Add(lxn, intm + 1)
+                    SerialNumberTable(lxn) = intm + 1
                 Else
                     ' A type with no numbered points yet starts at 1.
-                    SerialNumberTable.Add(lxn, 1)
+                    SerialNumberTable(lxn) = 1
 
                 End If
             Next
