@@ -167,13 +167,13 @@ Public Class EditingToolsTests
     Public Sub PlcrdxtDrawsTheSheetGridAndInsertsEverySheet()
         EdNewDrawing()
         TopoMapFolder = EdTempDir()
-        Dim sheets = {"00203", "00303", "00403", "00204", "00304", "00404"} ' the loops take one more row and column
+        Dim sheets = {"00203", "00303", "00204", "00304"} ' a 2x2 window, and only its sheets on disk
         For Each s In sheets
             EdWriteDxf(Path.Combine(TopoMapFolder, s & ".dwg"), "DXT", "图" & s & "@81000,9500")
         Next
-        Assert.Contains("插入地形图完成!", Run("_plcrdxt ", "1000", "81250,9750", "81750,9800"))
+        Assert.Contains("插入地形图完成!", Run("_plcrdxt ", "1000", "81250,9750", "81750,10100"))
         Assert.Equal(sheets.Concat(sheets.Select(Function(s) "图" & s)).OrderBy(Function(x) x), EdTexts().OrderBy(Function(x) x))
-        Assert.Equal(6, EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.Polyline)().Count(Function(p) p.Layer = "TK" AndAlso p.Closed))
+        Assert.Equal(4, EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.Polyline)().Count(Function(p) p.Layer = "TK" AndAlso p.Closed))
         Assert.Contains("[MsgBox] 请输入正规比例尺", Run("_plcrdxt ", "1500", ""))
     End Sub
 
@@ -182,7 +182,7 @@ Public Class EditingToolsTests
         EdNewDrawing()
         tfhsx = "0"
         Run("_hztfwgsz ", "2000", "81100,9100", "82900,9900")
-        Assert.Equal({"20101", "20102", "20201", "20202", "20301", "20302"}, EdTexts().OrderBy(Function(x) x).ToArray())
+        Assert.Equal({"20101", "20201"}, EdTexts().OrderBy(Function(x) x).ToArray())
         EdNewDrawing()
         Run("_hzzbthwg ", "1000", "81100,9100", "81600,9400")
         tfhsx = "1"
@@ -202,7 +202,7 @@ Public Class EditingToolsTests
         Dim frames = EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.Polyline)().ToList()
         Run("_gxtkzbdt ", EdHx(frames(0)), EdHx(EdTextAt("00202")))
         Run("_gxtkzbdt ", EdHx(frames(1)), EdHx(EdTextAt("00302")))
-        Assert.Contains("请选择文字作为分幅图号", Run("_gxtkzbdt ", EdHx(frames(2)), EdHx(frames(2))))
+        Assert.Contains("请选择文字作为分幅图号", Run("_gxtkzbdt ", EdHx(frames(1)), EdHx(frames(1))))
         Assert.Equal({"00202,81000,9000,81500,9500", "00302,81500,9000,82000,9500"}, File.ReadAllLines(txtwj))
     End Sub
 
@@ -325,11 +325,11 @@ Public Class EditingToolsTests
         Query(db, "INSERT INTO Point(DH,Exp_No,Type) VALUES('J101','JS2020A00005000012','JS'),('Y7_1','YS2020A00005000003','YS')")
         Dim src = EdTempDir(), out = EdTempDir()
         EdWriteDxf(Path.Combine(src, "00203.dwg"), "JT", "JS12@1,1", "YS3@2,2", "道路@3,3")
-        EdWriteDxf(Path.Combine(src, "00204.dwg"), "JT", "JS12@1,1", "JS99@2,2")
+        EdWriteDxf(Path.Combine(src, "00204.dwg"), "JT", "JS12@1,1", "JS13/5.30@3,3", "JS99@2,2")
         Assert.Contains("[MsgBox] 完成", Run("_txplclck ", "TopoMapCatalogTextBox=" & src, "dxtlcmlTextBox=" & out, "ButtonZshtoybh", ""))
         For Each f In {"00203", "00204"}
             Autodesk.AutoCAD.ApplicationServices.DocumentCollectionExtension.Open(Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager, Path.Combine(out, f & ".dwg"), False)
-            Assert.Equal(If(f = "00203", {"J101", "Y7", "道路"}, {"J101", "JS99"}), EdTexts().ToArray())
+            Assert.Equal(If(f = "00203", {"J101", "Y7", "道路"}, {"J101", "JS13/5.30", "JS99"}), EdTexts().ToArray())
         Next
         ProjectCode = code
     End Sub
@@ -466,6 +466,20 @@ Public Class EditingToolsTests
         EdPress(f, "ToolStripButton3")
         Assert.Equal({"JS4,JS2,1000,2060,1000,2030"}, EdRows(db, "select qdh,zdh,startx,starty,endx,endy from Line where qdh='JS4'"))
         Assert.Equal(-1.9416, CDbl(Query(db, "select lxjd from Line where qdh='JS4'").Rows(0)(0)), 6)
+        f.Close()
+        ' A drain point: its '+' row is labelled 下游, a new 上游 row is saved '-', and the reverses flip both ways.
+        Run("_sxcx ", EdBlockAt(2000, 1040))
+        EdPress(PointSettings, "编辑ToolStripMenuItem")
+        f = System.Windows.Forms.Application.OpenForms.OfType(Of 连接关系)().Last()
+        grid = CType(EdMember(f, "PropertyGrid1"), System.Windows.Forms.PropertyGrid)
+        Assert.Equal("下游", CType(EdMember(f, "ToolStripLabel4"), System.Windows.Forms.ToolStripLabel).Text)
+        EdPress(f, "ToolStripSplitButton1")
+        grid.SelectedObject.终点预编点号 = "YS0"
+        grid.SelectedObject.终点X = 1040
+        grid.SelectedObject.终点Y = 1970
+        EdPress(f, "ToolStripButton1")
+        EdPress(f, "ToolStripButton3")
+        Assert.Equal({"YS0,YS1,+", "YS1,YS0,-", "YS1,YS2,+", "YS2,YS1,-"}, EdRows(db, "select qdh,zdh,FlowDir from Line where Type='YS' order by qdh,zdh"))
         f.Close()
     End Sub
 End Class
