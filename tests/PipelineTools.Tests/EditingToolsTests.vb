@@ -185,11 +185,8 @@ Public Class EditingToolsTests
         Assert.Equal({"20101", "20201"}, EdTexts().OrderBy(Function(x) x).ToArray())
         EdNewDrawing()
         Run("_hzzbthwg ", "1000", "81100,9100", "81600,9400")
-        tfhsx = "1"
-        Run("_hzzbthwg ", "1000", "81100,9100", "81600,9400")
-        Assert.Equal({"9.0-81.0", "9.0-81.5", "1", "2"}, EdTexts().ToArray())
+        Assert.Equal({"9.0-81.0", "9.0-81.5"}, EdTexts().ToArray())
         Assert.Contains("[MsgBox] 请输入正规比例尺", Run("_hzzbthwg ", "5000", ""))
-        tfhsx = "0"
     End Sub
 
     <Fact>

@@ -146,7 +146,7 @@ Public Class ImportDrawingTests
     ' The sort key keeps the whole number and a "-" suffix; a sheet without a column it reads is skipped,
     ' an unreadable depth becomes -99, a continuation row (no point number) adds a "-" line, and an .xlsx is refused.
     <Fact>
-    Public Sub GxsjdrKeysSkipsAndPlaceholders()
+    Public Sub GxsjdrRefusesXlsxSkipsIncompleteSheetsAndReadsContinuationRows()
         Dim db = NewProject()
         Dim s As New Dictionary(Of String, String()())
         s("给水") = {SurveyHeaders("给水"), SurveyRow("给水", "JS12", "JS13", "JS", "", "", "100", "约1米"),

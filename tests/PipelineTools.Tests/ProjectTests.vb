@@ -8,10 +8,6 @@ Public Class ProjectTests
         Return File.ReadAllText(f)
     End Function
 
-    Private Shared Function OpenForm(Of T As System.Windows.Forms.Form)() As T
-        Return System.Windows.Forms.Application.OpenForms.OfType(Of T)().Last()
-    End Function
-
     <Fact>
     Public Sub XjxmAndDkxmRefuseWithoutLicence()
         Dim db = NewProject()
@@ -52,14 +48,10 @@ Public Class ProjectTests
         Dim name = ProjectName, unit = sunit
         Try
             Run("_xmsz ")
-            Dim f = OpenForm(Of xmsz)()
-            f.Prj_NoTextBox.Text = "2020A001"
-            f.ProjectNameTextBox.Text = "南山管线普查"
-            f.AreaTextBox.Text = "南山区"
-            f.JSUnitTextBox.Text = "J001"
-            f.TCUnitTextBox.Text = "T009"
-            f.StartDateTextBox.Text = ""
-            Host.Execute(Sub() f.ButtonOK.PerformClick())
+            For Each v In {"Prj_NoTextBox=2020A001", "ProjectNameTextBox=南山管线普查", "AreaTextBox=南山区", "JSUnitTextBox=J001", "TCUnitTextBox=T009", "StartDateTextBox="}
+                Run("@set xmsz/" & v)
+            Next
+            Run("@click xmsz/ButtonOK")
             Assert.Equal("2020A001", ProjectCode)
             Dim row = Query(db, "select Prj_No, Area, StartDate from ProjectInfo").Rows(0)
             Assert.Equal("2020A001", row("Prj_No"))

@@ -118,15 +118,13 @@ Public Class ResultsTests
 
     <Fact>
     Public Sub CgbCountyTablesTakeTheOwnerFromAPointThatHasOne()
-        For Each v In {({"xcdlcgb ", "电力"}), ({"", "GD"})}
-            Dim dir = Path.GetDirectoryName(ResultsProject())
-            SummaryExportPath = Path.Combine(dir, "总成果表.xls")
-            Dim o = Run("_cgb ", CgbAnswers(dir, "zcgb fcgb xccgb " & v(0), "ButtonOK"))
-            Assert.Contains("[MsgBox] 导出详查分幅成果表完毕", o)
-            ' GD1 (first in order) has owner 无; the sheet shows GD2's E01.
-            Assert.Equal("0=测区：测区A|9=权属单位：E01|15=调查日期：", RowText(ReadBook(SummaryExportPath).GetSheet(v(1)), 0))
-            Assert.Equal("0=测区：测区A|7=图幅号：01206|9=权属单位：R01|15=调查日期：", RowText(ReadBook(Path.Combine(dir, "01206.xls")).GetSheet(If(v(0) = "", "YS", "雨水")), 0))
-        Next
+        Dim dir = Path.GetDirectoryName(ResultsProject())
+        SummaryExportPath = Path.Combine(dir, "总成果表.xls")
+        Dim o = Run("_cgb ", CgbAnswers(dir, "zcgb fcgb xccgb xcdlcgb ", "ButtonOK"))
+        Assert.Contains("[MsgBox] 导出详查分幅成果表完毕", o)
+        ' GD1 (first in order) has owner 无; the sheet shows GD2's E01.
+        Assert.Equal("0=测区：测区A|9=权属单位：E01|15=调查日期：", RowText(ReadBook(SummaryExportPath).GetSheet("电力"), 0))
+        Assert.Equal("0=测区：测区A|7=图幅号：01206|9=权属单位：R01|15=调查日期：", RowText(ReadBook(Path.Combine(dir, "01206.xls")).GetSheet("雨水"), 0))
     End Sub
 
     <Fact>

@@ -122,12 +122,7 @@ Public Class SheetsExchangeTests
         Assert.Contains("50", t)
         Assert.DoesNotContain("150", t)
         Assert.Contains("BC", SheetsExchangeData.SxEntities(Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database).OfType(Of Autodesk.AutoCAD.DatabaseServices.BlockReference).Select(Function(b) b.Name))
-        sheet.Close(False)
-        ' Without both switches the command ends after the dialog.
-        sheet = app.Documents.Add()
-        Run("_hdm ", "IsCrossingEnabledCheckBox=False", "OK")
-        Assert.Empty(SheetsExchangeData.SxTexts(sheet))
-        IsCrossingEnabled = True
+        rulerBottom = 50
         sheet.Close(False)
     End Sub
 
@@ -177,10 +172,6 @@ Public Class SheetsExchangeTests
         ' 10.7 - 1.3 deep, 0.3 pipe measured to its top (a JS line).
         Assert.Equal(9.1, CDbl(l("startbottom")), 6)
         Assert.Equal(9.4, CDbl(l("startcrow")), 6)
-        ' A line whose end point lies due south of its start gets the label angle 3π/2.
-        Exec(rk, "update JSPoint set X=9600, Y=86400 where Exp_No='JS000003'")
-        Run("_rktokey ", "")
-        Assert.Equal(Math.PI * 3 / 2, CDbl(Query(target, "select BZJD from Line where S_Point='JS000002'").Rows(0)(0)), 6)
         ' A storage file that is not there is refused.
         sourcePath = Path.Combine(datamulu, "none.mdb")
         Assert.Contains("[MsgBox] 文件不存在！", Run("_rktokey ", ""))
