@@ -910,20 +910,20 @@ Module Module1
                         ByVal x2 As Double, ByVal y2 As Double) As Double
         Dim a1 As Double = 0
         Dim a2 As Double = 0
-        If x1 > x0 And y1 < y0 Then
+        If x1 >= x0 And y1 < y0 Then
             a1 = Math.PI - Math.Atan(Math.Abs((x0 - x1) / Math.Abs(y0 - y1)))
         ElseIf x1 < x0 And y1 < y0 Then
             a1 = Math.PI + Math.Atan(Math.Abs((x0 - x1) / Math.Abs(y0 - y1)))
-        ElseIf x1 < x0 And y1 > y0 Then
+        ElseIf x1 < x0 And y1 >= y0 Then
             a1 = 2 * Math.PI - Math.Atan(Math.Abs((x0 - x1) / Math.Abs(y0 - y1)))
         Else
             a1 = Math.Atan(Math.Abs((x0 - x1) / Math.Abs(y0 - y1)))
         End If
-        If x2 > x0 And y2 < y0 Then
+        If x2 >= x0 And y2 < y0 Then
             a2 = Math.PI - Math.Atan(Math.Abs((x0 - x2) / Math.Abs(y0 - y2)))
         ElseIf x2 < x0 And y2 < y0 Then
             a2 = Math.PI + Math.Atan(Math.Abs((x0 - x2) / Math.Abs(y0 - y2)))
-        ElseIf x2 < x0 And y2 > y0 Then
+        ElseIf x2 < x0 And y2 >= y0 Then
             a2 = 2 * Math.PI - Math.Atan(Math.Abs((x0 - x2) / Math.Abs(y0 - y2)))
         Else
             a2 = Math.Atan(Math.Abs((x0 - x2) / Math.Abs(y0 - y2)))

@@ -97,7 +97,8 @@ Public Class CheckTests
         "001,JS1,JS2,管线埋设方式不规范：埋地|002,JS1,JS2,井盖形状不规范：三角形")>
     <InlineData("sjhlxjc", "数据合理性", "", "update Line set status='废弃' where qdh='JS1';update Point set DataSource='5' where DH='JS2'",
         "001,JS1,JS2,使用状态错误:废弃|002,JS2,,数据来源错误:5")>
-    <InlineData("dtzjjjc", "点特征与夹角问题", "点特征夹角检查", "update Point set Feature='拐点' where DH='JS2';update Point set Feature='直线点' where DH='JS3';insert into Line(qdh,zdh,FlowDir,startx,starty,endx,endy) values('JS3','JS4','+',1040,2040,1060,2040)",
+    <InlineData("dtzjjjc", "点特征与夹角问题", "点特征夹角检查", "update Point set Feature='拐点' where DH='JS2';update Point set Feature='直线点' where DH='JS3';insert into Line(qdh,zdh,FlowDir,startx,starty,endx,endy) values('JS3','JS4','+',1040,2040,1060,2040);" &
+        "insert into Point(DH,Feature,X,Y) values('JS5','直线点',2000,3000),('JS6','直线点',3000,3000);insert into Line(qdh,zdh,FlowDir,startx,starty,endx,endy) values('JS5','K1','+',2000,3000,2000,3020),('K2','JS5','+',2000,2980,2000,3000),('JS6','K3','+',3000,3000,3020,3000),('K4','JS6','+',2980,3000,3000,3000)",
         "001,JS2,,夹角(3.142弧度/180.00度)，点特征应改为直线点|002,JS3,,夹角(2.356弧度/135.00度)，点特征不应为直线点")>
     Public Sub CheckReportsExactlyItsFaults(cmd As String, errtype As String, logName As String, faults As String, expected As String)
         Dim db = ChkProject()
