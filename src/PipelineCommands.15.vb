@@ -68,9 +68,9 @@ Partial Public Class PipelineCommands
         Dim mycount As Long
         Dim strSql As String
         Try
-            ' Only findings of this type are cleared before the run. Voltage findings are written
-            ' under a different type.
-            strSql = "delete * from err where errtype='数据规范性'"
+            ' This check's findings of both types, 数据规范性 and the voltage's 电压规范性, are
+            ' cleared before the run.
+            strSql = "delete * from err where errtype in ('数据规范性','电压规范性')"
             myCmd = New OleDbCommand(strSql, mycn4)
             myCmd.ExecuteNonQuery()
         Catch ex As System.Exception
@@ -234,6 +234,7 @@ Partial Public Class PipelineCommands
             Next
             For j As Integer = 0 To rowcount2 - 1 '点
                 dh = myds2.Tables(0).Rows(j).Item("dh").ToString
+                dh22 = ""
                 zType = ""
                 WellShape = ""
                 WellMaterial = ""

@@ -94,7 +94,7 @@ Public Class CheckTests
     <InlineData("sjwzxjc", "数据完整性", "管线完整性检查", "update Point set Address=null where DH='JS2';update Line set Material='' where qdh='JS1'",
         "001,JS2,,没有道路名称|002,JS1,JS2,没有管线材料")>
     <InlineData("sjgfxjc", "数据规范性", "管线规范性检查", "update Point set WellShape='三角形' where DH='JS1';update Line set EmBed='埋地' where qdh='JS1'",
-        "001,JS1,JS2,管线埋设方式不规范：埋地|002,JS1,JS2,井盖形状不规范：三角形")>
+        "001,JS1,JS2,管线埋设方式不规范：埋地|002,JS1,,井盖形状不规范：三角形")>
     <InlineData("sjhlxjc", "数据合理性", "", "update Line set status='废弃' where qdh='JS1';update Point set DataSource='5' where DH='JS2'",
         "001,JS1,JS2,使用状态错误:废弃|002,JS2,,数据来源错误:5")>
     <InlineData("dtzjjjc", "点特征与夹角问题", "点特征夹角检查", "update Point set Feature='拐点' where DH='JS2';update Point set Feature='直线点' where DH='JS3';insert into Line(qdh,zdh,FlowDir,startx,starty,endx,endy) values('JS3','JS4','+',1040,2040,1060,2040);" &
@@ -117,6 +117,16 @@ Public Class CheckTests
         For i = 0 To rows.Length - 1
             Assert.StartsWith((i + 1) & " 点号 " & rows(i).Split(","c)(1), block(i))
         Next
+    End Sub
+
+    ' sjgfxjc clears its voltage findings (电压规范性) before a rerun, as it does its other findings.
+    <Fact>
+    Public Sub SjgfxjcRerunKeepsOneVoltageFinding()
+        Dim db = ChkProject()
+        Exec(db, "insert into Line(qdh,zdh,ZType,Voltage) values('JS3','JS4','DL','10KV')")
+        Run("_sjgfxjc ", "")
+        Run("_sjgfxjc ", "")
+        Assert.Equal({"001,JS3,JS4, 管线电压不规范：10KV"}, ChkFindings("电压规范性"))
     End Sub
 
     ' The imports stamp every row with the default survey unit code (LastPRJInfo's T004): sjhlxjc knows it.
