@@ -231,10 +231,10 @@ Public Class Errorfrm
             Dim IID As String
             Dim strerr As String
             ' Fields 0, 1 and 3 of the list text are taken as IID, QDH and STRERR, following the
-            ' column order the loader joins (columns 2, 3 and 5). A comma inside any stored value
-            ' shifts these fields.
+            ' column order the loader joins (columns 2, 3 and 5). It is split into the four fields the
+            ' loader joined, so the last one, STRERR, keeps its commas.
             s = ListBox1.Items(posindex).ToString()
-            s1 = Split(s, ",")
+            s1 = Split(s, ",", 4)
             IID = s1(0)
             qdh = s1(1)
             strerr = s1(3)

@@ -221,6 +221,15 @@ Public Class CheckTests
         ChkUi(Sub() menu.Items(0).PerformClick())
         Assert.Equal({"001,JS2,,三通 2个方向，点特征与方向数不符"}, ChkFindings("点特征方向数"))
         Assert.Equal({"001,JS2,,三通 2个方向，点特征与方向数不符"}, ChkShown())
+        ' A finding whose STRERR holds commas (sjcfjc's coordinates) leaves err too.
+        Exec(db, "insert into ZB(DH,X,Y,H) values('K1',3000,4000,5),('K1',null,null,null)")
+        Run("_sjcfjc ", "")
+        ChkUi(Sub() combo.SelectedIndex = combo.FindStringExact("重复数据检查"))
+        r = list.GetItemRectangle(0)
+        ChkUi(Sub() ChkRaise(list, "OnMouseDown", New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Right, 1, r.X + 2, r.Y + 2, 0)))
+        ChkUi(Sub() menu.Items(0).PerformClick())
+        Assert.Equal({"002,K1,,0,0,0"}, ChkFindings("重复数据"))
+        Assert.Equal({"002,K1,,0,0,0"}, ChkShown())
     End Sub
 
     ' With no project open the checks and gxzhxjc say so and run nothing.
