@@ -266,6 +266,9 @@ Partial Public Class PipelineCommands
             Catch ex As Exception
             End Try
         End If
+        ' The lines are read again, so FlowDir below is decided from the coordinates just written.
+        showdata_qxjbxx.Clear()
+        data_qxjbxx.Fill(showdata_qxjbxx)
         Dim Type_qxjbxx As String = ""
         Dim Feature_qxjbxx As String = ""
 
