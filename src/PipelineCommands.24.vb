@@ -239,7 +239,7 @@ qd:
                 mid_y = (qdzb(1) + qdzb_next(1)) / 2 - 0.3 * Math.Cos(ang_line)
             End If
 
-            If ang_line < 0.5 * 3.1415926 Or ang_line > 1.5 * 3.1415926 Then
+            If ang_line <= 0.5 * 3.1415926 Or ang_line > 1.5 * 3.1415926 Then
                 ' The label sits 0.3 units to the left of the direction ang_line, e.g. a
                 ' horizontal segment (angle 0) puts it 0.3 above the midpoint.
                 mid_x = (qdzb(0) + qdzb_next(0)) / 2 - 0.3 * Math.Sin(ang_line)
@@ -463,6 +463,7 @@ qd:
             acaddoc.ActiveLayer() = acaddoc.Layers.Item(GetLayerName_T(gyfl)) '设置当前图层
             ' The point number is placed 0.25 units up and right of the point.
             addtext(New Point3d(qdY + 0.25, QdX + 0.25, 0), dh2, 1.0, 0)
+            acaddoc.ActiveLayer() = acaddoc.Layers.Item(GetLayerName_L(gyfl)) '设置当前图层
         End If
 
 

@@ -208,7 +208,7 @@ Public Class pointsx
                 ' The label goes at the segment midpoint, shifted 0.3 units at right angles to the
                 ' text, on its left side. For the example above the midpoint is drawing (45, 105)
                 ' and the label lands at (45.212, 105.212).
-                If jd < 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
+                If jd <= 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 - 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 + 0.3 * Math.Cos(jd)
                 End If
@@ -247,7 +247,7 @@ Public Class pointsx
                     liney = (管线.起点Y + 管线.终点Y) / 2 + 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 - 0.3 * Math.Cos(jd)
                 End If
-                If jd < 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
+                If jd <= 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 - 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 + 0.3 * Math.Cos(jd)
                 End If
@@ -287,7 +287,7 @@ Public Class pointsx
                     liney = (管线.起点Y + 管线.终点Y) / 2 + 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 - 0.3 * Math.Cos(jd)
                 End If
-                If jd < 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
+                If jd <= 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 - 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 + 0.3 * Math.Cos(jd)
                 End If
@@ -323,7 +323,7 @@ Public Class pointsx
                     liney = (管线.起点Y + 管线.终点Y) / 2 + 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 - 0.3 * Math.Cos(jd)
                 End If
-                If jd < 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
+                If jd <= 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 - 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 + 0.3 * Math.Cos(jd)
                 End If
@@ -359,7 +359,7 @@ Public Class pointsx
                     liney = (管线.起点Y + 管线.终点Y) / 2 + 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 - 0.3 * Math.Cos(jd)
                 End If
-                If jd < 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
+                If jd <= 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 - 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 + 0.3 * Math.Cos(jd)
                 End If
@@ -395,7 +395,7 @@ Public Class pointsx
                     liney = (管线.起点Y + 管线.终点Y) / 2 + 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 - 0.3 * Math.Cos(jd)
                 End If
-                If jd < 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
+                If jd <= 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 - 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 + 0.3 * Math.Cos(jd)
                 End If
@@ -431,7 +431,7 @@ Public Class pointsx
                     liney = (管线.起点Y + 管线.终点Y) / 2 + 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 - 0.3 * Math.Cos(jd)
                 End If
-                If jd < 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
+                If jd <= 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 - 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 + 0.3 * Math.Cos(jd)
                 End If

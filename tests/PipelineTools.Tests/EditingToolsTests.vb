@@ -419,12 +419,14 @@ Public Class EditingToolsTests
         ClickStatus = "起点Y"
         Run("", "2000,1060")
         ClickStatus = "终点Y"
-        Run("", "2030,1060")
-        Assert.Equal({1060.0, 2000.0, 1060.0, 2030.0}, {EdGrid().起点X, EdGrid().起点Y, EdGrid().终点X, EdGrid().终点Y})
+        Run("", "2000,1090")
+        Assert.Equal({1060.0, 2000.0, 1090.0, 2000.0}, {EdGrid().起点X, EdGrid().起点Y, EdGrid().终点X, EdGrid().终点Y})
         EdPress(PointSettings, "ToolStripButton2")
-        Assert.Contains("YS,1060,2000,1060,2030,200", EdRows(db, "select Type,startx,starty,endx,endy,PSize from Line"))
-        Assert.Equal("YL", EdEnts().First(Function(e) EdDesc(e) = "2000,1060-2030,1060").Layer)
+        Assert.Contains("YS,1060,2000,1090,2000,200", EdRows(db, "select Type,startx,starty,endx,endy,PSize from Line"))
+        Assert.Equal("YL", EdEnts().First(Function(e) EdDesc(e) = "2000,1060-2000,1090").Layer)
         Assert.Equal("YT", EdTextAt("200").Layer)
+        ' Drawn straight up, the line's size label sits beside its midpoint.
+        Assert.Contains(EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.DBText)(), Function(t) t.TextString = "200" AndAlso Math.Abs(t.Position.X - 1999.7) < 0.001 AndAlso Math.Abs(t.Position.Y - 1075) < 0.001)
     End Sub
 
     <Fact>

@@ -303,7 +303,8 @@ Public Class ImportDrawingTests
         Dim ents = SavedEntities()
         Assert.Contains("INSERT|JL|GS_FM|300,700", ents)
         Assert.Contains("TEXT|JT|JS11|320.25,700.25", ents)
-        Assert.Contains("TEXT|JT|200|310,700.3", ents)
+        Assert.Contains("LINE|JL||300,700", ents)
+        Assert.Contains("TEXT|JL|200|310,700.3", ents)
     End Sub
 
     ' A malformed size is asked again; a pick on a stored point of the type reuses it without prompts;
@@ -313,10 +314,12 @@ Public Class ImportDrawingTests
         Dim db = NewProject()
         Run("_zjgxtc ")
         Run("_hzgx ", "13-200", "300,700", "JS10", "10.5", "7", "0", "")
-        Dim out = Run("_hzgx ", "PE200", "13-150", "300,700", "340,700", "JS12", "10.2", "1", "0", "1.0-1.1", "")
+        Dim out = Run("_hzgx ", "PE200", "13-150", "300,700", "300,740", "JS12", "10.2", "1", "0", "1.0-1.1", "")
         Assert.Contains("管线参数格式错误", out)
         Assert.Equal({"JS10", "JS12"}, ColumnOf(Query(db, "select DH from Point order by ID"), "DH"))
         Assert.Equal({"JS10-JS12+", "JS12-JS10-"}, ColumnOf(Query(db, "select qdh || '-' || zdh || FlowDir as seg from Line order by ID"), "seg"))
+        ' A segment drawn straight up is labelled beside its midpoint.
+        Assert.Contains(SavedEntities(), Function(e) e.StartsWith("TEXT|JL|150|299.7"))
         SetActiveLayer("0")
         Assert.Contains("[MsgBox] 请选择管线图层!", Run("_hzgx ", ""))
     End Sub
