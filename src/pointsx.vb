@@ -87,7 +87,7 @@ Public Class pointsx
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_L(dalei))
                 ' The symbol is inserted at half scale with no rotation; the label sits 0.25 up
                 ' and right of it.
-                insertblockref(fhm, New Point3d(管线点.Y坐标, 管线点.X坐标, 0), New Scale3d(0.5, 0.5, 0.5), 0)
+                SelectedEntity = acaddoc.HandleToObject(insertblockref(fhm, New Point3d(管线点.Y坐标, 管线点.X坐标, 0), New Scale3d(0.5, 0.5, 0.5), 0).Handle.ToString())
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_T(dalei))
                 addtext(New Point3d(管线点.Y坐标 + 0.25, 管线点.X坐标 + 0.25, 0), 管线点.管点预编点号, 1, 0)
             ElseIf TypeOf selectobj Is GXPoint.PSPoint Then             '污水管
@@ -100,7 +100,7 @@ Public Class pointsx
                 blkname = Getdalei(dalei)
                 Dim fhm As String = Module1.GetManholeCode(blkname, dalei, 管线点.附属物, 管线点.点特征, SysconConn)
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_L(dalei))
-                insertblockref(fhm, New Point3d(管线点.Y坐标, 管线点.X坐标, 0), New Scale3d(0.5, 0.5, 0.5), 0)
+                SelectedEntity = acaddoc.HandleToObject(insertblockref(fhm, New Point3d(管线点.Y坐标, 管线点.X坐标, 0), New Scale3d(0.5, 0.5, 0.5), 0).Handle.ToString())
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_T(dalei))
                 addtext(New Point3d(管线点.Y坐标 + 0.25, 管线点.X坐标 + 0.25, 0), 管线点.管点预编点号, 1, 0)
             ElseIf TypeOf selectobj Is GXPoint.DLPoint Then
@@ -113,7 +113,7 @@ Public Class pointsx
                 blkname = Getdalei(dalei)
                 Dim fhm As String = Module1.GetManholeCode(blkname, dalei, 管线点.附属物, 管线点.点特征, SysconConn)
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_L(dalei))
-                insertblockref(fhm, New Point3d(管线点.Y坐标, 管线点.X坐标, 0), New Scale3d(0.5, 0.5, 0.5), 0)
+                SelectedEntity = acaddoc.HandleToObject(insertblockref(fhm, New Point3d(管线点.Y坐标, 管线点.X坐标, 0), New Scale3d(0.5, 0.5, 0.5), 0).Handle.ToString())
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_T(dalei))
                 addtext(New Point3d(管线点.Y坐标 + 0.25, 管线点.X坐标 + 0.25, 0), 管线点.管点预编点号, 1, 0)
             ElseIf TypeOf selectobj Is GXPoint.TXPoint Then
@@ -126,7 +126,7 @@ Public Class pointsx
                 blkname = Getdalei(dalei)
                 Dim fhm As String = Module1.GetManholeCode(blkname, dalei, 管线点.附属物, 管线点.点特征, SysconConn)
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_L(dalei))
-                insertblockref(fhm, New Point3d(管线点.Y坐标, 管线点.X坐标, 0), New Scale3d(0.5, 0.5, 0.5), 0)
+                SelectedEntity = acaddoc.HandleToObject(insertblockref(fhm, New Point3d(管线点.Y坐标, 管线点.X坐标, 0), New Scale3d(0.5, 0.5, 0.5), 0).Handle.ToString())
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_T(dalei))
                 addtext(New Point3d(管线点.Y坐标 + 0.25, 管线点.X坐标 + 0.25, 0), 管线点.管点预编点号, 1, 0)
             ElseIf TypeOf selectobj Is GXPoint.RQPoint Then
@@ -139,7 +139,7 @@ Public Class pointsx
                 blkname = Getdalei(dalei)
                 Dim fhm As String = Module1.GetManholeCode(blkname, dalei, 管线点.附属物, 管线点.点特征, SysconConn)
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_L(dalei))
-                insertblockref(fhm, New Point3d(管线点.Y坐标, 管线点.X坐标, 0), New Scale3d(0.5, 0.5, 0.5), 0)
+                SelectedEntity = acaddoc.HandleToObject(insertblockref(fhm, New Point3d(管线点.Y坐标, 管线点.X坐标, 0), New Scale3d(0.5, 0.5, 0.5), 0).Handle.ToString())
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_T(dalei))
                 addtext(New Point3d(管线点.Y坐标 + 0.25, 管线点.X坐标 + 0.25, 0), 管线点.管点预编点号, 1, 0)
             ElseIf TypeOf selectobj Is GXPoint.GYPoint Then
@@ -152,7 +152,7 @@ Public Class pointsx
                 blkname = Getdalei(dalei)
                 Dim fhm As String = Module1.GetManholeCode(blkname, dalei, 管线点.附属物, 管线点.点特征, SysconConn)
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_L(dalei))
-                insertblockref(fhm, New Point3d(管线点.Y坐标, 管线点.X坐标, 0), New Scale3d(0.5, 0.5, 0.5), 0)
+                SelectedEntity = acaddoc.HandleToObject(insertblockref(fhm, New Point3d(管线点.Y坐标, 管线点.X坐标, 0), New Scale3d(0.5, 0.5, 0.5), 0).Handle.ToString())
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_T(dalei))
                 addtext(New Point3d(管线点.Y坐标 + 0.25, 管线点.X坐标 + 0.25, 0), 管线点.管点预编点号, 1, 0)
             ElseIf TypeOf selectobj Is GXPoint.QTPoint Then
@@ -165,7 +165,7 @@ Public Class pointsx
                 blkname = Getdalei(dalei)
                 Dim fhm As String = Module1.GetManholeCode(blkname, dalei, 管线点.附属物, 管线点.点特征, SysconConn)
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_L(dalei))
-                insertblockref(fhm, New Point3d(管线点.Y坐标, 管线点.X坐标, 0), New Scale3d(0.5, 0.5, 0.5), 0)
+                SelectedEntity = acaddoc.HandleToObject(insertblockref(fhm, New Point3d(管线点.Y坐标, 管线点.X坐标, 0), New Scale3d(0.5, 0.5, 0.5), 0).Handle.ToString())
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_T(dalei))
                 addtext(New Point3d(管线点.Y坐标 + 0.25, 管线点.X坐标 + 0.25, 0), 管线点.管点预编点号, 1, 0)
             ElseIf TypeOf selectobj Is GXLine.GSLine Then
@@ -173,7 +173,7 @@ Public Class pointsx
                 管线.Insert(sjkconn, SysconConn, Module1.ProjectName, Module1.ProjectCode)
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_L(管线.管线类别))
                 Dim qdpoint As New Point3d(管线.起点Y, 管线.起点X, 0), zdpoint As New Point3d(管线.终点Y, 管线.终点X, 0)
-                Module1.addline(qdpoint, zdpoint, 0)
+                SelectedEntity = acaddoc.HandleToObject(Module1.addline(qdpoint, zdpoint, 0).Handle.ToString())
                 Dim jd As Double, pspos(2) As Double, linejd As Double, linex As Double, liney As Double
                 ' Equal Y means the segment runs parallel to the drawing's Y axis, where the
                 ' arctangent below would divide by zero. The angle is set directly instead: 3π/2
@@ -225,7 +225,7 @@ Public Class pointsx
                 管线.Insert(sjkconn, SysconConn, Module1.ProjectName, Module1.ProjectCode)
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_L(管线.管线类别))
                 Dim qdpoint As New Point3d(管线.起点Y, 管线.起点X, 0), zdpoint As New Point3d(管线.终点Y, 管线.终点X, 0)
-                Module1.addline(qdpoint, zdpoint, 0)
+                SelectedEntity = acaddoc.HandleToObject(Module1.addline(qdpoint, zdpoint, 0).Handle.ToString())
                 Dim jd As Double, pspos(2) As Double, linejd As Double, linex As Double, liney As Double
                 If 管线.起点X > 管线.终点X And 管线.起点Y = 管线.终点Y Then
                     jd = Trim(Str(3 * 3.1415926 / 2))
@@ -265,7 +265,7 @@ Public Class pointsx
                 管线.Insert(sjkconn, SysconConn, Module1.ProjectName, Module1.ProjectCode)
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_L(管线.管线类别))
                 Dim qdpoint As New Point3d(管线.起点Y, 管线.起点X, 0), zdpoint As New Point3d(管线.终点Y, 管线.终点X, 0)
-                Module1.addline(qdpoint, zdpoint, 0)
+                SelectedEntity = acaddoc.HandleToObject(Module1.addline(qdpoint, zdpoint, 0).Handle.ToString())
                 Dim jd As Double, pspos(2) As Double, linejd As Double, linex As Double, liney As Double
                 If 管线.起点X > 管线.终点X And 管线.起点Y = 管线.终点Y Then
                     jd = Trim(Str(3 * 3.1415926 / 2))
@@ -301,7 +301,7 @@ Public Class pointsx
                 管线.Insert(sjkconn, SysconConn, Module1.ProjectName, Module1.ProjectCode)
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_L(管线.管线类别))
                 Dim qdpoint As New Point3d(管线.起点Y, 管线.起点X, 0), zdpoint As New Point3d(管线.终点Y, 管线.终点X, 0)
-                Module1.addline(qdpoint, zdpoint, 0)
+                SelectedEntity = acaddoc.HandleToObject(Module1.addline(qdpoint, zdpoint, 0).Handle.ToString())
                 Dim jd As Double, pspos(2) As Double, linejd As Double, linex As Double, liney As Double
                 If 管线.起点X > 管线.终点X And 管线.起点Y = 管线.终点Y Then
                     jd = Trim(Str(3 * 3.1415926 / 2))
@@ -337,7 +337,7 @@ Public Class pointsx
                 管线.Insert(sjkconn, SysconConn, Module1.ProjectName, Module1.ProjectCode)
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_L(管线.管线类别))
                 Dim qdpoint As New Point3d(管线.起点Y, 管线.起点X, 0), zdpoint As New Point3d(管线.终点Y, 管线.终点X, 0)
-                Module1.addline(qdpoint, zdpoint, 0)
+                SelectedEntity = acaddoc.HandleToObject(Module1.addline(qdpoint, zdpoint, 0).Handle.ToString())
                 Dim jd As Double, pspos(2) As Double, linejd As Double, linex As Double, liney As Double
                 If 管线.起点X > 管线.终点X And 管线.起点Y = 管线.终点Y Then
                     jd = Trim(Str(3 * 3.1415926 / 2))
@@ -373,7 +373,7 @@ Public Class pointsx
                 管线.Insert(sjkconn, SysconConn, Module1.ProjectName, Module1.ProjectCode)
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_L(管线.管线类别))
                 Dim qdpoint As New Point3d(管线.起点Y, 管线.起点X, 0), zdpoint As New Point3d(管线.终点Y, 管线.终点X, 0)
-                Module1.addline(qdpoint, zdpoint, 0)
+                SelectedEntity = acaddoc.HandleToObject(Module1.addline(qdpoint, zdpoint, 0).Handle.ToString())
                 Dim jd As Double, pspos(2) As Double, linejd As Double, linex As Double, liney As Double
                 If 管线.起点X > 管线.终点X And 管线.起点Y = 管线.终点Y Then
                     jd = Trim(Str(3 * 3.1415926 / 2))
@@ -409,7 +409,7 @@ Public Class pointsx
                 管线.Insert(sjkconn, SysconConn, Module1.ProjectName, Module1.ProjectCode)
                 acaddoc.ActiveLayer = acaddoc.Layers.Item(GetLayerName_L(管线.管线类别))
                 Dim qdpoint As New Point3d(管线.起点Y, 管线.起点X, 0), zdpoint As New Point3d(管线.终点Y, 管线.终点X, 0)
-                Module1.addline(qdpoint, zdpoint, 0)
+                SelectedEntity = acaddoc.HandleToObject(Module1.addline(qdpoint, zdpoint, 0).Handle.ToString())
                 Dim jd As Double, pspos(2) As Double, linejd As Double, linex As Double, liney As Double
                 If 管线.起点X > 管线.终点X And 管线.起点Y = 管线.终点Y Then
                     jd = Trim(Str(3 * 3.1415926 / 2))

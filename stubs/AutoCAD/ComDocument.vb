@@ -109,6 +109,11 @@ Namespace AutoCAD
             Variables(name) = value
         End Sub
 
+        ' The entity whose handle (hex) is given; an unknown handle fails, as in AutoCAD.
+        Public Function HandleToObject(handle As String) As Object
+            Return Com.Wrap(Me, Db.GetObjectId(False, New Autodesk.AutoCAD.DatabaseServices.Handle(Convert.ToInt64(handle, 16)), 0))
+        End Function
+
         ' Erases the layers, text styles and block definitions that nothing refers to.
         Public Sub PurgeAll()
             Com.Purge(Me)

@@ -387,6 +387,14 @@ Public Class EditingToolsTests
         Assert.Equal({"1005.5,2030"}, EdRows(db, "select X,Y from Point where DH='JS2'"))
         Assert.Equal("GS_TCD@2030,1005.5", EdDesc(EdEnts().First(Function(e) EdHx(e) = EdBlockAt(2030, 1005.5))))
         Assert.Equal(2, EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.Line)().Count(Function(l) EdDesc(l).Contains("2030,1005.5")))
+        ' 新增 of a copy, then 保存 twice: the second save moves the copy it drew, not the point 查询 picked.
+        EdPress(PointSettings, "复制当前ToolStripMenuItem")
+        EdPress(PointSettings, "ToolStripDropDownButton1")
+        EdPress(PointSettings, "ToolStripButton2")
+        EdGrid().X坐标 = 1010
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Equal({"GS_TCD@2000,1000", "GS_TCD@2030,1005.5", "GS_TCD@2031,1010"}, EdEnts().Select(Function(e) EdDesc(e)).Where(Function(d) d.StartsWith("GS_TCD@")).ToArray())
+        Assert.Equal(2, EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.Line)().Count(Function(l) EdDesc(l).Contains("2030,1005.5")))
     End Sub
 
     <Fact>
@@ -427,6 +435,11 @@ Public Class EditingToolsTests
         Assert.Equal("YT", EdTextAt("200").Layer)
         ' Drawn straight up, the line's size label sits beside its midpoint.
         Assert.Contains(EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.DBText)(), Function(t) t.TextString = "200" AndAlso Math.Abs(t.Position.X - 1999.7) < 0.001 AndAlso Math.Abs(t.Position.Y - 1075) < 0.001)
+        ' A second save moves the line the first one drew, not the drain line it was copied from.
+        EdGrid().终点X = 1100
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Contains(EdEnts(), Function(e) EdDesc(e) = "2000,1060-2000,1100")
+        Assert.Contains(EdEnts(), Function(e) EdDesc(e) = "2000,1040-2030,1040")
     End Sub
 
     <Fact>
