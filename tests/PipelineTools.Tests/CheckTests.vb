@@ -94,10 +94,11 @@ Public Class CheckTests
     <InlineData("sjwzxjc", "数据完整性", "管线完整性检查", "update Point set Address=null where DH='JS2';update Line set Material='' where qdh='JS1'",
         "001,JS2,,没有道路名称|002,JS1,JS2,没有管线材料")>
     <InlineData("sjgfxjc", "数据规范性", "管线规范性检查", "update Point set WellShape='三角形' where DH='JS1';update Line set EmBed='埋地' where qdh='JS1'",
-        "001,JS1,JS2,管线埋设方式不规范：埋地|002,JS1,JS2,井盖形状不规范：三角形")>
+        "001,JS1,JS2,管线埋设方式不规范：埋地|002,JS1,,井盖形状不规范：三角形")>
     <InlineData("sjhlxjc", "数据合理性", "", "update Line set status='废弃' where qdh='JS1';update Point set DataSource='5' where DH='JS2'",
         "001,JS1,JS2,使用状态错误:废弃|002,JS2,,数据来源错误:5")>
-    <InlineData("dtzjjjc", "点特征与夹角问题", "点特征夹角检查", "update Point set Feature='拐点' where DH='JS2';update Point set Feature='直线点' where DH='JS3';insert into Line(qdh,zdh,FlowDir,startx,starty,endx,endy) values('JS3','JS4','+',1040,2040,1060,2040)",
+    <InlineData("dtzjjjc", "点特征与夹角问题", "点特征夹角检查", "update Point set Feature='拐点' where DH='JS2';update Point set Feature='直线点' where DH='JS3';insert into Line(qdh,zdh,FlowDir,startx,starty,endx,endy) values('JS3','JS4','+',1040,2040,1060,2040);" &
+        "insert into Point(DH,Feature,X,Y) values('JS5','直线点',2000,3000),('JS6','直线点',3000,3000);insert into Line(qdh,zdh,FlowDir,startx,starty,endx,endy) values('JS5','K1','+',2000,3000,2000,3020),('K2','JS5','+',2000,2980,2000,3000),('JS6','K3','+',3000,3000,3020,3000),('K4','JS6','+',2980,3000,3000,3000)",
         "001,JS2,,夹角(3.142弧度/180.00度)，点特征应改为直线点|002,JS3,,夹角(2.356弧度/135.00度)，点特征不应为直线点")>
     Public Sub CheckReportsExactlyItsFaults(cmd As String, errtype As String, logName As String, faults As String, expected As String)
         Dim db = ChkProject()
@@ -116,6 +117,16 @@ Public Class CheckTests
         For i = 0 To rows.Length - 1
             Assert.StartsWith((i + 1) & " 点号 " & rows(i).Split(","c)(1), block(i))
         Next
+    End Sub
+
+    ' sjgfxjc clears its voltage findings (电压规范性) before a rerun, as it does its other findings.
+    <Fact>
+    Public Sub SjgfxjcRerunKeepsOneVoltageFinding()
+        Dim db = ChkProject()
+        Exec(db, "insert into Line(qdh,zdh,ZType,Voltage) values('JS3','JS4','DL','10KV')")
+        Run("_sjgfxjc ", "")
+        Run("_sjgfxjc ", "")
+        Assert.Equal({"001,JS3,JS4, 管线电压不规范：10KV"}, ChkFindings("电压规范性"))
     End Sub
 
     ' The imports stamp every row with the default survey unit code (LastPRJInfo's T004): sjhlxjc knows it.
@@ -216,6 +227,15 @@ Public Class CheckTests
         ChkUi(Sub() menu.Items(0).PerformClick())
         Assert.Equal({"001,JS2,,三通 2个方向，点特征与方向数不符"}, ChkFindings("点特征方向数"))
         Assert.Equal({"001,JS2,,三通 2个方向，点特征与方向数不符"}, ChkShown())
+        ' A finding whose STRERR holds commas (sjcfjc's coordinates) leaves err too.
+        Exec(db, "insert into ZB(DH,X,Y,H) values('K1',3000,4000,5),('K1',null,null,null)")
+        Run("_sjcfjc ", "")
+        ChkUi(Sub() combo.SelectedIndex = combo.FindStringExact("重复数据检查"))
+        r = list.GetItemRectangle(0)
+        ChkUi(Sub() ChkRaise(list, "OnMouseDown", New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Right, 1, r.X + 2, r.Y + 2, 0)))
+        ChkUi(Sub() menu.Items(0).PerformClick())
+        Assert.Equal({"002,K1,,0,0,0"}, ChkFindings("重复数据"))
+        Assert.Equal({"002,K1,,0,0,0"}, ChkShown())
     End Sub
 
     ' With no project open the checks and gxzhxjc say so and run nothing.
