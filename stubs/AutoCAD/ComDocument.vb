@@ -111,7 +111,7 @@ Namespace AutoCAD
 
         ' The entity whose handle (hex) is given; an unknown handle fails, as in AutoCAD.
         Public Function HandleToObject(handle As String) As Object
-            Return Com.Wrap(Me, Db.GetObjectId(False, New Autodesk.AutoCAD.DatabaseServices.Handle(Convert.ToInt64(handle, 16)), 0))
+            Return Com.Wrap(Me, Db.Objects(Convert.ToInt64(handle, 16)).ObjectId)
         End Function
 
         ' Erases the layers, text styles and block definitions that nothing refers to.
