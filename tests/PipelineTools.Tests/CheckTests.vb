@@ -53,21 +53,6 @@ Public Module CheckTestData
         End Using
     End Function
 
-    ' Runs a window action as the host runs a command (dialogs answered from answers), then what it queued.
-    Public Function ChkUi(action As Action, ParamArray answers As String()) As String
-        Dim sw As New StringWriter()
-        Host.Output = sw
-        Host.Input = New StringReader(String.Join(vbLf, answers) & vbLf)
-        Host.Execute(action)
-        Host.RunLine("")
-        Return sw.ToString()
-    End Function
-
-    ' Raises a control's event as Windows does, through its protected On... method.
-    Public Sub ChkRaise(c As System.Windows.Forms.Control, method As String, e As EventArgs)
-        GetType(System.Windows.Forms.Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
-    End Sub
-
     ' The err rows of one check type as "IID,QDH,ZDH,STRERR", in IID order.
     Public Function ChkFindings(errtype As String) As String()
         Dim t = Query(ChkErrorDb, "select Errtype,IID,QDH,ZDH,STRERR from err order by IID")
@@ -211,29 +196,22 @@ Public Class CheckTests
         Dim db = ChkProject()
         Exec(db, "delete from Line where qdh='JS3';update Point set Feature='三通' where DH='JS2'")
         Run("_wfjljc _dtzfxsjc ", "")
-        Dim combo = CType(ChkControl("ComboBox1"), System.Windows.Forms.ComboBox)
-        Dim list = CType(ChkControl("ListBox1"), System.Windows.Forms.ListBox)
-        ChkUi(Sub() combo.SelectedIndex = combo.FindStringExact("往返记录检查"))
+        Run("@set Errorfrm/ComboBox1=往返记录检查")
         Assert.Equal({"001,JS2,JS3,少往返记录"}, ChkShown())
-        Assert.Contains("[MsgBox] File not found.", ChkUi(Sub() CType(ChkControl("Button1"), System.Windows.Forms.Button).PerformClick(), ""))
+        Assert.Contains("[MsgBox] File not found.", Run("@click Errorfrm/Button1", ""))
         Assert.Contains("1 点号 JS2 -> JS3 少往返记录", File.ReadAllText(Path.Combine(datamulu, "往返记录检查.txt")))
-        ChkUi(Sub() combo.SelectedIndex = combo.FindStringExact("点特征和方向数检查"))
-        list.SelectedIndex = 0
-        Assert.Contains("ZOOM w 2010,1010 2030,1030", ChkUi(Sub() ChkRaise(list, "OnDoubleClick", EventArgs.Empty)))
-        Dim r = list.GetItemRectangle(1)
-        ChkUi(Sub() ChkRaise(list, "OnMouseDown", New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Right, 1, r.X + 2, r.Y + 2, 0)))
-        Dim menu = CType(errfrm1.GetType().GetProperty("ContextMenuStrip1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(errfrm1), System.Windows.Forms.ContextMenuStrip)
-        Assert.True(menu.Visible)
-        ChkUi(Sub() menu.Items(0).PerformClick())
+        Run("@set Errorfrm/ComboBox1=点特征和方向数检查")
+        Assert.Contains("ZOOM w 2010,1010 2030,1030", Run("@dblclick Errorfrm/ListBox1=" & ChkShown()(0)))
+        Run("@rclick Errorfrm/ListBox1=" & ChkShown()(1))
+        Run("@click Errorfrm/删除")
         Assert.Equal({"001,JS2,,三通 2个方向，点特征与方向数不符"}, ChkFindings("点特征方向数"))
         Assert.Equal({"001,JS2,,三通 2个方向，点特征与方向数不符"}, ChkShown())
         ' A finding whose STRERR holds commas (sjcfjc's coordinates) leaves err too.
         Exec(db, "insert into ZB(DH,X,Y,H) values('K1',3000,4000,5),('K1',null,null,null)")
         Run("_sjcfjc ", "")
-        ChkUi(Sub() combo.SelectedIndex = combo.FindStringExact("重复数据检查"))
-        r = list.GetItemRectangle(0)
-        ChkUi(Sub() ChkRaise(list, "OnMouseDown", New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Right, 1, r.X + 2, r.Y + 2, 0)))
-        ChkUi(Sub() menu.Items(0).PerformClick())
+        Run("@set Errorfrm/ComboBox1=重复数据检查")
+        Run("@rclick Errorfrm/ListBox1=" & ChkShown()(0))
+        Run("@click Errorfrm/删除")
         Assert.Equal({"002,K1,,0,0,0"}, ChkFindings("重复数据"))
         Assert.Equal({"002,K1,,0,0,0"}, ChkShown())
     End Sub

@@ -76,18 +76,10 @@ Public Module EditingToolsTestData
         Return owner.GetType().GetProperty(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public).GetValue(owner)
     End Function
 
-    ' Clicks a palette or form button as the user does, then runs what it queued; answers go to its prompts and dialogs.
-    Public Function EdPress(item As Object, ParamArray answers As String()) As String
-        Dim sw As New StringWriter()
-        Host.Output = sw
-        Host.Input = New StringReader(String.Join(vbLf, answers) & vbLf)
-        Host.Execute(Sub() If TypeOf item Is System.Windows.Forms.ToolStripSplitButton Then item.PerformButtonClick() Else item.PerformClick())
-        Host.RunLine("")
-        Return sw.ToString()
-    End Function
-
+    ' Clicks a palette or form button as the user does (an @click line), then runs what it queued; answers go to its
+    ' prompts and dialogs.
     Public Function EdPress(owner As Object, name As String, ParamArray answers As String()) As String
-        Return EdPress(EdMember(owner, name), answers)
+        Return Run("@click " & If(TypeOf owner Is System.Windows.Forms.Form, owner.Name, owner.GetType().Name) & "/" & name, answers)
     End Function
 
     ' A drawing of the pipe project made by gxct.
@@ -209,8 +201,7 @@ Public Class EditingToolsTests
         If ThirdPalette IsNot Nothing AndAlso ThirdPalette.Visible Then Run("_bjcq ")
         Run("_bjcq ")
         Assert.True(ThirdPalette.Visible)
-        Dim palette = System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().First(Function(f) f.Name = "管线编辑")
-        Assert.Contains("Command: zjgxtc", EdPress(palette.Controls.Find("增加管线图层", True)(0)))
+        Assert.Contains("Command: zjgxtc", Run("@click 管线编辑/增加管线图层"))
         Assert.False(EdLayerOff("GT"))
         Assert.Equal("JL", CType(Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication, AutoCAD.AcadApplication).ActiveDocument.ActiveLayer.Name)
     End Sub
