@@ -35,39 +35,33 @@ Public Class xmsz
         ProjectName = ProjectNameTextBox.Text
         ProjectCode = Prj_NoTextBox.Text
         sunit = TCUnitTextBox.Text
-        Dim cn As System.Data.OleDb.OleDbConnection = PipelineCommands.OpenAccessFile(dbSource)
-        If cn IsNot Nothing Then
-            Dim sql As String
-            If hasRow Then
-                sql = "update ProjectInfo set " & String.Join("=?,", Cols) & "=?"
-            Else
-                sql = "insert into ProjectInfo (" & String.Join(",", Cols) & ") values (" &
-                    String.Join(",", System.Linq.Enumerable.Repeat("?", Cols.Length)) & ")"
-            End If
-            Dim cmd As New System.Data.OleDb.OleDbCommand(sql, cn)
-            For Each c As String In Cols
-                Dim t As String = Controls(c & "TextBox").Text
-                ' An empty date is stored as null, not as empty text.
-                cmd.Parameters.AddWithValue("?", If(t = "" And c.EndsWith("Date"), CObj(DBNull.Value), t))
-            Next
-            cmd.ExecuteNonQuery()
-            cn.Close()
+        If hasRow Then
+            Save(dbSource, "update ProjectInfo set " & String.Join("=?,", Cols) & "=?")
+        Else
+            Save(dbSource, "insert into ProjectInfo (" & String.Join(",", Cols) & ") values (" &
+                String.Join(",", System.Linq.Enumerable.Repeat("?", Cols.Length)) & ")")
         End If
         ' The same values into GXSJBZK_SZ.mdb's LastPRJInfo, in the columns xjxm and dkxm fill a new
         ' project and the globals from.
-        cn = PipelineCommands.OpenAccessFile(syspath & "\gxsystem\GXSJBZK_SZ.mdb")
-        If cn IsNot Nothing Then
-            Dim cmd As New System.Data.OleDb.OleDbCommand("update LastPRJInfo set " & String.Join("=?,", Cols).Replace("JSUnit", "jsdwDM").Replace("TCUnit", "dwmcDM") & "=?,Prj_Name=?,TCUnit=?", cn)
-            For Each c As String In Cols
-                Dim t As String = Controls(c & "TextBox").Text
-                cmd.Parameters.AddWithValue("?", If(t = "" And c.EndsWith("Date"), CObj(DBNull.Value), t))
-            Next
-            cmd.Parameters.AddWithValue("?", ProjectName)
-            cmd.Parameters.AddWithValue("?", sunit)
-            cmd.ExecuteNonQuery()
-            cn.Close()
-        End If
+        Save(syspath & "\gxsystem\GXSJBZK_SZ.mdb", "update LastPRJInfo set " & String.Join("=?,", Cols).Replace("JSUnit", "jsdwDM").Replace("TCUnit", "dwmcDM") & "=?,Prj_Name=?,TCUnit=?", ProjectName, sunit)
         Close()
+    End Sub
+
+    ' Runs sql on the database file (when it opens) with the boxes' values in Cols order, then extra.
+    Private Sub Save(file As String, sql As String, ParamArray extra As Object())
+        Dim cn As System.Data.OleDb.OleDbConnection = PipelineCommands.OpenAccessFile(file)
+        If cn Is Nothing Then Return
+        Dim cmd As New System.Data.OleDb.OleDbCommand(sql, cn)
+        For Each c As String In Cols
+            Dim t As String = Controls(c & "TextBox").Text
+            ' An empty date is stored as null, not as empty text.
+            cmd.Parameters.AddWithValue("?", If(t = "" And c.EndsWith("Date"), CObj(DBNull.Value), t))
+        Next
+        For Each v As Object In extra
+            cmd.Parameters.AddWithValue("?", v)
+        Next
+        cmd.ExecuteNonQuery()
+        cn.Close()
     End Sub
 
     Private Sub ButtonCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonCancel.Click
