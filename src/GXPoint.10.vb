@@ -574,7 +574,7 @@ Partial Public Class GXPoint
             sbf.Append("PointPosition = ?,")
             sbfValues.Add(PointPosition.ToString)
             sbf.Append("Operator = ?,")
-            sbfValues.Add([Operator].ToString)
+            sbfValues.Add(If([Operator], ""))
             sbf.Append("[Note] = ?,")
             sbfValues.Add(Note)
             sbf.Append("SurfBldg = ?,")

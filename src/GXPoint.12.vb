@@ -42,13 +42,13 @@ Partial Public Class GXPoint
             sbString.Append("SDate = '" & SDate.ToLongDateString & "',") '上传时间 
             sbString.Append("status = '" & status.ToString() & "',") '状态 
             sbString.Append("PointPosition = '" & PointPosition.ToString() & "',") '点位位置 
-            sbString.Append("Operator = '" & SqlText([Operator].ToString()) & "',") '测量人员 
+            sbString.Append("Operator = '" & SqlText(If([Operator], "")) & "',") '测量人员 
             sbString.Append("[Note] = '" & SqlText(Note) & "',")
 
 
             sbString.Append("SurfBldg = '" & SqlText(SurfBldg) & "',")
             If WellDeep <> 0 Then sbString.Append("WellDeep = " & WellDeep & ",") '沉头深 
-            sbString.Append("WellShape = '" & SqlText(WellShape.ToString()) & "',") '窨井形状 
+            sbString.Append("WellShape = '" & SqlText(If(WellShape, "")) & "',") '窨井形状 
             sbString.Append("WellMaterial = '" & SqlText(WellMaterial) & "',") '窨井材质 
             sbString.Append("WellSize = '" & SqlText(WellSize) & "',") '窨井规格 
             sbString.Append("Offset = '" & SqlText(Offset) & "',") '点位偏心 

@@ -95,7 +95,7 @@ Partial Public Class GXPoint
             ' Enums are written by member name here, e.g. 车行道 rather than 2.
             str1.Append("status = '" & status.ToString & "',")
             str1.Append("PointPosition = '" & PointPosition.ToString & "',")
-            str1.Append("Operator = '" & SqlText([Operator].ToString) & "',")
+            str1.Append("Operator = '" & SqlText(If([Operator], "")) & "',")
             str1.Append("[Note] = '" & SqlText(Note) & "',")
             If WellPipes <> 0 Then
                 str1.Append("WellPipes = " & WellPipes & ",")
@@ -105,7 +105,7 @@ Partial Public Class GXPoint
             If WellDeep <> 0 Then
                 str1.Append("WellDeep = " & WellDeep & ",")
             End If
-            str1.Append("WellShape = '" & SqlText(WellShape.ToString) & "',")
+            str1.Append("WellShape = '" & SqlText(If(WellShape, "")) & "',")
             str1.Append("WellMaterial = '" & SqlText(WellMaterial) & "',")
             str1.Append("WellSize = '" & SqlText(WellSize) & "',")
 
@@ -124,7 +124,7 @@ Partial Public Class GXPoint
             str1.Append("FeaMaterial = '" & SqlText(FeaMaterial) & "',")
             str1.Append("Spec = '" & SqlText(Spec) & "',")
             str1.Append("Model = '" & SqlText(Model) & "',")
-            str1.Append("Interface = '" & SqlText([Interface].ToString) & "',")
+            str1.Append("Interface = '" & SqlText(If([Interface], "")) & "',")
             str1.Append("DataSource = '" & DataSource.ToString & "',")
 
             Dim gxzl, zlbm As String

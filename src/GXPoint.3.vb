@@ -315,7 +315,7 @@ Partial Public Class GXPoint
                 builder.Append("Type = ?,")
                 values.Add(Me.Type)
                 builder.Append("Feature = ?,")
-                values.Add(Me.Feature.ToString)
+                values.Add(If(Me.Feature, ""))
                 builder.Append("Subsid = ?,")
                 values.Add(Me.Subsid)
                 ' A zero coordinate or height is left out of the SET list, so the stored value
@@ -342,7 +342,7 @@ Partial Public Class GXPoint
                 builder.Append("status = '" & Me.status.ToString & "',")
                 builder.Append("PointPosition = '" & Me.PointPosition.ToString & "',")
                 builder.Append("Operator = ?,")
-                values.Add(Me.Operator.ToString)
+                values.Add(If(Me.Operator, ""))
                 builder.Append("[Note] = ?,")
                 values.Add(Me.Note)
                 builder.Append("SurfBldg = ?,")
@@ -351,7 +351,7 @@ Partial Public Class GXPoint
                     builder.Append("WellDeep = " & Me.WellDeep & ",")
                 End If
                 builder.Append("WellShape = ?,")
-                values.Add(Me.WellShape.ToString)
+                values.Add(If(Me.WellShape, ""))
                 builder.Append("WellMaterial = ?,")
                 values.Add(Me.WellMaterial)
                 builder.Append("WellSize = ?,")
@@ -366,7 +366,7 @@ Partial Public Class GXPoint
                 values.Add(Me.Model)
                 '添加Interface
                 builder.Append("Interface = ?,")
-                values.Add(Me.Interface.ToString)
+                values.Add(If(Me.Interface, ""))
                 builder.Append("DataSource = '" & Me.DataSource.ToString & "',")
 
                 '添加ZType
@@ -535,7 +535,7 @@ Partial Public Class GXPoint
             values.Add(zgxzl)
             builder2.Append("[ZType],")
             builder.Append("?,")
-            values.Add(Me.Feature.ToString)
+            values.Add(If(Me.Feature, ""))
             builder2.Append("[Feature],")
             builder.Append("?,")
             values.Add(Me.Subsid)

@@ -42,7 +42,7 @@ Partial Public Class GXPoint
             sb.Append("status = '" & status.ToString & "',")
             sb.Append("PointPosition = '" & PointPosition.ToString & "',")
             sb.Append("Operator = ?,")
-            values.Add([Operator].ToString)
+            values.Add(If([Operator], ""))
             sb.Append("[Note] = ?,")
             values.Add(If(Note, ""))
             sb.Append("SurfBldg = ?,")
@@ -63,7 +63,7 @@ Partial Public Class GXPoint
             sb.Append("Model = ?,")
             values.Add(If(Model, ""))
             sb.Append("Interface = ?,")
-            values.Add([Interface].ToString)
+            values.Add(If([Interface], ""))
             sb.Append("DataSource = '" & DataSource.ToString & "',")
 
             Dim ztype1 As String = Module1.Getdalei(Me.Type)

@@ -264,7 +264,7 @@ Partial Public Class GXPoint
             sbsql.Append("status = '" & Me.status.ToString & "',")
             sbsql.Append("PointPosition = '" & Me.PointPosition.ToString & "',")
             sbsql.Append("Operator = ?,")
-            pars.Add(Me.[Operator].ToString)
+            pars.Add(If(Me.[Operator], ""))
             sbsql.Append("[Note] = ?,")
             pars.Add(Me.Note)
             sbsql.Append("SurfBldg = ?,")

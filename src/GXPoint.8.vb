@@ -125,7 +125,7 @@ Partial Public Class GXPoint
             ' Enums are written by member name, for example "人行道", not by their number.
             strSQL.Append("status = " + AddSqlParam(pars, status.ToString) + ",")
             strSQL.Append("PointPosition = " + AddSqlParam(pars, PointPosition.ToString) + ",")
-            strSQL.Append("Operator = " + AddSqlParam(pars, [Operator].ToString) + ",")
+            strSQL.Append("Operator = " + AddSqlParam(pars, If([Operator], "")) + ",")
             strSQL.Append("[Note] = " + AddSqlParam(pars, Note) + ",")
             strSQL.Append("SurfBldg = " + AddSqlParam(pars, SurfBldg) + ",")
             If WellDeep <> 0 Then

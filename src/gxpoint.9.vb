@@ -293,7 +293,7 @@ Partial Public Class GXPoint
             strSet.Append("SDate = '" & Me.SDate.ToLongDateString & "',")
             strSet.Append("status = '" & Me.status.ToString & "',")
             strSet.Append("PointPosition = '" & Me.PointPosition.ToString & "',")
-            strSet.Append("Operator = '" & SqlText(Me.Operator.ToString) & "',")
+            strSet.Append("Operator = '" & SqlText(If(Me.Operator, "")) & "',")
             strSet.Append("[Note] = '" & SqlText(Me.Note) & "',")
             strSet.Append("SurfBldg = '" & SqlText(Me.SurfBldg) & "',")
             If Me.WellDeep <> 0 Then
@@ -306,7 +306,7 @@ Partial Public Class GXPoint
             strSet.Append("Offset = '" & SqlText(Me.Offset) & "',")
             strSet.Append("FeaMaterial = '" & SqlText(Me.FeaMaterial) & "',")
             strSet.Append("Spec = '" & SqlText(Me.Spec) & "',")
-            strSet.Append("Interface = '" & SqlText(Me.Interface.ToString) & "',")
+            strSet.Append("Interface = '" & SqlText(If(Me.Interface, "")) & "',")
             strSet.Append("DataSource = '" & Me.DataSource.ToString & "',")
 
             Dim sqlstr2, zbdm, dh1, Code, strFeature As String

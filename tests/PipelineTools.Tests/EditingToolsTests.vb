@@ -392,11 +392,13 @@ Public Class EditingToolsTests
         EdPress(PointSettings, "ToolStripDropDownButton1", "RadioButton1=1", "ComboBox1=JS", "OK")
         Assert.IsType(Of GXPoint.GSPoint)(EdGrid())
         EdGrid().管点预编点号 = "JS9"
-        EdGrid().点特征 = "直线点"
+        EdGrid().附属物 = "阀门井" ' no 点特征, 运营单位, 井盖形状 or 接口方式: each is stored as empty text
         ClickStatus = "X坐标"
         Run("", "2050,1050")
         EdPress(PointSettings, "ToolStripButton2")
-        Assert.Equal({"JS9,JS,GS,1050,2050"}, EdRows(db, "select DH,Type,ZType,X,Y from Point where DH='JS9'"))
+        EdGrid().X坐标 = 1060
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Equal({"JS9,JS,GS,1060,2050,"}, EdRows(db, "select DH,Type,ZType,X,Y,Feature || Operator || WellShape || Interface from Point where DH='JS9'"))
         Assert.Equal("JL", EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.BlockReference)().Single(Function(b) b.Position.X = 2050).Layer)
         Assert.Equal("JT", EdTextAt("JS9").Layer)
         EdPress(PointSettings, "复制当前ToolStripMenuItem")
