@@ -199,9 +199,9 @@ Partial Public Class PipelineCommands
                         ' Text dates are parsed by Convert.ToDateTime under the current culture,
                         ' then reformatted the same way as a date cell.
                         Try
-                            mdate = ws_gs.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
+                            Dim cellText As String = ws_gs.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                             Dim da As Date
-                            da = If(mdate = "", Date.MaxValue, Convert.ToDateTime(mdate))
+                            da = If(cellText = "", Date.MaxValue, Convert.ToDateTime(cellText))
                             mdate = da.ToLongDateString
                         Catch
 
@@ -343,9 +343,9 @@ Partial Public Class PipelineCommands
                     Catch
 
                         Try
-                            mdate = ws_mq.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
+                            Dim cellText As String = ws_mq.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                             Dim da As Date
-                            da = If(mdate = "", Date.MaxValue, Convert.ToDateTime(mdate))
+                            da = If(cellText = "", Date.MaxValue, Convert.ToDateTime(cellText))
                             mdate = da.ToLongDateString
                         Catch
 
@@ -468,9 +468,9 @@ Partial Public Class PipelineCommands
                     Catch
 
                         Try
-                            mdate = ws_ps.GetRow(i).GetCell(11, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
+                            Dim cellText As String = ws_ps.GetRow(i).GetCell(11, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                             Dim da As Date
-                            da = If(mdate = "", Date.MaxValue, Convert.ToDateTime(mdate))
+                            da = If(cellText = "", Date.MaxValue, Convert.ToDateTime(cellText))
                             mdate = da.ToLongDateString
                         Catch
 
@@ -617,9 +617,9 @@ Partial Public Class PipelineCommands
                     Catch
 
                         Try
-                            mdate = ws_dx.GetRow(i).GetCell(13, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
+                            Dim cellText As String = ws_dx.GetRow(i).GetCell(13, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                             Dim da As Date
-                            da = If(mdate = "", Date.MaxValue, Convert.ToDateTime(mdate))
+                            da = If(cellText = "", Date.MaxValue, Convert.ToDateTime(cellText))
                             mdate = da.ToLongDateString
                         Catch
 
@@ -766,9 +766,9 @@ Partial Public Class PipelineCommands
                     Catch
 
                         Try
-                            mdate = ws_dl.GetRow(i).GetCell(14, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
+                            Dim cellText As String = ws_dl.GetRow(i).GetCell(14, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                             Dim da As Date
-                            da = If(mdate = "", Date.MaxValue, Convert.ToDateTime(mdate))
+                            da = If(cellText = "", Date.MaxValue, Convert.ToDateTime(cellText))
                             mdate = da.ToLongDateString
                         Catch
 
@@ -882,9 +882,9 @@ Partial Public Class PipelineCommands
                     Catch
 
                         Try
-                            mdate = ws_gy.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
+                            Dim cellText As String = ws_gy.GetRow(i).GetCell(10, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                             Dim da As Date
-                            da = If(mdate = "", Date.MaxValue, Convert.ToDateTime(mdate))
+                            da = If(cellText = "", Date.MaxValue, Convert.ToDateTime(cellText))
                             mdate = da.ToLongDateString
                         Catch
 

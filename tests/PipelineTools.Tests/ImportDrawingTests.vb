@@ -172,19 +172,20 @@ Public Class ImportDrawingTests
         s("给水") = New String()() {head, New String() {"J1", "J2", "测绘院", "铸铁", "200", "直埋", "", "阀门", "1.2", "", "2010-05-01", ""},
                            New String() {"J2", "J1", "测绘院", "铸铁", "200", "直埋", "三通", "", "约1米", "", "2010-05-02", ""},
                            New String() {"", "J3", "测绘院", "铸铁", "150", "直埋", "三通", "", "1.3", "", "2010-05-02", ""}}
-        ' R1's date cell is blank: stored as null.
-        s("煤气") = New String()() {head, New String() {"R1", "R2", "燃气公司", "钢", "100", "直埋", "", "", "0.9", ""}}
+        ' R1's date cell is blank, R2's holds text that is no date: both are stored as null.
+        s("煤气") = New String()() {head, New String() {"R1", "R2", "燃气公司", "钢", "100", "直埋", "", "", "0.9", ""},
+                           New String() {"R2", "R1", "燃气公司", "钢", "100", "直埋", "", "", "0.9", "", "不详"}}
         Dim out = Run("_gxsjdrj ", SurveyXls(s), "")
         Assert.Contains("完毕！", out)
         Dim pts = Query(db, "select DH,Type,ZType,Subsid,cast(MDate as text) as d from Point order by ID")
-        Assert.Equal({"J1", "J2", "R1"}, ColumnOf(pts, "DH"))
-        Assert.Equal({"JS", "JS", "TQ"}, ColumnOf(pts, "Type"))
-        Assert.Equal({"GS", "GS", "RQ"}, ColumnOf(pts, "ZType"))
+        Assert.Equal({"J1", "J2", "R1", "R2"}, ColumnOf(pts, "DH"))
+        Assert.Equal({"JS", "JS", "TQ", "TQ"}, ColumnOf(pts, "Type"))
+        Assert.Equal({"GS", "GS", "RQ", "RQ"}, ColumnOf(pts, "ZType"))
         Assert.Equal("阀门", pts.Rows(0)("Subsid"))
         Assert.Equal(New Date(2010, 5, 1).ToLongDateString(), pts.Rows(0)("d"))
-        Assert.True(IsDBNull(pts.Rows(2)("d")))
+        Assert.True(IsDBNull(pts.Rows(2)("d")) And IsDBNull(pts.Rows(3)("d")))
         Dim lines = Query(db, "select qdh || '-' || zdh || FlowDir as seg, S_Deep from Line order by ID")
-        Assert.Equal({"J1-J2+", "J2-J1+", "J2-J3-", "R1-R2+"}, ColumnOf(lines, "seg"))
+        Assert.Equal({"J1-J2+", "J2-J1+", "J2-J3-", "R1-R2+", "R2-R1+"}, ColumnOf(lines, "seg"))
         Assert.Equal(-99.0, CDbl(lines.Rows(1)("S_Deep")))
     End Sub
 
