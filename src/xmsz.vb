@@ -15,21 +15,31 @@ Public Class xmsz
         ProjectNameTextBox.Text = ProjectName
         Prj_NoTextBox.Text = ProjectCode
         TCUnitTextBox.Text = sunit
-        Dim cn As System.Data.OleDb.OleDbConnection = PipelineCommands.OpenAccessFile(dbSource)
-        If cn Is Nothing Then Return
+        hasRow = Fill(dbSource, "select * from ProjectInfo")
+        ' With no ProjectInfo row to show, the boxes show what the last OK stored in LastPRJInfo.
+        If Not hasRow Then Fill(syspath & "\gxsystem\GXSJBZK_SZ.mdb", "select Prj_Name as ProjectName," &
+            String.Join(",", Cols).Replace("JSUnit", "jsdwDM as JSUnit").Replace("TCUnit", "dwmcDM as TCUnit") & " from LastPRJInfo")
+    End Sub
+
+    ' Shows the first row that sql gives on the database file in the boxes named for its columns;
+    ' False when the file doesn't open or there is no row.
+    Private Function Fill(file As String, sql As String) As Boolean
+        Dim cn As System.Data.OleDb.OleDbConnection = PipelineCommands.OpenAccessFile(file)
+        If cn Is Nothing Then Return False
         Dim dt As New System.Data.DataTable
-        Dim da As New System.Data.OleDb.OleDbDataAdapter("select * from ProjectInfo", cn)
+        Dim da As New System.Data.OleDb.OleDbDataAdapter(sql, cn)
         da.Fill(dt)
         cn.Close()
-        hasRow = dt.Rows.Count > 0
-        If Not hasRow Then Return
-        For Each c As String In Cols
+        If dt.Rows.Count = 0 Then Return False
+        For Each c As String In Cols.Concat({"ProjectName"})
+            If Not dt.Columns.Contains(c) Then Continue For
             Dim v As Object = dt.Rows(0)(c)
             If TypeOf v Is Date Then v = CDate(v).ToString("yyyy-MM-dd")
             ' An empty code or unit leaves the current global shown.
             If v.ToString <> "" Then Controls(c & "TextBox").Text = v.ToString
         Next
-    End Sub
+        Return True
+    End Function
 
     Private Sub ButtonOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonOK.Click
         ProjectName = ProjectNameTextBox.Text

@@ -60,8 +60,15 @@ Public Class ProjectTests
             Dim last = Query(reference, "select Prj_No, Prj_Name, Area, jsdwDM, dwmcDM, TCUnit, StartDate from LastPRJInfo").Rows(0)
             Assert.Equal({"2020A001", "南山管线普查", "南山区", "J001", "T009", "T009"}, last.ItemArray.Take(6).Select(Function(v) v.ToString()).ToArray())
             Assert.True(IsDBNull(last("StartDate")))
+            ' With no project open the boxes show LastPRJInfo, not the built-in globals, so OK keeps it.
+            SurveyDbPath = ""
+            ProjectCode = "2016B00801"
+            Run("_xmsz ")
+            Run("@click xmsz/ButtonOK")
+            Assert.Equal({"2020A001", "南山管线普查", "南山区", "J001", "T009", "T009"}, Query(reference, "select Prj_No, Prj_Name, Area, jsdwDM, dwmcDM, TCUnit from LastPRJInfo").Rows(0).ItemArray.Select(Function(v) v.ToString()).ToArray())
         Finally
             File.Copy(kept, reference, True)
+            SurveyDbPath = db
             ProjectName = name
             sunit = unit
         End Try
