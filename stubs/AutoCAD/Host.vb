@@ -28,7 +28,7 @@ Namespace AcadStandIn
             End If
             Load(args(0))
             Do
-                Dim line = Input.ReadLine()
+                Dim line = ReadLine()
                 If line Is Nothing Then
                     Quit()
                     Exit Do
@@ -111,9 +111,19 @@ Namespace AcadStandIn
         ' Shows a prompt and reads its answer; Nothing when cancelled (empty line, *Cancel*, end of input).
         Public Function Ask(prompt As String) As String
             Output.WriteLine(If(prompt, "").Trim())
-            Dim s = Input.ReadLine()
+            Dim s = ReadLine()
             If s Is Nothing OrElse s.Trim() = "" OrElse s.Trim().ToUpper() = "*CANCEL*" Then Return Nothing
             Return s
+        End Function
+
+        ' Reads the next typed line off this thread and pumps window messages meanwhile, so that open forms
+        ' paint and stay live while the command line waits, as in AutoCAD.
+        Private Function ReadLine() As String
+            Dim t = Threading.Tasks.Task.Run(Function() Input.ReadLine())
+            Do Until t.Wait(20)
+                Application.DoEvents()
+            Loop
+            Return t.Result
         End Function
 
         Private Sub Drain()

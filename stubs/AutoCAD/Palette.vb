@@ -16,6 +16,11 @@ Namespace Autodesk.AutoCAD.Windows
         Public Sub New(name As String)
             form.Text = name
             form.Name = name
+            ' Closing the window hides it, as AutoCAD's close button does; the palette set stays for the session.
+            AddHandler form.FormClosing, Sub(s, e)
+                                             e.Cancel = e.CloseReason = System.Windows.Forms.CloseReason.UserClosing
+                                             If e.Cancel Then form.Hide()
+                                         End Sub
         End Sub
 
         Public Sub Add(name As String, control As System.Windows.Forms.Control)

@@ -10,12 +10,18 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub XsgnmbTogglesTheMainPalette()
+    Public Sub XsgnmbTogglesTheMainPaletteThatClosingHides()
         Start()
         Dim before = MainPalette.Visible
         Run("_xsgnmb ")
         Assert.NotEqual(before, MainPalette.Visible)
         Run("_xsgnmb ")
         Assert.Equal(before, MainPalette.Visible)
+        ' Closed, the palette is hidden, and _xsgnmb shows it again.
+        If Not before Then Run("_xsgnmb ")
+        Run("@close PaletteControl")
+        Assert.False(MainPalette.Visible)
+        Assert.DoesNotContain("[MsgBox]", Run("_xsgnmb "))
+        Assert.True(MainPalette.Visible)
     End Sub
 End Class
