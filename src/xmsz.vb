@@ -17,8 +17,7 @@ Public Class xmsz
         TCUnitTextBox.Text = sunit
         hasRow = Fill(dbSource, "select * from ProjectInfo")
         ' With no ProjectInfo row to show, the boxes show what the last OK stored in LastPRJInfo.
-        If Not hasRow Then Fill(syspath & "\gxsystem\GXSJBZK_SZ.mdb", "select Prj_Name as ProjectName," &
-            String.Join(",", Cols).Replace("JSUnit", "jsdwDM as JSUnit").Replace("TCUnit", "dwmcDM as TCUnit") & " from LastPRJInfo")
+        If Not hasRow Then Fill(syspath & "\gxsystem\GXSJBZK_SZ.mdb", "select *, jsdwDM as JSUnit, Prj_Name as ProjectName from LastPRJInfo")
     End Sub
 
     ' Shows the first row that sql gives on the database file in the boxes named for its columns;
