@@ -69,6 +69,9 @@ Public Class Errorfrm
             cnncad.Close()
             cnncad = Nothing
         Catch
+        Finally
+            ds.Clear()
+            If cnncad IsNot Nothing Then cnncad.Close()
         End Try
         Try
             acadapp = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication
@@ -256,7 +259,9 @@ Public Class Errorfrm
                 objcmd.Parameters.AddWithValue("?", strerr)
                 objcmd.ExecuteNonQuery()
             Catch ex As Exception
-
+                objconn.Close()
+                MsgBox(ex.Message)
+                Return
             End Try
             objconn.Close()
             ListBox1.Items.RemoveAt(posindex)
@@ -348,7 +353,7 @@ Public Class Errorfrm
 
             strsql2 = ""
             ds.Clear()
-            objadap.Dispose()
+            If objadap IsNot Nothing Then objadap.Dispose()
             objconn2.Close()
         Catch
 
