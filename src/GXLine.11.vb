@@ -198,6 +198,7 @@ Partial Public Class GXLine
                 Me.LLong = dr("LLong").ToString
                 Me.SType = dr("SType").ToString
                 Me.Plan = dr("Plan").ToString
+                Me.HXL = dr("HXL").ToString
             Catch ex As Exception
                 MsgBox(ex.Message)
             End Try
@@ -336,17 +337,21 @@ Partial Public Class GXLine
                                             Try
                                                 conn2.Open()
                                             Catch
+                                                conn1.Close()
                                                 Return
                                             End Try
                                         End Try
-                                        Insert(conn1, conn2, Prj_Name, Prj_No)
                                         Try
-                                            conn1.Close()
-                                        Catch
-                                        End Try
-                                        Try
-                                            conn2.Close()
-                                        Catch
+                                            Insert(conn1, conn2, Prj_Name, Prj_No)
+                                        Finally
+                                            Try
+                                                conn1.Close()
+                                            Catch
+                                            End Try
+                                            Try
+                                                conn2.Close()
+                                            Catch
+                                            End Try
                                         End Try
                                     End If
                                 End If
@@ -373,10 +378,10 @@ Partial Public Class GXLine
             values.Add(Me.Type)
             sb.Append("qdh = ?,")
             values.Add(Me.qdh)
-            sb.Append("S_Deep = " & Me.S_Deep & ",")
+            sb.Append("S_Deep = " & Convert.ToString(Me.S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sb.Append("zdh = ?,")
             values.Add(Me.zdh)
-            sb.Append("E_Deep = " & Me.E_Deep & ",")
+            sb.Append("E_Deep = " & Convert.ToString(Me.E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sb.Append("PSize = ?,")
             values.Add(Me.PSize)
             sb.Append("EmBed = ?,")
@@ -400,8 +405,8 @@ Partial Public Class GXLine
             values.Add(Me.PDS)
             sb.Append("Mat_Cen = ?,")
             values.Add(Me.Mat_Cen)
-            sb.Append("MDate = '" + Me.MDate.ToLongDateString + "',")
-            sb.Append("SDate = '" + Me.SDate.ToLongDateString + "',")
+            sb.Append("MDate = " + If(Me.MDate = Date.MinValue, "Null", "'" + Me.MDate.ToLongDateString + "'") + ",")
+            sb.Append("SDate = " + If(Me.SDate = Date.MinValue, "Null", "'" + Me.SDate.ToLongDateString + "'") + ",")
             sb.Append("Belong = ?,")
             values.Add(Me.Belong)
             sb.Append("SUnit = ?,")
@@ -446,7 +451,7 @@ Partial Public Class GXLine
             comm.ExecuteNonQuery()
 
             '更新line坐标
-            strsql = "update Line set startx=" & startx.ToString & ",starty=" & starty.ToString & ",starth=" & starth.ToString & ",endx=" & endx.ToString & ",endy=" & endy.ToString & ",endh=" & endh.ToString & " where line.ID=" & FirstRowId
+            strsql = "update Line set startx=" & Convert.ToString(startx, Globalization.CultureInfo.InvariantCulture) & ",starty=" & Convert.ToString(starty, Globalization.CultureInfo.InvariantCulture) & ",starth=" & Convert.ToString(starth, Globalization.CultureInfo.InvariantCulture) & ",endx=" & Convert.ToString(endx, Globalization.CultureInfo.InvariantCulture) & ",endy=" & Convert.ToString(endy, Globalization.CultureInfo.InvariantCulture) & ",endh=" & Convert.ToString(endh, Globalization.CultureInfo.InvariantCulture) & " where line.ID=" & FirstRowId
             comm = New OleDb.OleDbCommand(strsql, conn1)
             comm.ExecuteNonQuery()
             '更新样db
@@ -455,7 +460,7 @@ Partial Public Class GXLine
             If startx > 0 And starty > 0 And endx > 0 And endy > 0 Then
                 hasyp = True
             End If
-            ' Any failure in this block is swallowed. The attribute updates above have already
+            ' Any failure in this block shows its message. The attribute updates above have already
             ' run, and the reverse-record update below still runs.
             Try
                 If Type <> "" Then
@@ -526,8 +531,8 @@ Partial Public Class GXLine
                     comm.ExecuteNonQuery()
 
                 End If
-            Catch
-
+            Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
 
 
@@ -538,10 +543,10 @@ Partial Public Class GXLine
             values.Add(Me.Type)
             sb.Append("qdh = ?,")
             values.Add(Me.zdh)
-            sb.Append("S_Deep = " & Me.E_Deep & ",")
+            sb.Append("S_Deep = " & Convert.ToString(Me.E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sb.Append("zdh = ?,")
             values.Add(Me.qdh)
-            sb.Append("E_Deep = " & Me.S_Deep & ",")
+            sb.Append("E_Deep = " & Convert.ToString(Me.S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sb.Append("PSize = ?,")
             values.Add(Me.PSize)
             sb.Append("EmBed = ?,")
@@ -565,8 +570,8 @@ Partial Public Class GXLine
             values.Add(Me.PDS)
             sb.Append("Mat_Cen = ?,")
             values.Add(Me.Mat_Cen)
-            sb.Append("MDate = '" + Me.MDate.ToLongDateString + "',")
-            sb.Append("SDate = '" + Me.SDate.ToLongDateString + "',")
+            sb.Append("MDate = " + If(Me.MDate = Date.MinValue, "Null", "'" + Me.MDate.ToLongDateString + "'") + ",")
+            sb.Append("SDate = " + If(Me.SDate = Date.MinValue, "Null", "'" + Me.SDate.ToLongDateString + "'") + ",")
             sb.Append("Belong = ?,")
             values.Add(Me.Belong)
             sb.Append("SUnit = ?,")
@@ -589,12 +594,12 @@ Partial Public Class GXLine
             values.Add(ZType)
             ' The reverse row's coordinates are swapped inside this statement, while the forward
             ' row's coordinates are written by a separate statement above.
-            sb.Append("startx = " & Me.endx & ",")
-            sb.Append("starty = " & Me.endy & ",")
-            sb.Append("starth = " & Me.endh & ",")
-            sb.Append("endx = " & Me.startx & ",")
-            sb.Append("endy = " & Me.starty & ",")
-            sb.Append("endh = " & Me.starth & ",")
+            sb.Append("startx = " & Convert.ToString(Me.endx, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("starty = " & Convert.ToString(Me.endy, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("starth = " & Convert.ToString(Me.endh, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("endx = " & Convert.ToString(Me.startx, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("endy = " & Convert.ToString(Me.starty, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("endh = " & Convert.ToString(Me.starth, Globalization.CultureInfo.InvariantCulture) & ",")
             sb.Length -= 1
             strsql = "update Line set " & sb.ToString() & " where ID=" & EndLineId
             comm = New OleDb.OleDbCommand(strsql, conn1)

@@ -383,6 +383,12 @@ Public Class EditingToolsTests
         EdPress(PointSettings, "ToolStripButton2")
         Assert.Equal({"GS_TCD@2000,1000", "GS_TCD@2030,1005.5", "GS_TCD@2031,1010"}, EdEnts().Select(Function(e) EdDesc(e)).Where(Function(d) d.StartsWith("GS_TCD@")).ToArray())
         Assert.Equal(2, EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.Line)().Count(Function(l) EdDesc(l).Contains("2030,1005.5")))
+        ' A power line saved from the palette keeps its 行X列.
+        Exec(db, "update Line set Type='GD',ZType='DL',HXL='2X3' where qdh='YS1'")
+        Run("_sxcx ", EdLineFrom(2000, 1040))
+        EdGrid().材质 = "铜"
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Equal({"铜,2X3"}, EdRows(db, "select Material,HXL from Line where qdh='YS1'"))
     End Sub
 
     <Fact>
