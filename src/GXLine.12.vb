@@ -40,9 +40,9 @@ Partial Public Class GXLine
             ' count equal to ps.Count.
             sb.Append("Type = " & SqlArg(ps, Type) & ",")
             sb.Append("qdh = " & SqlArg(ps, qdh) & ",")
-            sb.Append("S_Deep = " & S_Deep & ",")
+            sb.Append("S_Deep = " & Convert.ToString(S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sb.Append("zdh = " & SqlArg(ps, zdh) & ",")
-            sb.Append("E_Deep = " & E_Deep & ",")
+            sb.Append("E_Deep = " & Convert.ToString(E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sb.Append("PSize = " & SqlArg(ps, PSize) & ",")
             sb.Append("EmBed = " & SqlArg(ps, EmBed) & ",")
             sb.Append("Material = " & SqlArg(ps, Material) & ",")
@@ -60,8 +60,8 @@ Partial Public Class GXLine
             sb.Append("PDS = " & SqlArg(ps, PDS) & ",")
             sb.Append("Mat_Cen = " & SqlArg(ps, Mat_Cen) & ",")
             ' ToLongDateString writes the current culture's long date text, without the time part.
-            sb.Append("MDate = " & SqlArg(ps, MDate.ToLongDateString) & ",")
-            sb.Append("SDate = " & SqlArg(ps, SDate.ToLongDateString) & ",")
+            sb.Append("MDate = " & If(MDate = Date.MinValue, "Null", SqlArg(ps, MDate.ToLongDateString)) & ",")
+            sb.Append("SDate = " & If(SDate = Date.MinValue, "Null", SqlArg(ps, SDate.ToLongDateString)) & ",")
             sb.Append("Belong = " & SqlArg(ps, Belong) & ",")
             sb.Append("SUnit = " & SqlArg(ps, SUnit) & ",")
             sb.Append("Operator = " & SqlArg(ps, [Operator]) & ",")
@@ -94,8 +94,8 @@ Partial Public Class GXLine
             cmd = NewParamCommand(s, conn1, ps)
             cmd.ExecuteNonQuery()
 
-            s = "update Line set startx=" & startx.ToString & ",starty=" & starty.ToString & ",starth=" & starth.ToString & _
-                ",endx=" & endx.ToString & ",endy=" & endy.ToString & ",endh=" & endh.ToString & _
+            s = "update Line set startx=" & Convert.ToString(startx, Globalization.CultureInfo.InvariantCulture) & ",starty=" & Convert.ToString(starty, Globalization.CultureInfo.InvariantCulture) & ",starth=" & Convert.ToString(starth, Globalization.CultureInfo.InvariantCulture) & _
+                ",endx=" & Convert.ToString(endx, Globalization.CultureInfo.InvariantCulture) & ",endy=" & Convert.ToString(endy, Globalization.CultureInfo.InvariantCulture) & ",endh=" & Convert.ToString(endh, Globalization.CultureInfo.InvariantCulture) & _
                 " where line.ID=" & FirstRowId
 
             cmd = New OleDbCommand(s, conn1)
@@ -113,9 +113,9 @@ Partial Public Class GXLine
             Dim sby As String
             Dim sbby As String
             Dim iposition As Integer
-            ' Any conversion failure here, such as a non-numeric PSize or depth, is swallowed. The
-            ' bottom and top columns then keep their old values, while the updates above have
-            ' already run.
+            ' Any conversion failure here, such as a non-numeric PSize or depth, shows its message.
+            ' The bottom and top columns then keep their old values, while the updates above have
+            ' already run and the line number update below still runs.
             Try
                 ' A Nothing Type compares equal to "" in VB, so it also skips this block.
                 If Type <> "" Then
@@ -173,8 +173,8 @@ Partial Public Class GXLine
                     cmd = New OleDbCommand(s, conn1)
                     cmd.ExecuteNonQuery()
                 End If
-            Catch
-
+            Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
 
             ' Point numbers need at least 7 characters. Only their last six characters go into the
@@ -224,14 +224,14 @@ Partial Public Class GXLine
             ' Gxbh and Lno are all swapped. Everything else is the same as the forward row.
             sdb.Append(SqlArg(pdb, zdh) & ",")
             sbfield.Append("[qdh],")
-            sbd.Append(S_Deep & ",")
-            sdb.Append(E_Deep & ",")
+            sbd.Append(Convert.ToString(S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
+            sdb.Append(Convert.ToString(E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[S_Deep],")
             sbd.Append(SqlArg(pd, zdh) & ",")
             sdb.Append(SqlArg(pdb, qdh) & ",")
             sbfield.Append("[zdh],")
-            sbd.Append(E_Deep & ",")
-            sdb.Append(S_Deep & ",")
+            sbd.Append(Convert.ToString(E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
+            sdb.Append(Convert.ToString(S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[E_Deep],")
             sbd.Append(SqlArg(pd, PSize) & ",")
             sdb.Append(SqlArg(pdb, PSize) & ",")
@@ -245,23 +245,23 @@ Partial Public Class GXLine
             sbd.Append(ServiceLife & ",")
             sdb.Append(ServiceLife & ",")
             sbfield.Append("[ServiceLife],")
-            sbd.Append(startx & ",")
-            sdb.Append(endx & ",")
+            sbd.Append(Convert.ToString(startx, Globalization.CultureInfo.InvariantCulture) & ",")
+            sdb.Append(Convert.ToString(endx, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[startx],")
-            sbd.Append(starty & ",")
-            sdb.Append(endy & ",")
+            sbd.Append(Convert.ToString(starty, Globalization.CultureInfo.InvariantCulture) & ",")
+            sdb.Append(Convert.ToString(endy, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[starty],")
-            sbd.Append(starth & ",")
-            sdb.Append(endh & ",")
+            sbd.Append(Convert.ToString(starth, Globalization.CultureInfo.InvariantCulture) & ",")
+            sdb.Append(Convert.ToString(endh, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[starth],")
-            sbd.Append(endx & ",")
-            sdb.Append(startx & ",")
+            sbd.Append(Convert.ToString(endx, Globalization.CultureInfo.InvariantCulture) & ",")
+            sdb.Append(Convert.ToString(startx, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[endx],")
-            sbd.Append(endy & ",")
-            sdb.Append(starty & ",")
+            sbd.Append(Convert.ToString(endy, Globalization.CultureInfo.InvariantCulture) & ",")
+            sdb.Append(Convert.ToString(starty, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[endy],")
-            sbd.Append(endh & ",")
-            sdb.Append(starth & ",")
+            sbd.Append(Convert.ToString(endh, Globalization.CultureInfo.InvariantCulture) & ",")
+            sdb.Append(Convert.ToString(starth, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[endh],")
             sbd.Append(SqlArg(pd, Address) & ",")
             sdb.Append(SqlArg(pdb, Address) & ",")
@@ -365,10 +365,10 @@ Partial Public Class GXLine
             s = "insert into Line(" & sbfield.ToString & ") values(" & sdb.ToString & ")"
             cmd = NewParamCommand(s, conn1, pdb)
             cmd.ExecuteNonQuery()
-            ' Looks up the new forward row by its qdh/zdh pair. If earlier rows share that pair,
-            ' the first row returned is used. If nothing is found, LineRow and FirstRowId keep
-            ' their previous values.
-            s = "select * from Line where qdh = ? and zdh = ?"
+            ' Looks up the new forward row by its qdh/zdh pair and Flowdir. If earlier rows share
+            ' them, the newest (highest ID) is used. If nothing is found, LineRow and FirstRowId
+            ' keep their previous values.
+            s = "select * from Line where qdh = ? and zdh = ? and FlowDir = '+' order by ID desc"
             dt = New DataTable
             da = New OleDbDataAdapter(NewParamCommand(s, conn1, New Object() {qdh, zdh}))
             da.Fill(dt)
@@ -377,7 +377,7 @@ Partial Public Class GXLine
                 ' LineRow(0) is read as the row ID, so ID must stay the first column of Line.
                 FirstRowId = LineRow(0)
             End If
-            s = "select * from Line where qdh = ? and zdh = ?"
+            s = "select * from Line where qdh = ? and zdh = ? and FlowDir = '-' order by ID desc"
             dt = New DataTable
             ' Same query with the pair swapped, which finds the reverse row.
             da = New OleDbDataAdapter(NewParamCommand(s, conn1, New Object() {zdh, qdh}))
@@ -408,11 +408,11 @@ Partial Public Class GXLine
             sbfield.Append("[ZType],")
             sbd.Append(SqlArg(pd, qdh) & ",")
             sbfield.Append("[qdh],")
-            sbd.Append(S_Deep & ",")
+            sbd.Append(Convert.ToString(S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[S_Deep],")
             sbd.Append(SqlArg(pd, zdh) & ",")
             sbfield.Append("[zdh],")
-            sbd.Append(E_Deep & ",")
+            sbd.Append(Convert.ToString(E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[E_Deep],")
             sbd.Append(SqlArg(pd, PSize) & ",")
             sbfield.Append("[PSize],")
@@ -422,17 +422,17 @@ Partial Public Class GXLine
             sbfield.Append("[Material],")
             sbd.Append(ServiceLife & ",")
             sbfield.Append("[ServiceLife],")
-            sbd.Append(startx & ",")
+            sbd.Append(Convert.ToString(startx, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[startx],")
-            sbd.Append(starty & ",")
+            sbd.Append(Convert.ToString(starty, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[starty],")
-            sbd.Append(starth & ",")
+            sbd.Append(Convert.ToString(starth, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[starth],")
-            sbd.Append(endx & ",")
+            sbd.Append(Convert.ToString(endx, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[endx],")
-            sbd.Append(endy & ",")
+            sbd.Append(Convert.ToString(endy, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[endy],")
-            sbd.Append(endh & ",")
+            sbd.Append(Convert.ToString(endh, Globalization.CultureInfo.InvariantCulture) & ",")
             sbfield.Append("[endh],")
             sbd.Append(SqlArg(pd, Address) & ",")
             sbfield.Append("[Address],")
@@ -532,7 +532,7 @@ Partial Public Class GXLine
             s = "insert into Line(" & sbfield.ToString & ") values(" & sbd.ToString & ")"
             cmd = NewParamCommand(s, conn1, pd)
             cmd.ExecuteNonQuery()
-            s = "select * from Line where qdh = ? and zdh = ?"
+            s = "select * from Line where qdh = ? and zdh = ? order by ID desc"
             dt = New DataTable
             da = New OleDbDataAdapter(NewParamCommand(s, conn1, New Object() {qdh, zdh}))
             da.Fill(dt)
