@@ -130,13 +130,18 @@ Partial Public Class GXLine
             Set(ByVal value As String)
                 ' The value must end in the two characters "kV" and the text before them must
                 ' parse as a Double, e.g. "10kV" splits into "10" and "kV" and is stored.
+                If value Is Nothing OrElse value.Length < 2 Then
+                    MsgBox("电压以千伏（kV）为单位，其中k为小写，V为大写")
+                    Return
+                End If
                 Dim num As String = value.Substring(0, value.Length - 2)
                 Dim hz As String = value.Substring(value.Length - 2)
                 Try
                     Dim num1 As Double = Convert.ToDouble(num)
                 Catch e As Exception
-                    ' A non-numeric prefix such as "abckV" is dropped here without a message, and
-                    ' the previous voltage stays.
+                    ' A non-numeric prefix such as "abckV" shows this message, and the previous
+                    ' voltage stays.
+                    MsgBox("电压以千伏（kV）为单位，其中k为小写，V为大写")
                     Return
                 End Try
                 If hz = "kV" Then
@@ -372,6 +377,7 @@ Partial Public Class GXLine
             Me.LineRow = dr
             Me.dbSource = dbSource
             Dim conn As New OleDb.OleDbConnection
+            Dim opened As Boolean = True
             ' The ACE 12.0 provider is tried first and Jet 4.0 only if that fails to open.
             conn.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & dbSource
             Try
@@ -381,9 +387,9 @@ Partial Public Class GXLine
                 Try
                     conn.Open()
                 Catch
-                    ' If neither provider can open dbSource, the constructor returns before
-                    ' reading any column of dr, so every field keeps its default.
-                    Return
+                    ' If neither provider can open dbSource, the columns of dr are still read
+                    ' but the line ID lookups are skipped.
+                    opened = False
                 End Try
             End Try
 
@@ -406,6 +412,7 @@ Partial Public Class GXLine
                     Me.E_Deep = dr("E_Deep")
                 Catch
                 End Try
+                If opened Then
                 ' StartLineId is the first Line row running from qdh to zdh, the same direction as
                 ' dr; it stays 0 when there is none.
                 Dim sql As String = "select * from Line where qdh = ? and zdh = ?"
@@ -429,6 +436,7 @@ Partial Public Class GXLine
                 oda.Fill(dt)
                 If dt.Rows.Count > 0 Then
                     Me.EndLineId = dt.Rows(0)("ID")
+                End If
                 End If
                 Me.Type = dr("Type").ToString
                 Me.Material = dr("Material").ToString
@@ -504,6 +512,7 @@ Partial Public Class GXLine
                 Me.LLong = dr("LLong").ToString
                 Me.SType = dr("SType").ToString
                 Me.Plan = dr("Plan").ToString
+                Me._layoutSpec = dr("HXL").ToString
             Catch ex As Exception
                 MsgBox(ex.Message)
             End Try
