@@ -146,21 +146,25 @@ Partial Public Class GXLine
                                             Catch
                                                 ' If this open fails, the constructor returns here
                                                 ' without inserting.
+                                                conn1.Close()
                                                 Return
                                             End Try
                                         End Try
 
                                         ' Insert receives both open connections. Errors from the
                                         ' closes below are ignored.
-                                        Insert(conn1, conn2, Prj_Name, Prj_No)
                                         Try
-                                            conn1.Close()
-                                        Catch
-                                        End Try
+                                            Insert(conn1, conn2, Prj_Name, Prj_No)
+                                        Finally
+                                            Try
+                                                conn1.Close()
+                                            Catch
+                                            End Try
 
-                                        Try
-                                            conn2.Close()
-                                        Catch
+                                            Try
+                                                conn2.Close()
+                                            Catch
+                                            End Try
                                         End Try
                                     End If
 
@@ -191,9 +195,9 @@ Partial Public Class GXLine
             Dim sb As New StringBuilder
             sb.Append("Type = '" & SqlText(Type) & "',")
             sb.Append("qdh = '" & SqlText(_startNodeId) & "',")
-            sb.Append("S_Deep = " & S_Deep & ",")
+            sb.Append("S_Deep = " & Convert.ToString(S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sb.Append("zdh = '" & SqlText(_endNodeId) & "',")
-            sb.Append("E_Deep = " & E_Deep & ",")
+            sb.Append("E_Deep = " & Convert.ToString(E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sb.Append("PSize = '" & SqlText(PSize) & "',")
             sb.Append("EmBed = '" & SqlText(EmbedMode) & "',")
             sb.Append("Material = '" & SqlText(Material) & "',")
@@ -210,8 +214,8 @@ Partial Public Class GXLine
             sb.Append("Mat_Cen = '" & SqlText(_coreMaterial) & "',")
             ' ToLongDateString keeps only the date, in the current culture's long format, so the
             ' time of day is not stored.
-            sb.Append("MDate = '" & MDate.ToLongDateString & "',")
-            sb.Append("SDate = '" & SDate.ToLongDateString & "',")
+            sb.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & MDate.ToLongDateString & "'") & ",")
+            sb.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & SDate.ToLongDateString & "'") & ",")
             sb.Append("Belong = '" & SqlText(Belong) & "',")
             sb.Append("SUnit = '" & SqlText(SUnit) & "',")
             sb.Append("Operator = '" & SqlText([Operator]) & "',")
@@ -246,7 +250,7 @@ Partial Public Class GXLine
 
             ' The forward row's coordinates are written in a separate statement. The reverse row
             ' gets its swapped coordinates inside its main update below.
-            sql = "update Line set startx=" & startx.ToString & ",starty=" & starty.ToString & ",starth=" & starth.ToString & ",endx=" & endx.ToString & ",endy=" & endy.ToString & ",endh=" & endh.ToString & " where line.ID=" & StartLineId
+            sql = "update Line set startx=" & Convert.ToString(startx, Globalization.CultureInfo.InvariantCulture) & ",starty=" & Convert.ToString(starty, Globalization.CultureInfo.InvariantCulture) & ",starth=" & Convert.ToString(starth, Globalization.CultureInfo.InvariantCulture) & ",endx=" & Convert.ToString(endx, Globalization.CultureInfo.InvariantCulture) & ",endy=" & Convert.ToString(endy, Globalization.CultureInfo.InvariantCulture) & ",endh=" & Convert.ToString(endh, Globalization.CultureInfo.InvariantCulture) & " where line.ID=" & StartLineId
 
             cmd = New OleDbCommand(sql, conn1)
             cmd.ExecuteNonQuery()
@@ -262,8 +266,8 @@ Partial Public Class GXLine
             Dim e_h As String = "0"
             Dim e_z As String = "0"
             Dim px As Integer = 0 '包含X子串的位置索引号
-            ' Any conversion error in this block is swallowed. Both rows then keep their previous
-            ' bottom and crown values, and the reverse row update below still runs.
+            ' Any conversion error in this block shows its message. Both rows then keep their
+            ' previous bottom and crown values, and the reverse row update below still runs.
             Try
 
                 If Type <> "" Then
@@ -339,7 +343,8 @@ Partial Public Class GXLine
                     cmd.ExecuteNonQuery()
                 End If
 
-            Catch
+            Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
 
 
@@ -348,9 +353,9 @@ Partial Public Class GXLine
             sb = New StringBuilder
             sb.Append("Type = '" & SqlText(Type) & "',")
             sb.Append("qdh = '" & SqlText(_endNodeId) & "',")
-            sb.Append("S_Deep = " & E_Deep & ",")
+            sb.Append("S_Deep = " & Convert.ToString(E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sb.Append("zdh = '" & SqlText(_startNodeId) & "',")
-            sb.Append("E_Deep = " & S_Deep & ",")
+            sb.Append("E_Deep = " & Convert.ToString(S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sb.Append("PSize = '" & SqlText(PSize) & "',")
             sb.Append("EmBed = '" & SqlText(EmbedMode) & "',")
             sb.Append("Material = '" & SqlText(Material) & "',")
@@ -365,8 +370,8 @@ Partial Public Class GXLine
             sb.Append("HXL = '" & SqlText(_layoutSpec) & "',")
             sb.Append("PDS = '" & SqlText(_casingSize) & "',")
             sb.Append("Mat_Cen = '" & SqlText(_coreMaterial) & "',")
-            sb.Append("MDate = '" & MDate.ToLongDateString & "',")
-            sb.Append("SDate = '" & SDate.ToLongDateString & "',")
+            sb.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & MDate.ToLongDateString & "'") & ",")
+            sb.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & SDate.ToLongDateString & "'") & ",")
             sb.Append("Belong = '" & SqlText(Belong) & "',")
             sb.Append("SUnit = '" & SqlText(SUnit) & "',")
             sb.Append("Operator = '" & SqlText([Operator]) & "',")
@@ -377,12 +382,12 @@ Partial Public Class GXLine
             sb.Append("Code = '" & SqlText(code) & "',")
             sb.Append("Gxbh = '" & SqlText(_endNodeId & _startNodeId) & "',")
             sb.Append("ZType = '" & SqlText(Zdalei) & "',")
-            sb.Append("startx = " & endx & ",")
-            sb.Append("starty = " & endy & ",")
-            sb.Append("starth = " & endh & ",")
-            sb.Append("endx = " & startx & ",")
-            sb.Append("endy = " & starty & ",")
-            sb.Append("endh = " & starth & ",")
+            sb.Append("startx = " & Convert.ToString(endx, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("starty = " & Convert.ToString(endy, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("starth = " & Convert.ToString(endh, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("endx = " & Convert.ToString(startx, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("endy = " & Convert.ToString(starty, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("endh = " & Convert.ToString(starth, Globalization.CultureInfo.InvariantCulture) & ",")
             sb.Length -= 1
             sql = "update Line set " & sb.ToString & " where ID=" & EndLineId
 
@@ -425,9 +430,9 @@ Partial Public Class GXLine
             Dim sb As New StringBuilder
             sb.Append("Type = '" & SqlText(Type) & "',")
             sb.Append("qdh = '" & SqlText(_startNodeId) & "',")
-            sb.Append("S_Deep = " & S_Deep & ",")
+            sb.Append("S_Deep = " & Convert.ToString(S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sb.Append("zdh = '" & SqlText(_endNodeId) & "',")
-            sb.Append("E_Deep = " & E_Deep & ",")
+            sb.Append("E_Deep = " & Convert.ToString(E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             sb.Append("PSize = '" & SqlText(PSize) & "',")
             sb.Append("EmBed = '" & SqlText(EmbedMode) & "',")
             sb.Append("Material = '" & SqlText(Material) & "',")
@@ -442,8 +447,8 @@ Partial Public Class GXLine
             sb.Append("HXL = '" & SqlText(_layoutSpec) & "',")
             sb.Append("PDS = '" & SqlText(_casingSize) & "',")
             sb.Append("Mat_Cen = '" & SqlText(_coreMaterial) & "',")
-            sb.Append("MDate = '" & MDate.ToLongDateString & "',")
-            sb.Append("SDate = '" & SDate.ToLongDateString & "',")
+            sb.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & MDate.ToLongDateString & "'") & ",")
+            sb.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & SDate.ToLongDateString & "'") & ",")
             sb.Append("Belong = '" & SqlText(Belong) & "',")
             sb.Append("SUnit = '" & SqlText(SUnit) & "',")
             sb.Append("Operator = '" & SqlText([Operator]) & "',")
@@ -470,7 +475,7 @@ Partial Public Class GXLine
             Dim cmd As New OleDbCommand(sql, conn1)
             cmd.ExecuteNonQuery()
 
-            sql = "update Line set startx=" & startx.ToString & ",starty=" & starty.ToString & ",starth=" & starth.ToString & ",endx=" & endx.ToString & ",endy=" & endy.ToString & ",endh=" & endh.ToString & " where line.ID=" & StartLineId
+            sql = "update Line set startx=" & Convert.ToString(startx, Globalization.CultureInfo.InvariantCulture) & ",starty=" & Convert.ToString(starty, Globalization.CultureInfo.InvariantCulture) & ",starth=" & Convert.ToString(starth, Globalization.CultureInfo.InvariantCulture) & ",endx=" & Convert.ToString(endx, Globalization.CultureInfo.InvariantCulture) & ",endy=" & Convert.ToString(endy, Globalization.CultureInfo.InvariantCulture) & ",endh=" & Convert.ToString(endh, Globalization.CultureInfo.InvariantCulture) & " where line.ID=" & StartLineId
 
             cmd = New OleDbCommand(sql, conn1)
             cmd.ExecuteNonQuery()
@@ -547,7 +552,8 @@ Partial Public Class GXLine
                     cmd = New OleDbCommand(sql, conn1)
                     cmd.ExecuteNonQuery()
                 End If
-            Catch
+            Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
             Dim Prj_No As String
             If S_Point Is Nothing = False And E_Point Is Nothing = False Then
