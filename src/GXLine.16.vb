@@ -418,20 +418,23 @@ Partial Public Class GXLine
                 Catch
                     ' Insert needs both connections. If either cannot be opened, the segment is
                     ' not stored.
+                    cn.Close()
                     Exit Sub
                 End Try
             End Try
 
             ' Insert runs only once both files are open. Close failures below are ignored.
-            Insert(cn, cn2, Prj_Name, Prj_No)
-
             Try
-                cn.Close()
-            Catch
-            End Try
-            Try
-                cn2.Close()
-            Catch
+                Insert(cn, cn2, Prj_Name, Prj_No)
+            Finally
+                Try
+                    cn.Close()
+                Catch
+                End Try
+                Try
+                    cn2.Close()
+                Catch
+                End Try
             End Try
 
         End Sub
