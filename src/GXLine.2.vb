@@ -205,8 +205,8 @@ Partial Public Class GXLine
             sbValue.Append("Mat_Cen = ?,")
             values.Add(_coreMaterial)
             ' ToLongDateString follows the current culture and drops the time of day.
-            sbValue.Append("MDate = '" & MDate.ToLongDateString() & "',")
-            sbValue.Append("SDate = '" & SDate.ToLongDateString() & "',")
+            sbValue.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & MDate.ToLongDateString() & "'") & ",")
+            sbValue.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & SDate.ToLongDateString() & "'") & ",")
             sbValue.Append("Belong = ?,")
             values.Add(Belong)
             sbValue.Append("SUnit = ?,")
@@ -252,9 +252,9 @@ Partial Public Class GXLine
             cmd = New OleDbCommand(str_Sql, conn1)
             cmd.ExecuteNonQuery()
 
-            ' A conversion failure here, such as a PSize or depth that is not a number, is
-            ' swallowed. The bottom and top columns keep their old values, and the reverse-row
-            ' update below still runs.
+            ' A conversion failure here, such as a PSize or depth that is not a number, is shown
+            ' in a message box. The bottom and top columns keep their old values, and the
+            ' reverse-row update below still runs.
             Try
                 '更新底端、顶端等信息
                 If Type <> "" Then
@@ -345,8 +345,8 @@ Partial Public Class GXLine
 
                     cmd.ExecuteNonQuery()
                 End If
-            Catch
-
+            Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
 
             ' In the reverse row the start and end numbers, depths, coordinates and Gxbh order are
@@ -388,8 +388,8 @@ Partial Public Class GXLine
             values.Add(_casingSize)
             sbValue.Append("Mat_Cen = ?,")
             values.Add(_coreMaterial)
-            sbValue.Append("MDate = '" & MDate.ToLongDateString() & "',")
-            sbValue.Append("SDate = '" & SDate.ToLongDateString() & "',")
+            sbValue.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & MDate.ToLongDateString() & "'") & ",")
+            sbValue.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & SDate.ToLongDateString() & "'") & ",")
             sbValue.Append("Belong = ?,")
             values.Add(Belong)
             sbValue.Append("SUnit = ?,")
@@ -744,10 +744,10 @@ Partial Public Class GXLine
 
             cmd.ExecuteNonQuery()
 
-            ' The new IDs are found again by qdh and zdh, and the first matching row is taken.
-            ' Another segment with the same pair of numbers could be the one picked. If no row
-            ' matches, the ID keeps its previous value.
-            Dim strquery As String = "select * from Line where qdh = ? and zdh = ?"
+            ' The new IDs are found again by qdh, zdh and Flowdir, and the matching row with the
+            ' highest ID is taken, which is the row just inserted. If no row matches, the ID keeps
+            ' its previous value.
+            Dim strquery As String = "select * from Line where qdh = ? and zdh = ? and FlowDir = '+' order by ID desc"
             Dim dtLine As New DataTable
             Dim oaDALine As OleDbDataAdapter = New OleDbDataAdapter(BuildCommand(strquery, conn1, _startNumber, _endNumber))
             oaDALine.Fill(dtLine)
@@ -760,7 +760,7 @@ Partial Public Class GXLine
             End If
 
 
-            strquery = "select * from Line where qdh = ? and zdh = ?"
+            strquery = "select * from Line where qdh = ? and zdh = ? and FlowDir = '-' order by ID desc"
 
             dtLine = New DataTable
             oaDALine = New OleDbDataAdapter(BuildCommand(strquery, conn1, _endNumber, _startNumber))
