@@ -670,6 +670,10 @@ Partial Public Class GXLine
                                             Try
                                                 conn1.Open()
                                             Catch
+                                                Try
+                                                    conn.Close()
+                                                Catch
+                                                End Try
                                                 Exit Sub
                                             End Try
                                         End Try
