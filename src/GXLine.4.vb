@@ -22,8 +22,8 @@ Partial Public Class GXLine
             AppendValue(sqlupdate, values, "[Note] = ?,", Me.Note)
             AppendValue(sqlupdate, values, "Interface = ?,", Me.Interface)
             sqlupdate.Append("status = '" + Me.status.ToString + "',")
-            sqlupdate.Append("MDate = '" + Me.MDate.ToLongDateString + "',")
-            sqlupdate.Append("SDate = '" + Me.SDate.ToLongDateString + "',")
+            sqlupdate.Append("MDate = " + If(Me.MDate = Date.MinValue, "Null", "'" + Me.MDate.ToLongDateString + "'") + ",")
+            sqlupdate.Append("SDate = " + If(Me.SDate = Date.MinValue, "Null", "'" + Me.SDate.ToLongDateString + "'") + ",")
             AppendValue(sqlupdate, values, "Belong = ?,", Me.Belong)
             AppendValue(sqlupdate, values, "SUnit = ?,", Me.SUnit)
             AppendValue(sqlupdate, values, "Operator = ?,", Me.Operator)
@@ -117,7 +117,8 @@ Partial Public Class GXLine
                     cmd = New OleDbCommand(sql, conn1)
                     cmd.ExecuteNonQuery()
                 End If
-            Catch
+            Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
 
             sqlupdate = New StringBuilder
@@ -135,8 +136,8 @@ Partial Public Class GXLine
             AppendValue(sqlupdate, values, "[Note] = ?,", Me.Note)
             AppendValue(sqlupdate, values, "Interface = ?,", Me.Interface)
             sqlupdate.Append("status = '" + Me.status.ToString + "',")
-            sqlupdate.Append("MDate = '" + Me.MDate.ToLongDateString + "',")
-            sqlupdate.Append("SDate = '" + Me.SDate.ToLongDateString + "',")
+            sqlupdate.Append("MDate = " + If(Me.MDate = Date.MinValue, "Null", "'" + Me.MDate.ToLongDateString + "'") + ",")
+            sqlupdate.Append("SDate = " + If(Me.SDate = Date.MinValue, "Null", "'" + Me.SDate.ToLongDateString + "'") + ",")
             AppendValue(sqlupdate, values, "Belong = ?,", Me.Belong)
             AppendValue(sqlupdate, values, "SUnit = ?,", Me.SUnit)
             AppendValue(sqlupdate, values, "Operator = ?,", Me.Operator)
@@ -193,8 +194,8 @@ Partial Public Class GXLine
             AppendValue(sqlupdate, values, "[Note] = ?,", Me.Note)
             AppendValue(sqlupdate, values, "Interface = ?,", Me.Interface)
             sqlupdate.Append("status = '" + Me.status.ToString + "',")
-            sqlupdate.Append("MDate = '" + Me.MDate.ToLongDateString + "',")
-            sqlupdate.Append("SDate = '" + Me.SDate.ToLongDateString + "',")
+            sqlupdate.Append("MDate = " + If(Me.MDate = Date.MinValue, "Null", "'" + Me.MDate.ToLongDateString + "'") + ",")
+            sqlupdate.Append("SDate = " + If(Me.SDate = Date.MinValue, "Null", "'" + Me.SDate.ToLongDateString + "'") + ",")
             AppendValue(sqlupdate, values, "Belong = ?,", Me.Belong)
             AppendValue(sqlupdate, values, "SUnit = ?,", Me.SUnit)
             AppendValue(sqlupdate, values, "Operator = ?,", Me.Operator)
@@ -285,7 +286,8 @@ Partial Public Class GXLine
                     cmd.ExecuteNonQuery()
 
                 End If
-            Catch
+            Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
 
             If Me.S_Point IsNot Nothing And Me.E_Point IsNot Nothing Then
@@ -478,7 +480,7 @@ Partial Public Class GXLine
             cmd = NewCommand(sql, conn1, values2.ToArray())
             cmd.ExecuteNonQuery()
 
-            sql = "select * from Line where qdh = ? and zdh = ?"
+            sql = "select * from Line where qdh = ? and zdh = ? and FlowDir = '+' order by ID desc"
             Dim dt As New DataTable
             Dim da As New OleDbDataAdapter(NewCommand(sql, conn1, Me.StartHoleNo, Me.EndHoleNo))
             da.Fill(dt)
@@ -487,7 +489,7 @@ Partial Public Class GXLine
                 Me.FirstRecordId = DataRecord.Item(0)
             End If
 
-            sql = "select * from Line where qdh = ? and zdh = ?"
+            sql = "select * from Line where qdh = ? and zdh = ? and FlowDir = '-' order by ID desc"
             dt = New DataTable
             da = New OleDbDataAdapter(NewCommand(sql, conn1, Me.EndHoleNo, Me.StartHoleNo))
             da.Fill(dt)
