@@ -270,22 +270,25 @@ Partial Class GXLine
                 Try
                     conn2.Open()
                 Catch ee As Exception
+                    conn.Close()
                     Exit Sub
                 End Try
             End Try
 
 
-            Insert(conn, conn2, Prj_Name, Prj_No)
-
             Try
-                conn.Close()
-            Catch
+                Insert(conn, conn2, Prj_Name, Prj_No)
+            Finally
+                Try
+                    conn.Close()
+                Catch
 
-            End Try
-            Try
-                conn2.Close()
-            Catch
+                End Try
+                Try
+                    conn2.Close()
+                Catch
 
+                End Try
             End Try
         End Sub
 
@@ -326,8 +329,8 @@ Partial Class GXLine
             ss.Append("Interface = ?,")
             values.Add([Interface])
             ss.Append("status = '" & status.ToString & "',")
-            ss.Append("MDate = '" & MDate.ToLongDateString & "',")
-            ss.Append("SDate = '" & SDate.ToLongDateString & "',")
+            ss.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & MDate.ToLongDateString & "'") & ",")
+            ss.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & SDate.ToLongDateString & "'") & ",")
             ss.Append("Belong = ?,")
             values.Add(Belong)
             ss.Append("SUnit = ?,")
@@ -458,8 +461,8 @@ Partial Class GXLine
                     cmd.ExecuteNonQuery()
 
                 End If
-            Catch
-
+            Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
 
 
@@ -492,8 +495,8 @@ Partial Class GXLine
             ss.Append("Interface = ?,")
             values.Add([Interface])
             ss.Append("status = '" & status.ToString & "',")
-            ss.Append("MDate = '" & MDate.ToLongDateString & "',")
-            ss.Append("SDate = '" & SDate.ToLongDateString & "',")
+            ss.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & MDate.ToLongDateString & "'") & ",")
+            ss.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & SDate.ToLongDateString & "'") & ",")
             ss.Append("Belong = ?,")
             values.Add(Belong)
             ss.Append("SUnit = ?,")
