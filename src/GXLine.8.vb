@@ -570,22 +570,30 @@ Partial Public Class GXLine
                 Try
                     GXSJBZK_SZ.Open()
                 Catch
+                    Try
+                        conn.Close()
+                    Catch
+
+                    End Try
                     Exit Sub
                 End Try
             End Try
 
             ' Insert receives both connections already open. They are closed here afterwards, each
             ' in its own Try so one failed close does not skip the other.
-            Insert(conn, GXSJBZK_SZ, Prj_Name, Prj_No)
             Try
-                conn.Close()
-            Catch
+                Insert(conn, GXSJBZK_SZ, Prj_Name, Prj_No)
+            Finally
+                Try
+                    conn.Close()
+                Catch
 
-            End Try
-            Try
-                GXSJBZK_SZ.Close()
-            Catch
+                End Try
+                Try
+                    GXSJBZK_SZ.Close()
+                Catch
 
+                End Try
             End Try
         End Sub
      
