@@ -29,8 +29,8 @@ Partial Public Class GXLine
             sbr.Append("Interface = " & AddParameter(pars, [Interface]) & ",")
             sbr.Append("status = " & AddParameter(pars, status.ToString) & ",")
             sbr.Append("Pressure = " & AddParameter(pars, Pressure) & ",")
-            sbr.Append("MDate = " & AddParameter(pars, MDate.ToLongDateString) & ",")
-            sbr.Append("SDate = " & AddParameter(pars, SDate.ToLongDateString) & ",")
+            sbr.Append("MDate = " & If(MDate = Date.MinValue, "Null", AddParameter(pars, MDate.ToLongDateString)) & ",")
+            sbr.Append("SDate = " & If(SDate = Date.MinValue, "Null", AddParameter(pars, SDate.ToLongDateString)) & ",")
             sbr.Append("Belong = " & AddParameter(pars, Belong) & ",")
             sbr.Append("SUnit = " & AddParameter(pars, SUnit) & ",")
             sbr.Append("Operator = " & AddParameter(pars, [Operator]) & ",")
@@ -149,6 +149,7 @@ Partial Public Class GXLine
                     cmd1.ExecuteNonQuery()
                 End If
             Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
             '-----------更新反向数据---------
             sbr = New System.Text.StringBuilder
@@ -173,8 +174,8 @@ Partial Public Class GXLine
             sbr.Append("Interface = " & AddParameter(pars, [Interface]) & ",")
             sbr.Append("status = " & AddParameter(pars, status.ToString) & ",")
             sbr.Append("Pressure = " & AddParameter(pars, Pressure) & ",")
-            sbr.Append("MDate = " & AddParameter(pars, MDate.ToLongDateString) & ",")
-            sbr.Append("SDate = " & AddParameter(pars, SDate.ToLongDateString) & ",")
+            sbr.Append("MDate = " & If(MDate = Date.MinValue, "Null", AddParameter(pars, MDate.ToLongDateString)) & ",")
+            sbr.Append("SDate = " & If(SDate = Date.MinValue, "Null", AddParameter(pars, SDate.ToLongDateString)) & ",")
             sbr.Append("Belong = " & AddParameter(pars, Belong) & ",")
             sbr.Append("SUnit = " & AddParameter(pars, SUnit) & ",")
             sbr.Append("Operator = " & AddParameter(pars, [Operator]) & ",")
@@ -236,8 +237,8 @@ Partial Public Class GXLine
             sbr.Append("Interface = " & AddParameter(pars, [Interface]) & ",")
             sbr.Append("status = " & AddParameter(pars, status.ToString) & ",")
             sbr.Append("Pressure = " & AddParameter(pars, Pressure) & ",")
-            sbr.Append("MDate = " & AddParameter(pars, MDate.ToLongDateString) & ",")
-            sbr.Append("SDate = " & AddParameter(pars, SDate.ToLongDateString) & ",")
+            sbr.Append("MDate = " & If(MDate = Date.MinValue, "Null", AddParameter(pars, MDate.ToLongDateString)) & ",")
+            sbr.Append("SDate = " & If(SDate = Date.MinValue, "Null", AddParameter(pars, SDate.ToLongDateString)) & ",")
             sbr.Append("Belong = " & AddParameter(pars, Belong) & ",")
             sbr.Append("SUnit = " & AddParameter(pars, SUnit) & ",")
             sbr.Append("Operator = " & AddParameter(pars, [Operator]) & ",")
@@ -328,6 +329,7 @@ Partial Public Class GXLine
                     cmd1.ExecuteNonQuery()
                 End If
             Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
             '---------更新流向编号
             If Not S_Point Is Nothing And Not E_Point Is Nothing Then
@@ -510,10 +512,10 @@ Partial Public Class GXLine
             sql = "insert into Line(" & sbr3.ToString & ") values(" & sbr2.ToString & ")"
             cmd1 = NewCommand(sql, conn1, pars2.ToArray)
             cmd1.ExecuteNonQuery()
-            ' The new rows are found again by their node pair. If several Line rows share the
-            ' same qdh and zdh, the first row returned is taken. If none is found, FirstRowId
+            ' The new rows are found again by their node pair and Flowdir. If several Line rows
+            ' share them, the one with the highest ID is taken. If none is found, FirstRowId
             ' and ProjectRow keep their previous values.
-            sql = "select * from Line where qdh = ? and zdh = ?"
+            sql = "select * from Line where qdh = ? and zdh = ? and FlowDir = '+' order by ID desc"
             dt = New DataTable
             sqlAdpter = New OleDbDataAdapter(sql, conn1)
             sqlAdpter.SelectCommand.Parameters.AddWithValue("?", If(StartNode, ""))
@@ -525,7 +527,7 @@ Partial Public Class GXLine
                 ' first column of Line.
                 FirstRowId = ProjectRow(0) '得到最后插入的行的主键
             End If
-            sql = "select * from Line where qdh = ? and zdh = ?"
+            sql = "select * from Line where qdh = ? and zdh = ? and FlowDir = '-' order by ID desc"
             dt = New DataTable
             sqlAdpter = New OleDbDataAdapter(sql, conn1)
             ' The reverse row is looked up with the nodes swapped. EndId is read by column
