@@ -330,6 +330,7 @@ Partial Public Class GXLine
                 Try
                     Dim number As Double = Convert.ToDouble(numberPart)
                 Catch ex As Exception
+                    MsgBox("电压以千伏（kV）为单位，其中k为小写，V为大写")
                     Exit Property
                 End Try
                 ' The comparison is case-sensitive, so "10kv" or "10KV" shows the message and
@@ -676,9 +677,8 @@ Partial Public Class GXLine
                 End Try
 
                 ' This assigns the field directly, so stored voltages skip the kV check in 电压值. A
-                ' DBNull cannot convert to String here. The exception jumps to the outer handler,
-                ' shows its message, and every later field keeps its default.
-                Me.Voltage = dr("Voltage")
+                ' DBNull becomes an empty string.
+                Me.Voltage = dr("Voltage").ToString()
                 Me.Pressure = dr("Pressure").ToString()
                 Try
                     Me.CabNum = Convert.ToInt64(dr("CabNum"))
@@ -692,11 +692,10 @@ Partial Public Class GXLine
                     Me.UsedHole = Convert.ToInt64(dr("UsedHole"))
                 Catch
                 End Try
-                ' As with Voltage, a DBNull in PDS or Mat_Cen throws. The interface, the repeated
-                ' status and the three flags are then skipped.
-                Me._casingSize = dr("PDS")
+                ' As with Voltage, a DBNull in PDS or Mat_Cen becomes an empty string.
+                Me._casingSize = dr("PDS").ToString()
                 Me.Note = dr("Note").ToString()
-                Me._coreMaterial = dr("Mat_Cen")
+                Me._coreMaterial = dr("Mat_Cen").ToString()
                 Me.[Interface] = dr("Interface").ToString()
                 Try
                     Me.status = [Enum].Parse(GetType(statusEnum), CStr(dr("status")))
@@ -705,6 +704,7 @@ Partial Public Class GXLine
                 Me.LLong = dr("LLong").ToString()
                 Me.SType = dr("SType").ToString
                 Me.Plan = dr("Plan").ToString()
+                Me._hxlCode = dr("HXL").ToString()
             Catch ex As Exception
                 MsgBox(ex.Message)
 
@@ -903,6 +903,7 @@ Partial Public Class GXLine
                 Try
                     conn1.Open()
                 Catch
+                    conn.Close()
                     Exit Sub
                 End Try
             End Try
