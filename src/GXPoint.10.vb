@@ -520,20 +520,24 @@ Partial Public Class GXPoint
                 Try
                     cn2.Open()
                 Catch
+                    cn1.Close()
                     Exit Sub
                 End Try
 
             End Try
 
-            Me.Insert(cn1, cn2, Prj_Name, Prj_No)
             Try
-                cn1.Close()
-            Catch
-            End Try
-            Try
-                cn2.Close()
-            Catch
+                Me.Insert(cn1, cn2, Prj_Name, Prj_No)
+            Finally
+                Try
+                    cn1.Close()
+                Catch
+                End Try
+                Try
+                    cn2.Close()
+                Catch
 
+                End Try
             End Try
         End Sub
         Public Sub Update(ByVal conn1 As OleDbConnection, ByVal conn2 As OleDbConnection)
@@ -566,9 +570,9 @@ Partial Public Class GXPoint
             sbf.Append("SUnit = ?,")
             sbfValues.Add(SUnit)
             sbf.Append("MDate = ?,")
-            sbfValues.Add(MDate.ToLongDateString)
+            sbfValues.Add(If(MDate = Date.MinValue, DBNull.Value, CObj(Convert.ToString(MDate))))
             sbf.Append("SDate = ?,")
-            sbfValues.Add(SDate.ToLongDateString)
+            sbfValues.Add(If(SDate = Date.MinValue, DBNull.Value, CObj(Convert.ToString(SDate))))
             sbf.Append("status = ?,")
             sbfValues.Add(status.ToString)
             sbf.Append("PointPosition = ?,")
@@ -598,8 +602,8 @@ Partial Public Class GXPoint
             Dim j, k As Integer, mapcode As String
             mapcode = ""
             Try
-                j = Math.Round(Convert.ToDouble(Y) - 80000) \ 500
-                k = Math.Round(Convert.ToDouble(X) - 8000) \ 500
+                j = CInt(Fix((Convert.ToDouble(Y) - 80000) / 500))
+                k = CInt(Fix((Convert.ToDouble(X) - 8000) / 500))
 
                 mapcode = j.ToString("000") & k.ToString("00")
             Catch
@@ -637,15 +641,18 @@ Partial Public Class GXPoint
             sbf.Append("Code = ?")
             sbfValues.Add(_GXBM)
 
-            Dim x0 As Double = Convert.ToDouble(DataRow("X"))
-            Dim y0 As Double = Convert.ToDouble(DataRow("Y"))
-            Dim h0 As Double = Convert.ToDouble(DataRow("High"))
+            Dim x0 As Double = If(DataRow.IsNull("X"), 0, Convert.ToDouble(DataRow("X")))
+            Dim y0 As Double = If(DataRow.IsNull("Y"), 0, Convert.ToDouble(DataRow("Y")))
+            Dim h0 As Double = If(DataRow.IsNull("High"), 0, Convert.ToDouble(DataRow("High")))
             DH0 = DataRow("dh").ToString
-            If X <> x0 Or Y <> y0 Or High <> h0 Then
+            Dim X1 As Double = If(X <> 0, X, x0)
+            Dim Y1 As Double = If(Y <> 0, Y, y0)
+            Dim H1 As Double = If(High <> 0, High, h0)
+            If X1 <> x0 Or Y1 <> y0 Or H1 <> h0 Then
                 changeZB = True
             End If
 
-            Dim dchange As Double = h0 - High
+            Dim dchange As Double = H1 - h0
             strsql = "update line set startbottom= startbottom +  " & dchange & ",startcrow = startcrow  + " & dchange & " where qdh = ?"
             cmd = New OleDbCommand(strsql, conn1)
             AddSqlParameters(cmd, DH0)
@@ -671,26 +678,39 @@ Partial Public Class GXPoint
             AddSqlParameters(cmd, PointNumber, DH0)
             cmd.ExecuteNonQuery()
 
+            strsql = "update ZB set DH =? where DH = ?"
+            cmd = New OleDbCommand(strsql, conn1)
+            AddSqlParameters(cmd, PointNumber, DH0)
+            cmd.ExecuteNonQuery()
+
             strsql = "update Line set Gxbh =qdh + zdh where qdh = ? or zdh = ?"
             cmd = New OleDbCommand(strsql, conn1)
             AddSqlParameters(cmd, PointNumber, PointNumber)
             cmd.ExecuteNonQuery()
             If changeZB Then
-                strsql = "update ZB set X=" & X & ",Y=" & Y & ",H=" & High & ",tfbh=" & mapcode & " where DH=?"
+                strsql = "update ZB set X=" & X1 & ",Y=" & Y1 & ",H=" & H1 & ",tfbh=? where DH=?"
+                cmd = New OleDbCommand(strsql, conn1)
+                AddSqlParameters(cmd, mapcode, PointNumber)
+                cmd.ExecuteNonQuery()
+
+                strsql = "update Line set startx=" & X1 & ",starty=" & Y1 & ",starth=" & H1 & " where qdh=?"
                 cmd = New OleDbCommand(strsql, conn1)
                 AddSqlParameters(cmd, PointNumber)
                 cmd.ExecuteNonQuery()
 
-                strsql = "update Line set startx=" & X & ",starty=" & Y & ",starth=" & High & " where qdh=?"
+                strsql = "update Line set endx=" & X1 & ",endy=" & Y1 & ",endh=" & H1 & " where zdh=?"
                 cmd = New OleDbCommand(strsql, conn1)
                 AddSqlParameters(cmd, PointNumber)
                 cmd.ExecuteNonQuery()
 
-                strsql = "update Line set endx=" & X & ",endy=" & Y & ",endh=" & High & " where zdh=?"
-                cmd = New OleDbCommand(strsql, conn1)
-                AddSqlParameters(cmd, PointNumber)
-                cmd.ExecuteNonQuery()
+            End If
 
+            da = New OleDbDataAdapter("select * from Point where dh = ?", conn1)
+            AddSqlParameters(da.SelectCommand, PointNumber)
+            dt = New DataTable
+            da.Fill(dt)
+            If dt.Rows.Count > 0 Then
+                DataRow = dt.Rows(0)
             End If
         End Sub
 
