@@ -167,10 +167,10 @@ Partial Public Class GXPoint
             ' MapCode then stays "" and the point is still stored.
             Try
                 ' The sheet row comes from Y and the sheet column from X, in steps of 500 after
-                ' offsets of 80000 and 8000. For example, Y = 112345.6 and X = 9800 give 32345.6 \
-                ' 500 = 64 and 1800 \ 500 = 3, so MapCode is "06403".
-                Dim hh As Integer = (Convert.ToDouble(Y) - 80000) \ 500
-                Dim ll As Integer = (Convert.ToDouble(X) - 8000) \ 500
+                ' offsets of 80000 and 8000, truncated. For example, Y = 112345.6 and X = 9800 give
+                ' Fix(32345.6 / 500) = 64 and Fix(1800 / 500) = 3, so MapCode is "06403".
+                Dim hh As Integer = CInt(Fix((Convert.ToDouble(Y) - 80000) / 500))
+                Dim ll As Integer = CInt(Fix((Convert.ToDouble(X) - 8000) / 500))
                 MapCode = (hh).ToString("000") & (ll).ToString("00")
             Catch
             End Try
@@ -935,19 +935,23 @@ Partial Public Class GXPoint
                 Try
                     conn2.Open()
                 Catch
+                    conn1.Close()
                     Exit Sub
                 End Try
             End Try
 
-            Call Insert(conn1, conn2, Prj_Name, Prj_No)
-            ' Close errors are ignored so that both closes are attempted.
             Try
-                conn1.Close()
-            Catch
-            End Try
-            Try
-                conn2.Close()
-            Catch
+                Call Insert(conn1, conn2, Prj_Name, Prj_No)
+            Finally
+                ' Close errors are ignored so that both closes are attempted.
+                Try
+                    conn1.Close()
+                Catch
+                End Try
+                Try
+                    conn2.Close()
+                Catch
+                End Try
             End Try
         End Sub
 
