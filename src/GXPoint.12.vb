@@ -36,12 +36,12 @@ Partial Public Class GXPoint
             sbString.Append("Address = '" & SqlText(Address) & "',") '安装地址 
             sbString.Append("Belong = '" & SqlText(Belong) & "',") '权属单位 
             sbString.Append("SUnit = '" & SqlText(SUnit) & "',") '测量单位 
-            ' Update writes only the long date form, and enums are written by name. Insert writes
-            ' the full date-time text and the enum's numeric value.
-            sbString.Append("MDate = '" & MDate.ToLongDateString & "',") '测量时间 
-            sbString.Append("SDate = '" & SDate.ToLongDateString & "',") '上传时间 
-            sbString.Append("status = '" & status.ToString() & "',") '状态 
-            sbString.Append("PointPosition = '" & PointPosition.ToString() & "',") '点位位置 
+            ' Dates and enums are written as Insert writes them: the full
+            ' date-time text and the enum's numeric value. An empty date is written as Null.
+            sbString.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & Convert.ToString(MDate) & "'") & ",") '测量时间 
+            sbString.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & Convert.ToString(SDate) & "'") & ",") '上传时间 
+            sbString.Append("status = '" & Convert.ToString(CInt(status)) & "',") '状态 
+            sbString.Append("PointPosition = '" & Convert.ToString(CInt(PointPosition)) & "',") '点位位置 
             sbString.Append("Operator = '" & SqlText(If([Operator], "")) & "',") '测量人员 
             sbString.Append("[Note] = '" & SqlText(Note) & "',")
 
@@ -54,7 +54,7 @@ Partial Public Class GXPoint
             sbString.Append("Offset = '" & SqlText(Offset) & "',") '点位偏心 
 
             sbString.Append("FeaMaterial = '" & SqlText(FeaMaterial) & "',") '特征材质 
-            sbString.Append("DataSource = '" & DataSource.ToString() & "',") '数据来源 
+            sbString.Append("DataSource = '" & Convert.ToString(CInt(DataSource)) & "',") '数据来源 
 
             Dim strZType As String
             '根据code得到附加的图层
@@ -68,8 +68,8 @@ Partial Public Class GXPoint
             Dim strmapCode As String = ""
             Try
                 '以广州独立坐标为准 
-                py = ((Convert.ToDouble(Y) - 80000) \ 500)
-                px = ((Convert.ToDouble(X) - 8000) \ 500)
+                py = CInt(Fix((Convert.ToDouble(Y) - 80000) / 500))
+                px = CInt(Fix((Convert.ToDouble(X) - 8000) / 500))
                 strmapCode = py.ToString("000") & px.ToString("00")
             Catch
             End Try
@@ -119,25 +119,28 @@ Partial Public Class GXPoint
 
             Dim X0, Y0, H0 As Double
 
-            X0 = Convert.ToDouble(_dataRow("X"))
-            Y0 = Convert.ToDouble(_dataRow("Y"))
-            H0 = Convert.ToDouble(_dataRow("High"))
+            X0 = If(_dataRow.IsNull("X"), 0, Convert.ToDouble(_dataRow("X")))
+            Y0 = If(_dataRow.IsNull("Y"), 0, Convert.ToDouble(_dataRow("Y")))
+            H0 = If(_dataRow.IsNull("High"), 0, Convert.ToDouble(_dataRow("High")))
             '原点号 
             Dim qdh As String
             qdh = _dataRow("dh").ToString()
             ' The flag is set when any of the old X, Y or High from _dataRow differs from the
             ' edited value. It makes the ZB table and the Line endpoint coordinates follow the
             ' move.
-            If X <> X0 Or Y <> Y0 Or High <> H0 Then
+            Dim X1 As Double = If(X <> 0, X, X0)
+            Dim Y1 As Double = If(Y <> 0, Y, Y0)
+            Dim H1 As Double = If(High <> 0, High, H0)
+            If X1 <> X0 Or Y1 <> Y0 Or H1 <> H0 Then
                 changeZB = True
             End If
 
             '海拔差
             Dim VH As Double
-            ' VH is the old elevation minus the new one. Example: H0 12.50 and High 12.00 give VH
+            ' VH is the new elevation minus the old one. Example: H0 12.50 and High 13.00 give VH
             ' 0.50, which is added to the bottom and crown of every segment that starts or ends at
             ' this point.
-            VH = H0 - High
+            VH = H1 - H0
 
             '更新起点
             strSql = "update line set startbottom= startbottom +  " & VH & ",startcrow = startcrow  + " & VH & " where qdh = '" & SqlText(qdh) & "'"
@@ -150,16 +153,19 @@ Partial Public Class GXPoint
 
             ' The Point row is matched by the old point number taken from _dataRow, so renaming dh
             ' in the grid still finds the stored row. _dataRow must therefore hold the row as last
-            ' loaded or inserted.
+            ' loaded, inserted or updated.
             strSql = "update Point set " & sbString.ToString & " where dh = '" & SqlText(qdh) & "'"
             cmd = New OleDb.OleDbCommand(strSql, conn1)
             cmd.ExecuteNonQuery()
-            ' Line endpoints are renamed only after the Point row is written. The lookup uses the
-            ' old number qdh and writes the new dh.
+            ' Line endpoints and ZB rows are renamed only after the Point row is written. The
+            ' lookup uses the old number qdh and writes the new dh.
             strSql = "update Line set qdh ='" & SqlText(dh) & "' where qdh = '" & SqlText(qdh) & "'"
             cmd = New OleDb.OleDbCommand(strSql, conn1)
             cmd.ExecuteNonQuery()
             strSql = "update Line set zdh ='" & SqlText(dh) & "' where zdh = '" & SqlText(qdh) & "'"
+            cmd = New OleDb.OleDbCommand(strSql, conn1)
+            cmd.ExecuteNonQuery()
+            strSql = "update ZB set DH ='" & SqlText(dh) & "' where DH = '" & SqlText(qdh) & "'"
             cmd = New OleDb.OleDbCommand(strSql, conn1)
             cmd.ExecuteNonQuery()
             ' Gxbh is the concatenation qdh + zdh. It is rebuilt here because both renames above
@@ -169,17 +175,25 @@ Partial Public Class GXPoint
             cmd.ExecuteNonQuery()
 
             If changeZB = True Then
-                strSql = "update ZB set X=" & X & ",Y=" & Y & ",H=" & High & ",tfbh=" & strmapCode & " where DH='" & SqlText(dh) & "'"
+                strSql = "update ZB set X=" & X1 & ",Y=" & Y1 & ",H=" & H1 & ",tfbh='" & strmapCode & "' where DH='" & SqlText(dh) & "'"
                 cmd = New OleDb.OleDbCommand(strSql, conn1)
                 cmd.ExecuteNonQuery()
                 ' Segments are matched on the new dh here, because the rename has already been
                 ' applied.
-                strSql = "update Line set startx=" & X & ",starty=" & Y & ",starth=" & High & " where qdh='" & SqlText(dh) & "'"
+                strSql = "update Line set startx=" & X1 & ",starty=" & Y1 & ",starth=" & H1 & " where qdh='" & SqlText(dh) & "'"
                 cmd = New OleDb.OleDbCommand(strSql, conn1)
                 cmd.ExecuteNonQuery()
-                strSql = "update Line set endx=" & X & ",endy=" & Y & ",endh=" & High & " where zdh='" & SqlText(dh) & "'"
+                strSql = "update Line set endx=" & X1 & ",endy=" & Y1 & ",endh=" & H1 & " where zdh='" & SqlText(dh) & "'"
                 cmd = New OleDb.OleDbCommand(strSql, conn1)
                 cmd.ExecuteNonQuery()
+            End If
+
+            ' Reloads the row so that a later Update compares against what is now stored.
+            Dim adapter As New OleDb.OleDbDataAdapter("select * from Point where dh = '" & SqlText(dh) & "'", conn1)
+            dt = New DataTable
+            adapter.Fill(dt)
+            If dt.Rows.Count > 0 Then
+                _dataRow = dt.Rows(0)
             End If
 
         End Sub
@@ -259,8 +273,8 @@ Partial Public Class GXPoint
             Dim strmapCode As String = ""
             Try
                 '以广州独立坐标为准 
-                py = ((Convert.ToDouble(Y) - 80000) \ 500)
-                px = ((Convert.ToDouble(X) - 8000) \ 500)
+                py = CInt(Fix((Convert.ToDouble(Y) - 80000) / 500))
+                px = CInt(Fix((Convert.ToDouble(X) - 8000) / 500))
                 strmapCode = py.ToString("000") & px.ToString("00")
             Catch
             End Try
