@@ -49,7 +49,7 @@ Partial Public Class GXPoint
         ''' <summary>
         ''' Writes the edited point back to Point and keeps Line and ZB in step. conn1 is the
         ''' survey database; conn2 holds the gxdbm code table. Steps run in a fixed order:
-        ''' elevation shift, Point row, renaming in Line, then coordinates.
+        ''' elevation shift, Point row, renaming in Line and ZB, then coordinates.
         ''' </summary>
         Public Sub Update(ByVal conn1 As OleDbConnection, ByVal conn2 As OleDbConnection)
 
@@ -88,13 +88,12 @@ Partial Public Class GXPoint
             str1.Append("Address = '" & SqlText(Address) & "',")
             str1.Append("Belong = '" & SqlText(Belong) & "',")
             str1.Append("SUnit = '" & SqlText(SUnit) & "',")
-            ' ToLongDateString keeps only the date part, in the current culture's long format.
-            ' The time of day is not written.
-            str1.Append("MDate = '" & MDate.ToLongDateString & "',")
-            str1.Append("SDate = '" & SDate.ToLongDateString & "',")
-            ' Enums are written by member name here, e.g. 车行道 rather than 2.
-            str1.Append("status = '" & status.ToString & "',")
-            str1.Append("PointPosition = '" & PointPosition.ToString & "',")
+            ' Dates are written as Insert writes them, with the time of day; an empty date as Null.
+            str1.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & Convert.ToString(MDate) & "'") & ",")
+            str1.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & Convert.ToString(SDate) & "'") & ",")
+            ' Enums are written as their numeric value here, e.g. 车行道 as 2.
+            str1.Append("status = '" & Convert.ToString(CInt(status)) & "',")
+            str1.Append("PointPosition = '" & Convert.ToString(CInt(PointPosition)) & "',")
             str1.Append("Operator = '" & SqlText(If([Operator], "")) & "',")
             str1.Append("[Note] = '" & SqlText(Note) & "',")
             If WellPipes <> 0 Then
@@ -125,7 +124,7 @@ Partial Public Class GXPoint
             str1.Append("Spec = '" & SqlText(Spec) & "',")
             str1.Append("Model = '" & SqlText(Model) & "',")
             str1.Append("Interface = '" & SqlText(If([Interface], "")) & "',")
-            str1.Append("DataSource = '" & DataSource.ToString & "',")
+            str1.Append("DataSource = '" & Convert.ToString(CInt(DataSource)) & "',")
 
             Dim gxzl, zlbm As String
             Dim pointinsertstr As String
@@ -145,10 +144,10 @@ Partial Public Class GXPoint
 
 
                 ' Map sheet code: 500-unit cells offset from Y = 80000 and X = 8000. Example:
-                ' Y = 81250, X = 9100 gives dy = 1250 \ 500 = 2 and dx = 1100 \ 500 = 2, so
+                ' Y = 81250, X = 9100 gives dy = Fix(1250 / 500) = 2 and dx = Fix(1100 / 500) = 2, so
                 ' tfbh = "00202". If the result overflows Integer, tfbh stays "".
-                dy = (Convert.ToDouble(_coordY) - 80000) \ 500
-                dx = (Convert.ToDouble(_coordX) - 8000) \ 500
+                dy = CInt(Fix((Convert.ToDouble(_coordY) - 80000) / 500))
+                dx = CInt(Fix((Convert.ToDouble(_coordX) - 8000) / 500))
                 tfbh = dy.ToString("000") & dx.ToString("00")
             Catch
 
@@ -204,19 +203,23 @@ Partial Public Class GXPoint
 
             ' Old values must be captured before the Point row is rewritten. old_dh is the key
             ' for every WHERE below until the renaming step.
-            oldX = Convert.ToDouble(DataRow("X"))
-            oldY = Convert.ToDouble(DataRow("Y"))
-            oldH = Convert.ToDouble(DataRow("High"))
+            oldX = If(DataRow.IsNull("X"), 0, Convert.ToDouble(DataRow("X")))
+            oldY = If(DataRow.IsNull("Y"), 0, Convert.ToDouble(DataRow("Y")))
+            oldH = If(DataRow.IsNull("High"), 0, Convert.ToDouble(DataRow("High")))
             old_dh = DataRow("dh").ToString
+            ' A zero X, Y or High keeps the stored value, as in the SET list above.
+            Dim X1 As Double = If(_coordX <> 0, _coordX, oldX)
+            Dim Y1 As Double = If(_coordY <> 0, _coordY, oldY)
+            Dim H1 As Double = If(High <> 0, High, oldH)
 
 
-            ' Applies the elevation difference oldH - High to the bottom and crown columns of
+            ' Applies the elevation difference H1 - oldH to the bottom and crown columns of
             ' lines that start (qdh) or end (zdh) at this point. These updates match on
             ' old_dh, so they must run before the point number is renamed in Line.
-            If oldH <> High Then
-                Dim dh As Double = oldH - High
+            If oldH <> H1 Then
+                Dim dh As Double = H1 - oldH
                 Dim str As String
-                str = "update line set startbottom= startbottom +  " & dh & ",startcrow = startcrow + starth + " & dh & " where qdh = '" & SqlText(old_dh) & "'"
+                str = "update line set startbottom= startbottom +  " & dh & ",startcrow = startcrow + " & dh & " where qdh = '" & SqlText(old_dh) & "'"
                 cmd = New OleDbCommand(str, conn1)
                 cmd.ExecuteNonQuery()
                 str = "update line set endbottom= endbottom  + " & dh & ",endcrow =endcrow  + " & dh & " where zdh = '" & SqlText(old_dh) & "'"
@@ -239,6 +242,9 @@ Partial Public Class GXPoint
                 sql = "update Line set zdh ='" & SqlText(_pointNumber) & "' where zdh = '" & SqlText(old_dh) & "'"
                 cmd = New OleDbCommand(sql, conn1)
                 cmd.ExecuteNonQuery()
+                sql = "update ZB set DH ='" & SqlText(_pointNumber) & "' where DH = '" & SqlText(old_dh) & "'"
+                cmd = New OleDbCommand(sql, conn1)
+                cmd.ExecuteNonQuery()
 
                 ' No WHERE clause: Gxbh is rebuilt for every row in Line as the concatenation
                 ' qdh + zdh. For example, qdh "J1" and zdh "J2" give "J1J2".
@@ -248,18 +254,26 @@ Partial Public Class GXPoint
             End If
             ' Runs after the renaming step, so ZB and Line are matched on the new
             ' _pointNumber.
-            If _coordX <> oldX Or _coordY <> oldY Or High <> oldH Then
-                sql = "update ZB set X=" & _coordX & ",Y=" & _coordY & ",H=" & High & ",tfbh=" & tfbh & " where DH='" & SqlText(_pointNumber) & "'"
+            If X1 <> oldX Or Y1 <> oldY Or H1 <> oldH Then
+                sql = "update ZB set X=" & X1 & ",Y=" & Y1 & ",H=" & H1 & ",tfbh='" & tfbh & "' where DH='" & SqlText(_pointNumber) & "'"
                 cmd = New OleDbCommand(sql, conn1)
                 cmd.ExecuteNonQuery()
 
-                sql = "update Line set startx=" & _coordX & ",starty=" & _coordY & ",starth=" & High & " where qdh='" & SqlText(_pointNumber) & "'"
+                sql = "update Line set startx=" & X1 & ",starty=" & Y1 & ",starth=" & H1 & " where qdh='" & SqlText(_pointNumber) & "'"
                 cmd = New OleDbCommand(sql, conn1)
                 cmd.ExecuteNonQuery()
-                sql = "update Line set endx=" & _coordX & ",endy=" & _coordY & ",endh=" & High & " where zdh='" & SqlText(_pointNumber) & "'"
+                sql = "update Line set endx=" & X1 & ",endy=" & Y1 & ",endh=" & H1 & " where zdh='" & SqlText(_pointNumber) & "'"
                 cmd = New OleDbCommand(sql, conn1)
                 cmd.ExecuteNonQuery()
 
+            End If
+
+            ' Reloads the row so that a later Update compares against what is now stored.
+            dtb = New DataTable()
+            dadapter = New OleDbDataAdapter("select * from Point where dh = '" & SqlText(_pointNumber) & "'", conn1)
+            dadapter.Fill(dtb)
+            If dtb.Rows.Count > 0 Then
+                DataRow = dtb.Rows(0)
             End If
 
         End Sub
@@ -370,8 +384,8 @@ Partial Public Class GXPoint
 
                 ' Same map sheet formula as in Update. Example: Y = 81250, X = 9100 gives
                 ' "00202". Any failure leaves tfbh "".
-                dy = (Convert.ToDouble(_coordY) - 80000) \ 500
-                dx = (Convert.ToDouble(_coordX) - 8000) \ 500
+                dy = CInt(Fix((Convert.ToDouble(_coordY) - 80000) / 500))
+                dx = CInt(Fix((Convert.ToDouble(_coordX) - 8000) / 500))
                 tfbh = dy.ToString("000") & dx.ToString("00")
             Catch
 
@@ -448,6 +462,7 @@ Partial Public Class GXPoint
             sql = "select * from Point where dh = '" & SqlText(_pointNumber) & "'"
             dtb = New DataTable()
             dadapter = New OleDbDataAdapter(sql, conn1)
+            dadapter.Fill(dtb)
             If dtb.Rows.Count > 0 Then
                 DataRow = dtb.Rows(0)
 
