@@ -281,23 +281,29 @@ Partial Public Class GXPoint
                     Try
                         conn2.Open()
                     Catch
+                        Try
+                            conn1.Close()
+                        Catch
 
+                        End Try
                         Exit Sub
                     End Try
                 End Try
                 ' The project name and number are written only on insert; Update does not touch
                 ' them.
-                Insert(conn1, conn2, Prj_Name, Prj_No)
-
                 Try
-                    conn1.Close()
-                Catch
+                    Insert(conn1, conn2, Prj_Name, Prj_No)
+                Finally
+                    Try
+                        conn1.Close()
+                    Catch
 
-                End Try
-                Try
-                    conn2.Close()
-                Catch
+                    End Try
+                    Try
+                        conn2.Close()
+                    Catch
 
+                    End Try
                 End Try
             End If
         End Sub
@@ -335,12 +341,12 @@ Partial Public Class GXPoint
                 values.Add(Me.Belong)
                 builder.Append("SUnit = ?,")
                 values.Add(Me.SUnit)
-                ' ToLongDateString uses the current culture's long date format, so the stored text
-                ' depends on the machine's culture settings.
-                builder.Append("MDate = '" & Me.MDate.ToLongDateString & "',")
-                builder.Append("SDate = '" & Me.SDate.ToLongDateString & "',")
-                builder.Append("status = '" & Me.status.ToString & "',")
-                builder.Append("PointPosition = '" & Me.PointPosition.ToString & "',")
+                ' Dates and enums are written as Insert writes them: the full date-time text and
+                ' the enum's integer value. An empty date is written as Null.
+                builder.Append("MDate = " & If(Me.MDate = Date.MinValue, "Null", "'" & Convert.ToString(Me.MDate) & "'") & ",")
+                builder.Append("SDate = " & If(Me.SDate = Date.MinValue, "Null", "'" & Convert.ToString(Me.SDate) & "'") & ",")
+                builder.Append("status = '" & Convert.ToString(CInt(Me.status)) & "',")
+                builder.Append("PointPosition = '" & Convert.ToString(CInt(Me.PointPosition)) & "',")
                 builder.Append("Operator = ?,")
                 values.Add(If(Me.Operator, ""))
                 builder.Append("[Note] = ?,")
@@ -367,7 +373,7 @@ Partial Public Class GXPoint
                 '添加Interface
                 builder.Append("Interface = ?,")
                 values.Add(If(Me.Interface, ""))
-                builder.Append("DataSource = '" & Me.DataSource.ToString & "',")
+                builder.Append("DataSource = '" & Convert.ToString(CInt(Me.DataSource)) & "',")
 
                 '添加ZType
                 Dim sql As String
@@ -377,12 +383,12 @@ Partial Public Class GXPoint
                 '添加MapCode图幅编号
                 Dim MapCode As String = ""
                 Try
-                    ' Sheet index from 500-unit cells: Y 81234.6 gives Round(1234.6) = 1235, then
-                    ' 1235 \ 500 = 2; X 9100.2 gives 1100 \ 500 = 2; MapCode is "002" & "02" =
+                    ' Sheet index from 500-unit cells, truncated: Y 81234.6 gives Fix(1234.6 / 500)
+                    ' = 2; X 9100.2 gives Fix(1100.2 / 500) = 2; MapCode is "002" & "02" =
                     ' "00202". Coordinates below the origin give a negative index with a minus
                     ' sign. If the calculation throws, MapCode stays empty.
-                    Dim row As Integer = Math.Round(Convert.ToDouble(Me._coordY) - 80000) \ 500
-                    Dim col As Integer = Math.Round(Convert.ToDouble(Me._coordX) - 8000) \ 500
+                    Dim row As Integer = CInt(Fix((Convert.ToDouble(Me._coordY) - 80000) / 500))
+                    Dim col As Integer = CInt(Fix((Convert.ToDouble(Me._coordX) - 8000) / 500))
 
                     MapCode = row.ToString("000") & col.ToString("00")
 
@@ -428,21 +434,25 @@ Partial Public Class GXPoint
 
                 ' The old point number and position come from DataRow, because the SET list may
                 ' change dh.
-                Dim gtypeoldx As Double = Convert.ToDouble(Me.DataRow.Item("X"))
-                Dim gtypeoldy As Double = Convert.ToDouble(Me.DataRow.Item("Y"))
-                Dim gtypeoldh As Double = Convert.ToDouble(Me.DataRow.Item("High")) '旧管点的高程
+                Dim gtypeoldx As Double = If(Me.DataRow.IsNull("X"), 0, Convert.ToDouble(Me.DataRow.Item("X")))
+                Dim gtypeoldy As Double = If(Me.DataRow.IsNull("Y"), 0, Convert.ToDouble(Me.DataRow.Item("Y")))
+                Dim gtypeoldh As Double = If(Me.DataRow.IsNull("High"), 0, Convert.ToDouble(Me.DataRow.Item("High"))) '旧管点的高程
                 Dim GtypeOldDh As String = Me.DataRow.Item("dh").ToString '旧管点的点号
+                ' A zero X, Y or High keeps the stored value, as in the SET list above.
+                Dim X1 As Double = If(Me._coordX <> 0, Me._coordX, gtypeoldx)
+                Dim Y1 As Double = If(Me._coordY <> 0, Me._coordY, gtypeoldy)
+                Dim H1 As Double = If(Me.High <> 0, Me.High, gtypeoldh)
                 ' Compares against DataRow, which holds the values as loaded or re-read after
-                ' Insert, not against earlier edits of this object.
-                If Me._coordX <> gtypeoldx Or Me._coordY <> gtypeoldy Or Me.High <> gtypeoldh Then
+                ' Insert or Update, not against earlier edits of this object.
+                If X1 <> gtypeoldx Or Y1 <> gtypeoldy Or H1 <> gtypeoldh Then
                     changeZB = True
                 End If
 
-                Dim dxh As Double = gtypeoldh - High '高差处理
+                Dim dxh As Double = H1 - gtypeoldh '高差处理
                 Dim sqlstr As String
                 ' This runs before Line.qdh and Line.zdh are renamed, so it must still match on
-                ' the old point number. dxh is old height minus new height: old 75.0 and new 74.6
-                ' give 0.4, which is added to the start bottom and crown of every segment that
+                ' the old point number. dxh is new height minus old height: old 75.0 and new 74.6
+                ' give -0.4, which is added to the start bottom and crown of every segment that
                 ' starts here.
                 sqlstr = "update line set startbottom= startbottom +  " & dxh & ",startcrow = startcrow  + " & dxh & " where qdh = ?"
                 Dim comm As New OleDbCommand(sqlstr, conn1)
@@ -475,6 +485,11 @@ Partial Public Class GXPoint
                 comm.Parameters.AddWithValue("?", If(Me._pointNumber, ""))
                 comm.Parameters.AddWithValue("?", GtypeOldDh)
                 comm.ExecuteNonQuery()
+                sqlstr = "update ZB set DH =? where DH = ?"
+                comm = New OleDbCommand(sqlstr, conn1)
+                comm.Parameters.AddWithValue("?", If(Me._pointNumber, ""))
+                comm.Parameters.AddWithValue("?", GtypeOldDh)
+                comm.ExecuteNonQuery()
 
                 ' Gxbh is rebuilt as start number plus end number, so it has to run after both
                 ' renames.
@@ -487,20 +502,29 @@ Partial Public Class GXPoint
                 ' the values in DataRow.
                 If changeZB = True Then
                     ' 同时修改ZB表、Line表坐标
-                    sqlstr = "update ZB set X=" & Me._coordX & ",Y=" & Me._coordY & ",H=" & Me.High & ",tfbh=" & MapCode & " where DH=?"
+                    sqlstr = "update ZB set X=" & X1 & ",Y=" & Y1 & ",H=" & H1 & ",tfbh='" & MapCode & "' where DH=?"
                     comm = New OleDbCommand(sqlstr, conn1)
                     comm.Parameters.AddWithValue("?", If(Me._pointNumber, ""))
                     comm.ExecuteNonQuery()
-                    sqlstr = "update Line set startx=" & Me._coordX & ",starty=" & Me._coordY & ",starth=" & Me.High & " where qdh=?"
+                    sqlstr = "update Line set startx=" & X1 & ",starty=" & Y1 & ",starth=" & H1 & " where qdh=?"
 
                     comm = New OleDbCommand(sqlstr, conn1)
                     comm.Parameters.AddWithValue("?", If(Me._pointNumber, ""))
                     comm.ExecuteNonQuery()
-                    sqlstr = "update Line set endx=" & Me._coordX & ",endy=" & Me._coordY & ",endh=" & Me.High & " where zdh=?"
+                    sqlstr = "update Line set endx=" & X1 & ",endy=" & Y1 & ",endh=" & H1 & " where zdh=?"
                     comm = New OleDbCommand(sqlstr, conn1)
                     comm.Parameters.AddWithValue("?", If(Me._pointNumber, ""))
                     comm.ExecuteNonQuery()
                     comm.ExecuteNonQuery()
+                End If
+
+                sqlstr = "select * from Point where dh = ?"
+                Dim dtNew As New DataTable
+                da1 = New OleDbDataAdapter(sqlstr, conn1)
+                da1.SelectCommand.Parameters.AddWithValue("?", If(Me._pointNumber, ""))
+                da1.Fill(dtNew)
+                If dtNew.Rows.Count > 0 Then
+                    Me.DataRow = dtNew.Rows(0)
                 End If
 
             End If
@@ -607,8 +631,8 @@ Partial Public Class GXPoint
             Dim MapCode As String = ""
             Try
                 ' Same sheet rule as in Update; the two copies must give the same MapCode.
-                Dim row As Integer = Math.Round(Convert.ToDouble(Me._coordY) - 80000) \ 500
-                Dim col As Integer = Math.Round(Convert.ToDouble(Me._coordX) - 8000) \ 500
+                Dim row As Integer = CInt(Fix((Convert.ToDouble(Me._coordY) - 80000) / 500))
+                Dim col As Integer = CInt(Fix((Convert.ToDouble(Me._coordX) - 8000) / 500))
 
                 MapCode = row.ToString("000") & col.ToString("00")
 

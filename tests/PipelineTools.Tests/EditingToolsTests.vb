@@ -370,9 +370,12 @@ Public Class EditingToolsTests
     Public Sub SaveUpdatesThePointAndMovesItsSymbolAndLines()
         Dim db = EdPaletteProject()
         Run("_sxcx ", EdBlockAt(2030, 1000))
+        Exec(db, "INSERT INTO ZB(DH,X,Y,H,tfbh) VALUES('JS2',1000,2030,5,'')")
         EdGrid().X坐标 = 1005.5
         EdPress(PointSettings, "ToolStripButton2")
         Assert.Equal({"1005.5,2030"}, EdRows(db, "select X,Y from Point where DH='JS2'"))
+        Assert.Equal({""}, EdRows(db, "select ifnull(MDate,'') || ifnull(SDate,'') from Point where DH='JS2'")) ' no dates were stored: none are made up
+        Assert.Equal(EdRows(db, "select DH,X,MapCode from Point where DH='JS2'"), EdRows(db, "select DH,X,tfbh from ZB")) ' the sheet code is stored as text
         Assert.Equal("GS_TCD@2030,1005.5", EdDesc(EdEnts().First(Function(e) EdHx(e) = EdBlockAt(2030, 1005.5))))
         Assert.Equal(2, EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.Line)().Count(Function(l) EdDesc(l).Contains("2030,1005.5")))
         ' 新增 of a copy, then 保存 twice: the second save moves the copy it drew, not the point 查询 picked.
@@ -383,6 +386,12 @@ Public Class EditingToolsTests
         EdPress(PointSettings, "ToolStripButton2")
         Assert.Equal({"GS_TCD@2000,1000", "GS_TCD@2030,1005.5", "GS_TCD@2031,1010"}, EdEnts().Select(Function(e) EdDesc(e)).Where(Function(d) d.StartsWith("GS_TCD@")).ToArray())
         Assert.Equal(2, EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.Line)().Count(Function(l) EdDesc(l).Contains("2030,1005.5")))
+        ' A save that renames the copy, then one that moves it: the second still finds the renamed row.
+        EdGrid().管点预编点号 = "JS8"
+        EdPress(PointSettings, "ToolStripButton2")
+        EdGrid().X坐标 = 1012
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Equal({"JS8,1012"}, EdRows(db, "select DH,X from Point where DH='JS8'"))
         ' A power line saved from the palette keeps its 行X列.
         Exec(db, "update Line set Type='GD',ZType='DL',HXL='2X3' where qdh='YS1'")
         Run("_sxcx ", EdLineFrom(2000, 1040))
