@@ -654,19 +654,23 @@ Partial Public Class GXPoint
                 Try
                     ocn2.Open()
                 Catch
+                    ocn.Close()
                     Exit Sub
                 End Try
             End Try
-            Me.Insert(ocn, ocn2, Prj_Name, Prj_No)
-            ' Errors while closing are ignored, so they cannot undo a completed insert.
             Try
-                ocn.Close()
-            Catch
-            End Try
-            Try
-                ocn2.Close()
-            Catch
+                Me.Insert(ocn, ocn2, Prj_Name, Prj_No)
+            Finally
+                ' Errors while closing are ignored, so they cannot undo a completed insert.
+                Try
+                    ocn.Close()
+                Catch
+                End Try
+                Try
+                    ocn2.Close()
+                Catch
 
+                End Try
             End Try
         End Sub
         ''' <summary>
