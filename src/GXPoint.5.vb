@@ -36,8 +36,8 @@ Partial Public Class GXPoint
             values.Add(If(Belong, ""))
             sb.Append("SUnit = ?,")
             values.Add(If(SUnit, ""))
-            sb.Append("MDate = '" & MDate.ToLongDateString & "',")
-            sb.Append("SDate = '" & SDate.ToLongDateString & "',")
+            sb.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & MDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'") & ",")
+            sb.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & SDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'") & ",")
             ' Enums are stored by name, such as "新建", not by number.
             sb.Append("status = '" & status.ToString & "',")
             sb.Append("PointPosition = '" & PointPosition.ToString & "',")
@@ -75,10 +75,10 @@ Partial Public Class GXPoint
             ' MapCode is written.
             Try
                 ' The map-sheet number comes from 500-unit cells with Y first, then X. For Y =
-                ' 81250 and X = 9100, a1 = 2 and a2 = 2, so tfbh1 = "00202". VB's \ operator
-                ' rounds each Double to a whole number before dividing and truncates toward zero.
-                Dim a1 As Integer = (Convert.ToDouble(Me._yCoord) - 80000) \ 500
-                Dim a2 As Integer = (Convert.ToDouble(Me._xCoord) - 8000) \ 500
+                ' 81250 and X = 9100, a1 = 2 and a2 = 2, so tfbh1 = "00202". The exact offsets are
+                ' divided and each quotient is truncated toward zero.
+                Dim a1 As Integer = CInt(Fix((Convert.ToDouble(Me._yCoord) - 80000) / 500))
+                Dim a2 As Integer = CInt(Fix((Convert.ToDouble(Me._xCoord) - 8000) / 500))
                 tfbh1 = a1.ToString("000") & a2.ToString("00")
             Catch
             End Try
@@ -123,9 +123,9 @@ Partial Public Class GXPoint
             values.Add(If(GXBM1, ""))
 
 
-            Dim x0 As Double = Convert.ToDouble((Me._dataRow("X")))
-            Dim y0 As Double = Convert.ToDouble((Me._dataRow("Y")))
-            Dim h0 As Double = Convert.ToDouble(Me._dataRow("High"))
+            Dim x0 As Double = If(IsDBNull(Me._dataRow("X")), 0.0, Convert.ToDouble(Me._dataRow("X")))
+            Dim y0 As Double = If(IsDBNull(Me._dataRow("Y")), 0.0, Convert.ToDouble(Me._dataRow("Y")))
+            Dim h0 As Double = If(IsDBNull(Me._dataRow("High")), 0.0, Convert.ToDouble(Me._dataRow("High")))
             Dim dh0 As String = Me._dataRow("dh").ToString
             ' changeZB becomes True when any coordinate or the ground level differs from the
             ' stored row. It is a field and is not cleared here.
@@ -141,8 +141,8 @@ Partial Public Class GXPoint
 
             ' The elevation shift must run before the renames below, because it matches line ends
             ' on the stored number dh0. With a stored ground level of 12.50 and a new one of
-            ' 12.30, dh1 = 0.20 is added to the bottom and crown values at both ends.
-            Dim dh1 As Double = h0 - High
+            ' 12.30, dh1 = -0.20 is added to the bottom and crown values at both ends.
+            Dim dh1 As Double = If(High <> 0.0, High - h0, 0.0)
             Dim sql1 As String = "update line set startbottom= startbottom +  " & dh1 & ",startcrow = startcrow  + " & dh1 & " where qdh = ?"
             Dim cmd As New System.Data.OleDb.OleDbCommand(sql1, conn1)
             cmd.Parameters.AddWithValue("?", dh0)
@@ -180,24 +180,41 @@ Partial Public Class GXPoint
             cmd.Parameters.AddWithValue("?", If(_pointNo, ""))
             cmd.Parameters.AddWithValue("?", If(_pointNo, ""))
             cmd.ExecuteNonQuery()
+            sql1 = "update ZB set DH =? where DH = ?"
+            cmd = New System.Data.OleDb.OleDbCommand(sql1, conn1)
+            cmd.Parameters.AddWithValue("?", If(_pointNo, ""))
+            cmd.Parameters.AddWithValue("?", dh0)
+            cmd.ExecuteNonQuery()
 
 
             ' The ZB and line-coordinate updates match on the new point number, so they must come
             ' after the renames.
             If changeZB Then
-                sql1 = "update ZB set X=" & _xCoord & ",Y=" & _yCoord & ",H=" & High & ",tfbh=" & tfbh1 & " where DH=?"
+                Dim x1 As Double = If(_xCoord <> 0.0, _xCoord, x0)
+                Dim y1 As Double = If(_yCoord <> 0.0, _yCoord, y0)
+                Dim h1 As Double = If(High <> 0.0, High, h0)
+                sql1 = "update ZB set X=" & x1 & ",Y=" & y1 & ",H=" & h1 & ",tfbh='" & tfbh1 & "' where DH=?"
                 cmd = New System.Data.OleDb.OleDbCommand(sql1, conn1)
                 cmd.Parameters.AddWithValue("?", If(_pointNo, ""))
                 cmd.ExecuteNonQuery()
 
-                sql1 = "update Line set startx=" & _xCoord & ",starty=" & _yCoord & ",starth=" & High & " where qdh=?"
+                sql1 = "update Line set startx=" & x1 & ",starty=" & y1 & ",starth=" & h1 & " where qdh=?"
                 cmd = New System.Data.OleDb.OleDbCommand(sql1, conn1)
                 cmd.Parameters.AddWithValue("?", If(_pointNo, ""))
                 cmd.ExecuteNonQuery()
-                sql1 = "update Line set endx=" & _xCoord & ",endy=" & _yCoord & ",endh=" & High & " where zdh=?"
+                sql1 = "update Line set endx=" & x1 & ",endy=" & y1 & ",endh=" & h1 & " where zdh=?"
                 cmd = New System.Data.OleDb.OleDbCommand(sql1, conn1)
                 cmd.Parameters.AddWithValue("?", If(_pointNo, ""))
                 cmd.ExecuteNonQuery()
+            End If
+            ' The saved row is read back, so a later Update compares against it and finds it by
+            ' its new number.
+            Dim datatable1 As New System.Data.DataTable
+            Dim dataadapter1 As New System.Data.OleDb.OleDbDataAdapter("select * from Point where dh = ?", conn1)
+            dataadapter1.SelectCommand.Parameters.AddWithValue("?", If(_pointNo, ""))
+            dataadapter1.Fill(datatable1)
+            If datatable1.Rows.Count > 0 Then
+                _dataRow = datatable1.Rows(0)
             End If
         End Sub
 
@@ -253,7 +270,7 @@ Partial Public Class GXPoint
             sb2.Append("[SUnit],")
 
             ' Dates are written in the current culture's general format, while Update uses the
-            ' long date string.
+            ' invariant "yyyy-MM-dd HH:mm:ss" text; both keep the time of day.
             sb1.Append("'" & Convert.ToString(MDate) & "',")
             sb2.Append("[MDate],")
 
@@ -313,8 +330,8 @@ Partial Public Class GXPoint
             '---------------------插入图幅编号
             Dim tfbh1 As String = ""
             Try
-                Dim a1 As Integer = (Convert.ToDouble(Me._yCoord) - 80000) \ 500
-                Dim a2 As Integer = (Convert.ToDouble(Me._xCoord) - 8000) \ 500
+                Dim a1 As Integer = CInt(Fix((Convert.ToDouble(Me._yCoord) - 80000) / 500))
+                Dim a2 As Integer = CInt(Fix((Convert.ToDouble(Me._xCoord) - 8000) / 500))
                 tfbh1 = a1.ToString("000") & a2.ToString("00")
             Catch
             End Try

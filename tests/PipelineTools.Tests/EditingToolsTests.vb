@@ -392,6 +392,21 @@ Public Class EditingToolsTests
         EdGrid().X坐标 = 1012
         EdPress(PointSettings, "ToolStripButton2")
         Assert.Equal({"JS8,1012"}, EdRows(db, "select DH,X from Point where DH='JS8'"))
+        ' A drain point renumbered and moved: its ZB row follows, with the sheet of the 500-unit cell it lies in.
+        Exec(db, "insert into ZB(DH,X,Y,H) values('YS2',1040,2030,5)")
+        Run("_sxcx ", EdBlockAt(2030, 1040))
+        EdGrid().管点预编点号 = "YS9"
+        EdGrid().X坐标 = 9499.6
+        EdGrid().Y坐标 = 81250
+        EdGrid().地面高程 = 6 ' raised by 1: the bottom of the line ending here (3.5) rises with it
+        Exec(db, "update Line set endbottom=3.5 where zdh='YS2'")
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Equal({"YS9,9499.6,81250,00202"}, EdRows(db, "select DH,X,Y,tfbh from ZB where X=9499.6"))
+        Assert.Equal({"4.5"}, EdRows(db, "select endbottom from Line where zdh='YS9'"))
+        ' Saving the same point again finds it under its new number.
+        EdGrid().备注 = "复测"
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Equal({"YS9,复测"}, EdRows(db, "select DH,Note from Point where DH like 'YS_' and X=9499.6"))
         ' A power line saved from the palette keeps its 行X列.
         Exec(db, "update Line set Type='GD',ZType='DL',HXL='2X3' where qdh='YS1'")
         Run("_sxcx ", EdLineFrom(2000, 1040))
