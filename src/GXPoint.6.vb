@@ -208,19 +208,22 @@ Partial Public Class GXPoint
                     Try
                         conn2.Open()
                     Catch
+                        conn1.Close()
                         Exit Sub
                     End Try
                 End Try
 
-                Insert(conn1, conn2, Prj_Name, Prj_No)
-
                 Try
-                    conn1.Close()
-                Catch
-                End Try
-                Try
-                    conn2.Close()
-                Catch
+                    Insert(conn1, conn2, Prj_Name, Prj_No)
+                Finally
+                    Try
+                        conn1.Close()
+                    Catch
+                    End Try
+                    Try
+                        conn2.Close()
+                    Catch
+                    End Try
                 End Try
             End If
         End Sub
@@ -259,8 +262,8 @@ Partial Public Class GXPoint
             pars.Add(Me.Belong)
             sbsql.Append("SUnit = ?,")
             pars.Add(Me.SUnit)
-            sbsql.Append("MDate = '" & Me.MDate.ToLongDateString & "',")
-            sbsql.Append("SDate = '" & Me.SDate.ToLongDateString & "',")
+            sbsql.Append("MDate = " & If(Me.MDate = Date.MinValue, "Null", "'" & Me.MDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'") & ",")
+            sbsql.Append("SDate = " & If(Me.SDate = Date.MinValue, "Null", "'" & Me.SDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'") & ",")
             sbsql.Append("status = '" & Me.status.ToString & "',")
             sbsql.Append("PointPosition = '" & Me.PointPosition.ToString & "',")
             sbsql.Append("Operator = ?,")
@@ -298,8 +301,8 @@ Partial Public Class GXPoint
 
             Dim tfbh As String = ""
             Try
-                Dim levelY As Integer = (Convert.ToDouble(Y) - 80000) \ 500
-                Dim levelX As Integer = (Convert.ToDouble(X) - 8000) \ 500
+                Dim levelY As Integer = Fix((Convert.ToDouble(Y) - 80000) / 500)
+                Dim levelX As Integer = Fix((Convert.ToDouble(X) - 8000) / 500)
                 tfbh = levelY.ToString("000") & levelX.ToString("00")
             Catch
             End Try
@@ -338,9 +341,9 @@ Partial Public Class GXPoint
             pars.Add(Code)
 
             'Update Line
-            Dim odx = Convert.ToDouble(dr("X"))
-            Dim ody = Convert.ToDouble(dr("Y"))
-            Dim odh = Convert.ToDouble(dr("High"))
+            Dim odx As Double = If(IsDBNull(dr("X")), 0.0, Convert.ToDouble(dr("X")))
+            Dim ody As Double = If(IsDBNull(dr("Y")), 0.0, Convert.ToDouble(dr("Y")))
+            Dim odh As Double = If(IsDBNull(dr("High")), 0.0, Convert.ToDouble(dr("High")))
             Dim dh1 = dr("dh").ToString
             If X = odx And Y = ody And High = odh Then
             Else
@@ -357,7 +360,7 @@ Partial Public Class GXPoint
 
             End If
             Dim dif As Double = 0
-            dif = odh - High
+            dif = If(High <> 0, High - odh, 0)
             sql = "update line set startbottom= startbottom +  " & dif & ",startcrow = startcrow  + " & dif & " where qdh = ?"
             cmd = New OleDb.OleDbCommand(sql, conn1)
             cmd.Parameters.AddWithValue("?", dh1)
@@ -389,22 +392,37 @@ Partial Public Class GXPoint
             cmd.Parameters.AddWithValue("?", If(dh, ""))
             cmd.Parameters.AddWithValue("?", If(dh, ""))
             cmd.ExecuteNonQuery()
+            sql = "update ZB set DH =? where DH = ?"
+            cmd = New OleDb.OleDbCommand(sql, conn1)
+            cmd.Parameters.AddWithValue("?", If(dh, ""))
+            cmd.Parameters.AddWithValue("?", dh1)
+            cmd.ExecuteNonQuery()
 
             If Me.changeZB Then
-
-                sql = "update ZB set X=" & X & ",Y=" & Y & ",H=" & High & ",tfbh=" & tfbh & " where DH=?"
+                Dim nx As Double = If(X <> 0, X, odx)
+                Dim ny As Double = If(Y <> 0, Y, ody)
+                Dim nh As Double = If(High <> 0, High, odh)
+                sql = "update ZB set X=" & nx & ",Y=" & ny & ",H=" & nh & ",tfbh='" & tfbh & "' where DH=?"
                 cmd = New OleDb.OleDbCommand(sql, conn1)
                 cmd.Parameters.AddWithValue("?", If(dh, ""))
                 cmd.ExecuteNonQuery()
 
-                sql = "update Line set startx=" & X & ",starty=" & Y & ",starth=" & High & " where qdh=?"
+                sql = "update Line set startx=" & nx & ",starty=" & ny & ",starth=" & nh & " where qdh=?"
                 cmd = New OleDb.OleDbCommand(sql, conn1)
                 cmd.Parameters.AddWithValue("?", If(dh, ""))
                 cmd.ExecuteNonQuery()
-                sql = "update Line set endx=" & X & ",endy=" & Y & ",endh=" & High & " where zdh=?"
+                sql = "update Line set endx=" & nx & ",endy=" & ny & ",endh=" & nh & " where zdh=?"
                 cmd = New OleDb.OleDbCommand(sql, conn1)
                 cmd.Parameters.AddWithValue("?", If(dh, ""))
                 cmd.ExecuteNonQuery()
+            End If
+
+            dt = New DataTable
+            Dim oledba As New OleDb.OleDbDataAdapter("select * from Point where dh = ?", conn1)
+            oledba.SelectCommand.Parameters.AddWithValue("?", If(dh, ""))
+            oledba.Fill(dt)
+            If dt.Rows.Count > 0 Then
+                dr = dt.Rows(0)
             End If
         End Sub
 
@@ -503,8 +521,8 @@ Partial Public Class GXPoint
             sbFild.Append("[DataSource],")
             Dim tfbh As String = ""
             Try
-                Dim levelY As Integer = (Convert.ToDouble(Y) - 80000) \ 500
-                Dim levelX As Integer = (Convert.ToDouble(X) - 8000) \ 500
+                Dim levelY As Integer = Fix((Convert.ToDouble(Y) - 80000) / 500)
+                Dim levelX As Integer = Fix((Convert.ToDouble(X) - 8000) / 500)
                 tfbh = levelY.ToString("000") & levelX.ToString("00")
             Catch
             End Try
