@@ -636,22 +636,30 @@ Partial Public Class GXPoint
                 Try
                     bzkcnn.Open()
                 Catch
+                    Try
+                        gmdbcnn.Close()
+                    Catch
+
+                    End Try
                     Exit Sub
                 End Try
             End Try
 
-            Insert(gmdbcnn, bzkcnn, Prj_Name, Prj_No)
-            ' Close errors are ignored, so a failed close cannot throw out of the constructor
-            ' after the insert.
             Try
-                gmdbcnn.Close()
-            Catch
+                Insert(gmdbcnn, bzkcnn, Prj_Name, Prj_No)
+            Finally
+                ' Close errors are ignored, so a failed close cannot throw out of the constructor
+                ' after the insert.
+                Try
+                    gmdbcnn.Close()
+                Catch
 
-            End Try
-            Try
-                bzkcnn.Close()
-            Catch
+                End Try
+                Try
+                    bzkcnn.Close()
+                Catch
 
+                End Try
             End Try
         End Sub
 
