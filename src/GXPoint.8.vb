@@ -119,9 +119,9 @@ Partial Public Class GXPoint
             strSQL.Append("Address = " + AddSqlParam(pars, Address) + ",")
             strSQL.Append("Belong = " + AddSqlParam(pars, Belong) + ",")
             strSQL.Append("SUnit = " + AddSqlParam(pars, SUnit) + ",")
-            ' Only the date part is written, as the current culture's long date text.
-            strSQL.Append("MDate = " + AddSqlParam(pars, MDate.ToLongDateString) + ",")
-            strSQL.Append("SDate = " + AddSqlParam(pars, SDate.ToLongDateString) + ",")
+            ' Date and time of day are written as invariant text.
+            strSQL.Append("MDate = " + If(MDate = Date.MinValue, "Null", AddSqlParam(pars, MDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture))) + ",")
+            strSQL.Append("SDate = " + If(SDate = Date.MinValue, "Null", AddSqlParam(pars, SDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture))) + ",")
             ' Enums are written by member name, for example "人行道", not by their number.
             strSQL.Append("status = " + AddSqlParam(pars, status.ToString) + ",")
             strSQL.Append("PointPosition = " + AddSqlParam(pars, PointPosition.ToString) + ",")
@@ -150,12 +150,11 @@ Partial Public Class GXPoint
             ' If the quotients do not fit in an Integer, the overflow is swallowed and MapCode is
             ' saved as an empty string.
             Try
-                ' VB's \ operator rounds the Double operands to whole numbers, then divides and
-                ' drops the remainder. For example, Y=92500 and X=13000 give 12500\500=25 and
-                ' 5000\500=10, so MapCode is "02510". The formats set a minimum width, so values
+                ' The exact offsets are divided and each quotient is truncated toward zero. For
+                ' example, Y=92500 and X=13000 give 12500/500=25 and 5000/500=10, so MapCode is "02510". The formats set a minimum width, so values
                 ' over 999 or negative values produce longer codes.
-                Dim x1 As Integer = (YCoordinate - 80000) \ 500
-                Dim y1 As Integer = (XCoordinate - 8000) \ 500
+                Dim x1 As Integer = Fix((YCoordinate - 80000) / 500)
+                Dim y1 As Integer = Fix((XCoordinate - 8000) / 500)
                 tfbh = x1.ToString("000") + y1.ToString("00")
             Catch
             End Try
@@ -207,17 +206,22 @@ Partial Public Class GXPoint
 
             Dim OX, OY, OH As Double
             Dim oPoint As String
-            OX = Convert.ToDouble(CurrentRow.Item("X"))
-            OY = Convert.ToDouble(CurrentRow.Item("Y"))
-            OH = Convert.ToDouble(CurrentRow.Item("High"))
+            OX = If(IsDBNull(CurrentRow.Item("X")), 0.0, Convert.ToDouble(CurrentRow.Item("X")))
+            OY = If(IsDBNull(CurrentRow.Item("Y")), 0.0, Convert.ToDouble(CurrentRow.Item("Y")))
+            OH = If(IsDBNull(CurrentRow.Item("High")), 0.0, Convert.ToDouble(CurrentRow.Item("High")))
             oPoint = CurrentRow.Item("dh").ToString '记录原点号
-            If XCoordinate <> OX Or YCoordinate <> OY Or High <> OH Then changeZB = True
+            ' A zero coordinate or height keeps the stored value, so NX, NY and NH are what the
+            ' point ends up with.
+            Dim NX As Double = If(XCoordinate <> 0, XCoordinate, OX)
+            Dim NY As Double = If(YCoordinate <> 0, YCoordinate, OY)
+            Dim NH As Double = If(High <> 0, High, OH)
+            If NX <> OX Or NY <> OY Or NH <> OH Then changeZB = True
 
             Dim start_end As String
             Dim t As Double
-            ' t is the old ground height minus the new one. For example, 10.5 to 10.2 gives t=0.3,
+            ' t is the new ground height minus the old one. For example, 10.5 to 10.2 gives t=-0.3,
             ' which is added to the bottom and crown values at this end of every connected line.
-            t = OH - High
+            t = NH - OH
             ' Runs before the point code is renamed, so connected lines are still matched by the
             ' old code taken from CurrentRow.
             start_end = "update line set startbottom= startbottom +  " + CStr(t) + ",startcrow = startcrow  + " + CStr(t) + " where qdh = ?"
@@ -260,25 +264,42 @@ Partial Public Class GXPoint
             cmd.Parameters.AddWithValue("zdh", If(PointCode, ""))
             cmd.ExecuteNonQuery()
 
+            ' Moves ZB rows from the old point code to the new one.
+            sql = "update ZB set DH = ? where DH = ?"
+            cmd = New OleDbCommand(sql, conn1)
+            cmd.Parameters.AddWithValue("dh", If(PointCode, ""))
+            cmd.Parameters.AddWithValue("odh", oPoint)
+            cmd.ExecuteNonQuery()
+
 
             ' These statements match by the new code, so they must run after the Line rename. They
             ' run only when X, Y or High differs from CurrentRow.
             If changeZB = True Then
-                ' tfbh is inserted without quotes here.
-                sql = "update ZB set X=" + CStr(XCoordinate) + ",Y=" + CStr(YCoordinate) + ",H=" + CStr(High) + ",tfbh=" + tfbh + " where DH=?"
+                ' tfbh is inserted as quoted text here.
+                sql = "update ZB set X=" + CStr(NX) + ",Y=" + CStr(NY) + ",H=" + CStr(NH) + ",tfbh='" + tfbh + "' where DH=?"
                 cmd = New OleDbCommand(sql, conn1)
                 cmd.Parameters.AddWithValue("DH", If(PointCode, ""))
                 cmd.ExecuteNonQuery()
 
-                sql = "update Line set startx=" + CStr(XCoordinate) + ",starty=" + CStr(YCoordinate) + ",starth=" + CStr(High) + " where qdh=?"
+                sql = "update Line set startx=" + CStr(NX) + ",starty=" + CStr(NY) + ",starth=" + CStr(NH) + " where qdh=?"
                 cmd = New OleDbCommand(sql, conn1)
                 cmd.Parameters.AddWithValue("qdh", If(PointCode, ""))
                 cmd.ExecuteNonQuery()
 
-                sql = "update Line set endx=" + CStr(XCoordinate) + ",endy=" + CStr(YCoordinate) + ",endh=" + CStr(High) + " where zdh=?"
+                sql = "update Line set endx=" + CStr(NX) + ",endy=" + CStr(NY) + ",endh=" + CStr(NH) + " where zdh=?"
                 cmd = New OleDbCommand(sql, conn1)
                 cmd.Parameters.AddWithValue("zdh", If(PointCode, ""))
                 cmd.ExecuteNonQuery()
+            End If
+
+            ' The saved row is read back, so a later Update compares against it and finds it by
+            ' its new code.
+            Dim dtNew As New DataTable
+            Adp = New OleDbDataAdapter("select * from Point where dh = ?", conn1)
+            Adp.SelectCommand.Parameters.AddWithValue("dh", If(PointCode, ""))
+            Adp.Fill(dtNew)
+            If dtNew.Rows.Count > 0 Then
+                CurrentRow = dtNew.Rows(0)
             End If
         End Sub
 
@@ -335,7 +356,7 @@ Partial Public Class GXPoint
             strSQL.Append(AddSqlParam(pars, SUnit) + ",")
             strfield.Append("[SUnit],")
 
-            ' Unlike Update, this writes the full date and time text.
+            ' Like Update, this writes the date with its time of day.
             strSQL.Append(AddSqlParam(pars, Convert.ToString(MDate)) + ",")
             strfield.Append("[MDate],")
 
@@ -381,8 +402,8 @@ Partial Public Class GXPoint
             '自动计算图幅号
             Dim tfbh As String = "" '图幅编号
             Try
-                Dim x1 As Integer = (YCoordinate - 80000) \ 500
-                Dim y1 As Integer = (XCoordinate - 8000) \ 500
+                Dim x1 As Integer = Fix((YCoordinate - 80000) / 500)
+                Dim y1 As Integer = Fix((XCoordinate - 8000) / 500)
                 tfbh = x1.ToString("000") + y1.ToString("00")
             Catch
             End Try
