@@ -429,7 +429,7 @@ Partial Public Class GXPoint
             Catch
             End Try
             Try
-                DataSource = CInt(dr("WellShape").ToString)
+                DataSource = CInt(dr("DataSource").ToString)
             Catch
             End Try
         End Sub
@@ -610,21 +610,27 @@ Partial Public Class GXPoint
                                 Try
                                     cn_std.Open()
                                 Catch
+                                    Try
+                                        cn.Close()
+                                    Catch : End Try
                                     Exit Sub
                                 End Try
                             End Try
 
                             ' The Prj_Name and Prj_No arguments go straight to Insert; this
                             ' constructor does not copy them into 项目名称 or 项目编号.
-                            Insert(cn, cn_std, Prj_Name, Prj_No)
-                            ' Close failures are swallowed so they cannot escape the constructor
-                            ' after the insert.
                             Try
-                                cn.Close()
-                            Catch : End Try
-                            Try
-                                cn_std.Close()
-                            Catch : End Try
+                                Insert(cn, cn_std, Prj_Name, Prj_No)
+                            Finally
+                                ' Close failures are swallowed so they cannot escape the
+                                ' constructor after the insert.
+                                Try
+                                    cn.Close()
+                                Catch : End Try
+                                Try
+                                    cn_std.Close()
+                                Catch : End Try
+                            End Try
                         End If
                     End If
                 End If
