@@ -57,13 +57,13 @@ Partial Public Class GXLine
             dbstr2.Append("[qdh],")
 
             ' Numeric fields are appended unquoted. Unset fields go in as 0.
-            dbstr1.Append(S_Deep & ",")
+            dbstr1.Append(Convert.ToString(S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             dbstr2.Append("[S_Deep],")
 
             dbstr1.Append("'" + SqlText(EndNode) + "',")
             dbstr2.Append("[zdh],")
 
-            dbstr1.Append(E_Deep & ",")
+            dbstr1.Append(Convert.ToString(E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
             dbstr2.Append("[E_Deep],")
 
             dbstr1.Append("'" + SqlText(PSize) + "',")
@@ -78,22 +78,22 @@ Partial Public Class GXLine
             dbstr1.Append(ServiceLife & ",")
             dbstr2.Append("[ServiceLife],")
 
-            dbstr1.Append(startx & ",")
+            dbstr1.Append(Convert.ToString(startx, Globalization.CultureInfo.InvariantCulture) & ",")
             dbstr2.Append("[startx],")
 
-            dbstr1.Append(starty & ",")
+            dbstr1.Append(Convert.ToString(starty, Globalization.CultureInfo.InvariantCulture) & ",")
             dbstr2.Append("[starty],")
 
-            dbstr1.Append(starth & ",")
+            dbstr1.Append(Convert.ToString(starth, Globalization.CultureInfo.InvariantCulture) & ",")
             dbstr2.Append("[starth],")
 
-            dbstr1.Append(endx & ",")
+            dbstr1.Append(Convert.ToString(endx, Globalization.CultureInfo.InvariantCulture) & ",")
             dbstr2.Append("[endx],")
 
-            dbstr1.Append(endy & ",")
+            dbstr1.Append(Convert.ToString(endy, Globalization.CultureInfo.InvariantCulture) & ",")
             dbstr2.Append("[endy],")
 
-            dbstr1.Append(endh & ",")
+            dbstr1.Append(Convert.ToString(endh, Globalization.CultureInfo.InvariantCulture) & ",")
             dbstr2.Append("[endh],")
 
             dbstr1.Append("'" + SqlText(Address) & "',")
@@ -227,7 +227,7 @@ Partial Public Class GXLine
             dbco.ExecuteNonQuery()
 
             ' 为ProjectRow赋值,目的是为了可以直接将line的ProjectRow传给点管点
-            sql = "select * from Line where qdh = ? and zdh = ?"
+            sql = "select * from Line where qdh = ? and zdh = ? order by ID desc"
             dbtable = New DataTable
             dadp = New OleDbDataAdapter(sql, conn1)
             dadp.SelectCommand.Parameters.AddWithValue("qdh", If(StartNode, ""))
@@ -485,15 +485,20 @@ Partial Public Class GXLine
             End Get
             Set(ByVal value As String)
                 ' The last two characters must be the unit. "10kV" splits into "10" and "kV" and
-                ' is accepted; "10KV" shows the message and keeps the old value. These Substring
-                ' calls sit outside the Try, so a value shorter than two characters throws here.
+                ' is accepted; "10KV", an empty value or a single character shows the message and
+                ' keeps the old value.
+                If value Is Nothing OrElse value.Length < 2 Then
+                    MsgBox("电压以千伏（kV）为单位，其中k为小写，V为大写")
+                    Exit Property
+                End If
                 Dim numberPart As String = value.Substring(0, value.Length - 2)
                 Dim unitPart As String = value.Substring(value.Length - 2)
                 Try
                     ' The conversion only checks that the number part is numeric. A non-numeric
-                    ' prefix leaves Voltage unchanged with no message.
+                    ' prefix shows the message and leaves Voltage unchanged.
                     Dim number As Double = Convert.ToDouble(numberPart)
                 Catch
+                    MsgBox("电压以千伏（kV）为单位，其中k为小写，V为大写")
                     Exit Property
                 End Try
                 If unitPart = "kV" Then
