@@ -48,6 +48,7 @@ Partial Public Class PipelineCommands
             Try
                 conn2.Open()
             Catch
+                conn.Close()
                 Exit Sub
             End Try
         End Try
@@ -64,7 +65,13 @@ Partial Public Class PipelineCommands
         ' This sort order sets both the report order and the IID numbering of the errors.
         Dim Da As New OleDbDataAdapter("select * from point order by type,Pxdh,ID", conn)
         Dim ds As New DataSet
-        Da.Fill(ds)
+        Try
+            Da.Fill(ds)
+        Catch
+            conn.Close()
+            conn2.Close()
+            Throw
+        End Try
         Dim n As Long = ds.Tables(0).Rows.Count
 
         Dim Meter As New Autodesk.AutoCAD.Runtime.ProgressMeter
@@ -95,7 +102,7 @@ Partial Public Class PipelineCommands
                 FileOpen(1, datamulu & "\点特征和方向数检查.txt", Microsoft.VisualBasic.OpenMode.Append)
                 PrintLine(1, "")
                 PrintLine(1, "******************" & DateTime.Now.ToString & "*****************")
-            Catch EX As Exception
+            Catch EX As System.Exception
 
             End Try
 
@@ -187,7 +194,10 @@ Partial Public Class PipelineCommands
 
                     If b = "Y" Then '有错
                         cc = cc + 1
-                        PrintLine(1, cc & " 点号 " & Dh & " -> " & feature & " " & hh & " 个方向 点特征与方向数不符")
+                        Try
+                            PrintLine(1, cc & " 点号 " & Dh & " -> " & feature & " " & hh & " 个方向 点特征与方向数不符")
+                        Catch
+                        End Try
                         Dim str2 As String = "点特征方向数"
                         Dim mess As String = feature & " " & hh & "个方向，点特征与方向数不符"
                         strSQL = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -230,7 +240,7 @@ Partial Public Class PipelineCommands
                 PrintLine(1, "******************" & DateTime.Now.ToString & "*****************")
                 ' This runs even when the loop throws, so file number 1 is always released.
                 FileClose(1)
-            Catch ex As Exception
+            Catch ex As System.Exception
             End Try
 
             Try
