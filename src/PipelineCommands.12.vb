@@ -43,6 +43,7 @@ Partial Public Class PipelineCommands
             Try
                 jcdjk.Open()
             Catch
+                djk.Close()
                 Exit Sub
             End Try
         End Try
@@ -72,7 +73,14 @@ Partial Public Class PipelineCommands
         tsql = "select * from line order by type,Pxdh,ID"
         tda = New OleDbDataAdapter(tsql, djk)
         tds = New DataSet
-        tda.Fill(tds)
+        Try
+            tda.Fill(tds)
+        Catch ex As System.Exception
+            MsgBox(ex.Message)
+            djk.Close()
+            jcdjk.Close()
+            Exit Sub
+        End Try
         Dim rs As Long
         rs = tds.Tables(0).Rows.Count()
         Dim pm1 As New ProgressMeter
@@ -111,7 +119,7 @@ Partial Public Class PipelineCommands
                 FileOpen(1, datamulu & "\往返记录一致性检查.txt", Microsoft.VisualBasic.OpenMode.Append)
                 PrintLine(1, "")
                 PrintLine(1, "**********" & Date.Now.ToString() & "*********")
-            Catch ex As Exception
+            Catch ex As System.Exception
 
             End Try
 
@@ -189,7 +197,7 @@ Partial Public Class PipelineCommands
                             ' Format "000" pads it for IID, so 7 becomes "007", while 1234 stays
                             ' "1234".
                             ID = ID + 1
-                            PrintLine(1, ID & " 点号 " & qdh & " -> " & zdh & " 断面尺寸往返不一致")
+                            WriteCheckLog(ID & " 点号 " & qdh & " -> " & zdh & " 断面尺寸往返不一致")
                             sStr6 = "断面尺寸往返不一致"
                             Dim sql3 As String
                             ' Only qdh and zdh go in as parameters. The error type and message are
@@ -202,7 +210,7 @@ Partial Public Class PipelineCommands
                         End If
                         If Material1 <> Material2 Then
                             ID = ID + 1
-                            PrintLine(1, ID & " 点号 " & qdh & " -> " & zdh & " 管线材质往返不一致")
+                            WriteCheckLog(ID & " 点号 " & qdh & " -> " & zdh & " 管线材质往返不一致")
                             sStr6 = "管线材质往返不一致"
                             Dim sql3 As String
                             sql3 = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values('" & "往返记录一致性" & "','" & Format(ID, "000") & "',?,?,'" & sStr6 & "')"
@@ -214,7 +222,7 @@ Partial Public Class PipelineCommands
                         End If
                         If Type1 <> Type2 Then
                             ID = ID + 1
-                            PrintLine(1, ID & " 点号 " & qdh & " -> " & zdh & " 管线类型往返不一致")
+                            WriteCheckLog(ID & " 点号 " & qdh & " -> " & zdh & " 管线类型往返不一致")
                             sStr6 = "管线类型往返不一致"
                             Dim sql3 As String
                             sql3 = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values('" & "往返记录一致性" & "','" & Format(ID, "000") & "',?,?,'" & sStr6 & "')"
@@ -226,7 +234,7 @@ Partial Public Class PipelineCommands
                         End If
                         If EmBed1 <> EmBed2 Then
                             ID = ID + 1
-                            PrintLine(1, ID & " 点号 " & qdh & " -> " & zdh & " 埋设方式往返不一致")
+                            WriteCheckLog(ID & " 点号 " & qdh & " -> " & zdh & " 埋设方式往返不一致")
                             sStr6 = "埋设方式往返不一致"
                             Dim sql3 As String
                             sql3 = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values('" & "往返记录一致性" & "','" & Format(ID, "000") & "',?,?,'" & sStr6 & "')"
@@ -239,7 +247,7 @@ Partial Public Class PipelineCommands
 
                         If TotalHole1 <> TotalHole2 Then
                             ID = ID + 1
-                            PrintLine(1, ID & " 点号 " & qdh & " -> " & zdh & " 总孔数往返不一致")
+                            WriteCheckLog(ID & " 点号 " & qdh & " -> " & zdh & " 总孔数往返不一致")
                             sStr6 = "总孔数往返不一致"
                             Dim sql3 As String
                             sql3 = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values('" & "往返记录一致性" & "','" & Format(ID, "000") & "',?,?,'" & sStr6 & "')"
@@ -251,7 +259,7 @@ Partial Public Class PipelineCommands
                         End If
                         If UsedHole1 <> UsedHole2 Then
                             ID = ID + 1
-                            PrintLine(1, ID & " 点号 " & qdh & " -> " & zdh & " 已用孔数往返不一致")
+                            WriteCheckLog(ID & " 点号 " & qdh & " -> " & zdh & " 已用孔数往返不一致")
                             sStr6 = "已用孔数往返不一致"
                             Dim sql3 As String
                             sql3 = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values('" & "往返记录一致性" & "','" & Format(ID, "000") & "',?,?,'" & sStr6 & "')"
@@ -263,7 +271,7 @@ Partial Public Class PipelineCommands
                         End If
                         If CabNum1 <> CabNum2 Then
                             ID = ID + 1
-                            PrintLine(1, ID & " 点号 " & qdh & " -> " & zdh & " 电缆根数往返不一致")
+                            WriteCheckLog(ID & " 点号 " & qdh & " -> " & zdh & " 电缆根数往返不一致")
                             sStr6 = "电缆根数往返不一致"
                             Dim sql3 As String
                             sql3 = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values('" & "往返记录一致性" & "','" & Format(ID, "000") & "',?,?,'" & sStr6 & "')"
@@ -309,7 +317,7 @@ Partial Public Class PipelineCommands
                 PrintLine(1, "**********" & Date.Now.ToString() & "*********")
 
                 FileClose(1)
-            Catch ex As Exception
+            Catch ex As System.Exception
 
             End Try
             Try
