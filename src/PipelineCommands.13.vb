@@ -68,6 +68,7 @@ Partial Public Class PipelineCommands
             Try
                 dbcomm.Open()
             Catch
+                dbconn.Close()
                 Exit Sub
             End Try
         End Try
@@ -96,7 +97,13 @@ Partial Public Class PipelineCommands
         strSql = "select dh,x,y from point order by type,Pxdh,ID"
         dbdatar = New OleDbDataAdapter(strSql, dbconn)
         dbdatas = New DataSet
-        dbdatar.Fill(dbdatas)
+        Try
+            dbdatar.Fill(dbdatas)
+        Catch ex As System.Exception
+            dbconn.Close()
+            dbcomm.Close()
+            Throw
+        End Try
 
         rowscount = dbdatas.Tables(0).Rows.Count
 
@@ -118,7 +125,7 @@ Partial Public Class PipelineCommands
                 FileOpen(1, datamulu + "\同点位点号检查.txt", Microsoft.VisualBasic.OpenMode.Append)
                 PrintLine(1, "")
                 PrintLine(1, "**********" + DateTime.Now.ToString() + "*********")
-            Catch ex As Exception
+            Catch ex As System.Exception
 
             End Try
             For n = 0 To rowscount - 1
@@ -154,7 +161,11 @@ Partial Public Class PipelineCommands
                         str = errdatas.Tables(0).Rows.Item(0)("dh").ToString()
 
                         i3 = i3 + 1
-                        PrintLine(1, i3.ToString() + " 点号 " + strdh + " -> " + str + " 同点位点号")
+                        Try
+                            PrintLine(1, i3.ToString() + " 点号 " + strdh + " -> " + str + " 同点位点号")
+                        Catch ex As System.Exception
+
+                        End Try
                         tbstr = "同点位点号"
 
 
@@ -201,12 +212,18 @@ Partial Public Class PipelineCommands
             Try
                 PrintLine(1, "**********" + DateTime.Now.ToString() + "*********")
                 FileClose(1)
-            Catch ex As Exception
+            Catch ex As System.Exception
 
             End Try
 
             Try
                 acedMeter.Stop()
+            Catch ex As Exception
+
+            End Try
+
+            Try
+                dbcomm.Close()
             Catch ex As Exception
 
             End Try
