@@ -49,6 +49,7 @@ Partial Public Class PipelineCommands
             Try
                 Yydataconn.Open()
             Catch
+                mydataconn.Close()
                 Exit Sub
             End Try
         End Try
@@ -70,12 +71,24 @@ Partial Public Class PipelineCommands
         Dim pointtable As New DataSet  '井管点的表
         ' Both tables are loaded whole into memory before scanning, so the row counts are fixed
         ' when they are read.
-        pointdataadp.Fill(pointtable)   '把表中数据读到dataset中
+        Try
+            pointdataadp.Fill(pointtable)   '把表中数据读到dataset中
+        Catch
+            mydataconn.Close()
+            Yydataconn.Close()
+            Throw
+        End Try
         cntqdh = pointtable.Tables(0).Rows.Count '获取数据行数 
         Dim strlineselect As String = "select * from line"
         Dim lineadp As New System.Data.OleDb.OleDbDataAdapter(strlineselect, mydataconn)
         Dim linetable As New DataSet  '井管线的表
-        lineadp.Fill(linetable)   '把表中数据读到dataset中
+        Try
+            lineadp.Fill(linetable)   '把表中数据读到dataset中
+        Catch
+            mydataconn.Close()
+            Yydataconn.Close()
+            Throw
+        End Try
         cntzdh = linetable.Tables(0).Rows.Count '获取数据行数 
 
         Dim zxgc, zxdxgc, zxdh, zxlx As String
@@ -147,7 +160,7 @@ Partial Public Class PipelineCommands
                 Try
                     If qdX = 0 Or qdY = 0 Or qdgc = 0 Then
                         intcnt = intcnt + 1
-                        PrintLine(1, intcnt & " 点号 " & xqdh & " 没有坐标")
+                        WriteCheckLog(intcnt & " 点号 " & xqdh & " 没有坐标")
                         Dim err As String = "数据完整性"
                         Dim errstr As String = "没有坐标"
                         ' The ? placeholders are positional under OLE DB, so the parameters must
@@ -178,7 +191,7 @@ Partial Public Class PipelineCommands
                 Try
                     If zxgc = "" Then
                         intcnt = intcnt + 1
-                        PrintLine(1, intcnt & " 点号 " & xqdh & " 没有点特征")
+                        WriteCheckLog(intcnt & " 点号 " & xqdh & " 没有点特征")
                         Dim err As String = "数据完整性"
                         Dim errstr As String = "没有点特征"
                         strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -199,7 +212,7 @@ Partial Public Class PipelineCommands
                 Try
                     If zxdxgc = "" Then
                         intcnt = intcnt + 1
-                        PrintLine(1, intcnt & " 点号 " & xqdh & " 没有道路名称")
+                        WriteCheckLog(intcnt & " 点号 " & xqdh & " 没有道路名称")
                         Dim err As String = "数据完整性"
                         Dim errstr As String = "没有道路名称"
                         strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -220,7 +233,7 @@ Partial Public Class PipelineCommands
                 Try
                     If zhxpoint = "" Then
                         intcnt = intcnt + 1
-                        PrintLine(1, intcnt & " 点号 " & xqdh & " 没有管线位置")
+                        WriteCheckLog(intcnt & " 点号 " & xqdh & " 没有管线位置")
                         Dim err As String = "数据完整性"
                         Dim errstr As String = "没有管线位置"
                         strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -253,7 +266,7 @@ Partial Public Class PipelineCommands
                         ' One finding covers any combination of missing shape, size and material.
                         If wellshape = "" Or wellsize = "" Or wellmaterial = "" Then
                             intcnt = intcnt + 1
-                            PrintLine(1, intcnt & " 点号 " & xqdh & " 是井，但没有井盖相关参数")
+                            WriteCheckLog(intcnt & " 点号 " & xqdh & " 是井，但没有井盖相关参数")
                             Dim err As String = "数据完整性"
                             Dim errstr As String = "是井，但没有井盖相关参数"
                             strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -272,7 +285,7 @@ Partial Public Class PipelineCommands
                         End If
                         If wellDeep = 0.0 Then
                             intcnt = intcnt + 1
-                            PrintLine(1, intcnt & " 点号 " & xqdh & " 井没有井深度")
+                            WriteCheckLog(intcnt & " 点号 " & xqdh & " 井没有井深度")
                             Dim err As String = "数据完整性"
                             Dim errstr As String = "井没有井深度"
                             strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -313,7 +326,7 @@ Partial Public Class PipelineCommands
                         ' as they were read.
                         If xqdh = "" Or xzdh = "" Then
                             intcnt = intcnt + 1
-                            PrintLine(1, intcnt & " 点号 " & xqdh & " -> " & xzdh & " 点编号不全")
+                            WriteCheckLog(intcnt & " 点号 " & xqdh & " -> " & xzdh & " 点编号不全")
                             Dim err As String = "数据完整性"
                             Dim errstr As String = "点编号不全"
                             strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -336,7 +349,7 @@ Partial Public Class PipelineCommands
                     Try
                         If zxlx = "" Then
                             intcnt = intcnt + 1
-                            PrintLine(1, intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有管线类别")
+                            WriteCheckLog(intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有管线类别")
                             Dim err As String = "数据完整性"
                             Dim errstr As String = "没有管线类别"
                             strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -360,7 +373,7 @@ Partial Public Class PipelineCommands
                         If zxlx = "GD" Or zxlx = "SD" Or zxlx = "FD" Or zxlx = "LD" Or zxlx = "ZX" Or zxlx = "QD" Then
                             If zxdyadd = "" Then
                                 intcnt = intcnt + 1
-                                PrintLine(1, intcnt & " 点号 " & xqdh & " -> " & xzdh & " 电力管线没有电压")
+                                WriteCheckLog(intcnt & " 点号 " & xqdh & " -> " & xzdh & " 电力管线没有电压")
                                 Dim err As String = "数据完整性"
                                 Dim errstr As String = "电力管线没有电压"
                                 strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -384,7 +397,7 @@ Partial Public Class PipelineCommands
                         If zxlx = "GD" Or zxlx = "SD" Or zxlx = "FD" Or zxlx = "LD" Or zxlx = "ZX" Or zxlx = "QD" Or zxlx = "DX" Or zxlx = "YD" Or zxlx = "LT" Or zxlx = "TV" Or zxlx = "GB" Or zxlx = "EX" Or zxlx = "JX" Or zxlx = "JT" Or zxlx = "KX" Or zxlx = "SZ" Or zxlx = "QT" Then
                             If zxcable = "" Then
                                 intcnt = intcnt + 1
-                                PrintLine(1, intcnt & " 点号 " & xqdh & " -> " & xzdh & " 管线没有电缆数")
+                                WriteCheckLog(intcnt & " 点号 " & xqdh & " -> " & xzdh & " 管线没有电缆数")
                                 Dim err As String = "数据完整性"
                                 Dim errstr As String = "管线没有电缆数"
                                 strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -406,7 +419,7 @@ Partial Public Class PipelineCommands
                     Try
                         If zxdh = "" Then   '没有管线材料
                             intcnt = intcnt + 1
-                            PrintLine(1, intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有管线材料")
+                            WriteCheckLog(intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有管线材料")
                             Dim err As String = "数据完整性"
                             Dim errstr As String = "没有管线材料"
                             strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -426,7 +439,7 @@ Partial Public Class PipelineCommands
                     Try
                         If zxmsfs = "" Then
                             intcnt = intcnt + 1
-                            PrintLine(1, intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有埋设方式")
+                            WriteCheckLog(intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有埋设方式")
                             Dim err As String = "数据完整性"
                             Dim errstr As String = "没有埋设方式"
                             strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -447,7 +460,7 @@ Partial Public Class PipelineCommands
                     Try
                         If zxdsize = "" Then
                             intcnt = intcnt + 1
-                            PrintLine(1, intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有断面尺寸")
+                            WriteCheckLog(intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有断面尺寸")
                             Dim err As String = "数据完整性"
                             Dim errstr As String = "没有断面尺寸"
                             strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -468,7 +481,7 @@ Partial Public Class PipelineCommands
                     Try
                         If zxdzdw = "" Then   '没有权属单位
                             intcnt = intcnt + 1
-                            PrintLine(1, intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有权属单位")
+                            WriteCheckLog(intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有权属单位")
                             Dim err As String = "数据完整性"
                             Dim errstr As String = "没有权属单位"
                             strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -494,7 +507,7 @@ Partial Public Class PipelineCommands
                         Try
                             If zxdmrq = "" Then   '没有埋设日期
                                 intcnt = intcnt + 1
-                                PrintLine(1, intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有埋设日期")
+                                WriteCheckLog(intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有埋设日期")
                                 Dim err As String = "数据完整性"
                                 Dim errstr As String = "没有埋设日期"
                                 strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -518,7 +531,7 @@ Partial Public Class PipelineCommands
                         Try
                             If zxccrq = "" Then   '没有调查日期
                                 intcnt = intcnt + 1
-                                PrintLine(1, intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有调查日期")
+                                WriteCheckLog(intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有调查日期")
                                 Dim err As String = "数据完整性"
                                 Dim errstr As String = "没有调查日期"
                                 strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -543,7 +556,7 @@ Partial Public Class PipelineCommands
                     Try
                         If zxdsjly = "" Then   '没有探测方法
                             intcnt = intcnt + 1
-                            PrintLine(1, intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有探测方法")
+                            WriteCheckLog(intcnt & " 点号 " & xqdh & " -> " & xzdh & " 没有探测方法")
                             Dim err As String = "数据完整性"
                             Dim errstr As String = "没有探测方法"
                             strsql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -594,6 +607,12 @@ Partial Public Class PipelineCommands
 
             End Try
             Try
+                mydataconn.Close()
+                Yydataconn.Close()
+            Catch ex As System.Exception
+
+            End Try
+            Try
                 mymeter.Stop()
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
 
@@ -619,6 +638,15 @@ Partial Public Class PipelineCommands
         End Try
         ' Lets pending window messages run before the command returns.
         System.Windows.Forms.Application.DoEvents()
+    End Sub
+
+    ' Writes one line to the check log; a log that could not be opened is skipped.
+    Private Shared Sub WriteCheckLog(ByVal text As String)
+        Try
+            PrintLine(1, text)
+        Catch ex As System.Exception
+
+        End Try
     End Sub
 
 
