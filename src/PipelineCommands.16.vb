@@ -56,6 +56,7 @@ Partial Public Class PipelineCommands
                 Try
                     ACCESSConnection1.Open()
                 Catch ex3 As System.Exception
+                    ACCESSConnection.Close()
                     Exit Sub
                 End Try
             End Try
@@ -74,20 +75,30 @@ Partial Public Class PipelineCommands
                 Try
                     ACCESSConnection2.Open()
                 Catch ex3 As System.Exception
+                    ACCESSConnection.Close()
+                    ACCESSConnection1.Close()
                     Exit Sub
                 End Try
             End Try
             ' Reached only after all three databases have opened.
-            CheckAttributeValues(ACCESSConnection, ACCESSConnection1, ACCESSConnection2)
             Try
-                ACCESSConnection.Close()
-            Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                CheckAttributeValues(ACCESSConnection, ACCESSConnection1, ACCESSConnection2)
+            Finally
+                Try
+                    ACCESSConnection.Close()
+                Catch ex As Autodesk.AutoCAD.Runtime.Exception
 
-            End Try
-            Try
-                ACCESSConnection2.Close()
-            Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                End Try
+                Try
+                    ACCESSConnection1.Close()
+                Catch ex As Autodesk.AutoCAD.Runtime.Exception
 
+                End Try
+                Try
+                    ACCESSConnection2.Close()
+                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+
+                End Try
             End Try
             Try
                 ' The results viewer opens only when this runs on its own. During a combined check
