@@ -58,12 +58,11 @@ Partial Public Class PipelineCommands
         End If
 
         Try
-            ' If picking fails, selectPoint1 and selectPoint2 stay Nothing, and the next Try
-            ' leaves both grid counts at 0.
+            ' If picking fails, the command ends without drawing anything.
             selectPoint1 = acaddoc.Utility.GetPoint(, "输入第一个点： ")
             selectPoint2 = acaddoc.Utility.GetCorner(selectPoint1, "输入第二个点：")
         Catch ex As Exception
-
+            Exit Sub
         End Try
 
         Try
@@ -240,7 +239,7 @@ line1:
             selectPoint1 = acaddoc.Utility.GetPoint(, "输入第一个点： ")
             selectPoint2 = acaddoc.Utility.GetCorner(selectPoint1, "输入第二个点：")
         Catch ex As Exception
-
+            Exit Sub
         End Try
 
         Try
