@@ -49,6 +49,7 @@ Partial Public Class PipelineCommands
         '放大的倍数
         Dim Scale As Single
         Scale = InputBox("输入放大比例", "放大比例", 2)
+        If Scale = 0 Then Exit Sub
 
         Dim StrCmd As String
 
