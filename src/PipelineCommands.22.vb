@@ -20,8 +20,8 @@ Partial Public Class PipelineCommands
 #Region "自动延伸"
     <CommandMethod("jxqt")>
     Public Sub ExtendBoundaryLines()
-        ' Every error jumps to the handler below, which always resumes at the next statement, so a
-        ' failing step never stops the remaining edges from being drawn and trimmed.
+        ' Every error jumps to the handler below, which ends the command, so no edge is drawn or
+        ' trimmed on empty or wrong coordinates.
         On Error GoTo 111
         Dim s(2) As Double
         Dim u(2) As Double
@@ -73,8 +73,8 @@ Partial Public Class PipelineCommands
         ' The point picks the new edge line at its start; the two trailing spaces act as Enter,
         ' ending the cutting-edge selection.
         acaddoc.SendCommand(s(0) & "," & s(1) & "  ")
-        ' The fence runs from the edge's start point shifted by -0.1 in x and y to its end point
-        ' shifted by -0.1 in x and +0.1 in y; for the left edge with x1=2, y1=5, y2=8 that is
+        ' Each fence runs 0.1 outside its edge and 0.1 past both ends, so only the parts outside
+        ' the rectangle are trimmed; for the left edge with x1=2, y1=5, y2=8 that is
         ' (1.9,4.9) to (1.9,8.1).
         acaddoc.SendCommand("F " & (s(0) - 0.1) & "," & (s(1) - 0.1) & " " & (u(0) - 0.1) & "," & (u(1) + 0.1) & "  ")
         acaddoc.SendCommand(" ")
@@ -83,32 +83,34 @@ Partial Public Class PipelineCommands
         acadline(2) = acaddoc.ModelSpace.AddLine(s, u)
         acaddoc.SendCommand("Trim ")
         acaddoc.SendCommand(s(0) & "," & s(1) & "  ")
-        acaddoc.SendCommand("F " & (s(0) - 0.1) & "," & (s(1) - 0.1) & " " & (u(0) - 0.1) & "," & (u(1) + 0.1) & "  ")
+        acaddoc.SendCommand("F " & (s(0) - 0.1) & "," & (s(1) + 0.1) & " " & (u(0) + 0.1) & "," & (u(1) + 0.1) & "  ")
+        acaddoc.SendCommand(" ")
         s(0) = x2 : s(1) = y2 : s(2) = 0.0#
         u(0) = x2 : u(1) = y1 : u(2) = 0.0#
         acadline(3) = acaddoc.ModelSpace.AddLine(s, u)
         acaddoc.SendCommand("Trim ")
         acaddoc.SendCommand(s(0) & "," & s(1) & "  ")
-        acaddoc.SendCommand("F " & (s(0) - 0.1) & "," & (s(1) - 0.1) & " " & (u(0) - 0.1) & "," & (u(1) + 0.1) & "  ")
+        acaddoc.SendCommand("F " & (s(0) + 0.1) & "," & (s(1) + 0.1) & " " & (u(0) + 0.1) & "," & (u(1) - 0.1) & "  ")
+        acaddoc.SendCommand(" ")
         u(0) = x1 : u(1) = y1 : u(2) = 0.0#
         s(0) = x2 : s(1) = y1 : s(2) = 0.0#
         acadline(4) = acaddoc.ModelSpace.AddLine(s, u)
         acaddoc.SendCommand("Trim ")
         acaddoc.SendCommand(s(0) & "," & s(1) & "  ")
-        acaddoc.SendCommand("F " & (s(0) - 0.1) & "," & (s(1) - 0.1) & " " & (u(0) - 0.1) & "," & (u(1) + 0.1) & "  ")
+        acaddoc.SendCommand("F " & (s(0) + 0.1) & "," & (s(1) - 0.1) & " " & (u(0) - 0.1) & "," & (u(1) - 0.1) & "  ")
         acaddoc.SendCommand(" ")
         Exit Sub
 111:
-        ' Both listed codes and any other error resume at the next statement; only unlisted codes
+        ' Both listed codes and any other error end the command; only unlisted codes
         ' are shown to the user first.
         Select Case Err().Number
             Case -2145320928
-                Resume Next
+                Resume 888
             Case -2145320944
-                Resume Next
+                Resume 888
             Case Else
                 MsgBox(Err().Number)
-                Resume Next
+                Resume 888
         End Select
 888:
     End Sub
@@ -226,6 +228,7 @@ Partial Public Class PipelineCommands
             End Try
             Try
                 For Each entId As ObjectId In ss.GetObjectIds
+                    Try
                     Dim dt As New DataTable
                     Dim dict As New DBDictionary
                     Using trans As Transaction = db.TransactionManager.StartTransaction
@@ -235,10 +238,13 @@ Partial Public Class PipelineCommands
                         ' Colour index 256 is ByLayer, so the moved entities take the colour of
                         ' layer dxt.
                         ent.ColorIndex = 256
-                        ' Each entity commits in its own transaction; if an exception ends the
-                        ' loop, entities already handled stay on dxt.
+                        ' Each entity commits in its own transaction; an entity that fails is
+                        ' reported and the loop goes on with the next one.
                         trans.Commit()
                     End Using
+                    Catch ex As System.Exception
+                        ed.WriteMessage(vbLf & ex.Message)
+                    End Try
                 Next
             Catch ex As System.Exception
 

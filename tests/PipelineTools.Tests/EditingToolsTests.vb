@@ -251,6 +251,10 @@ Public Class EditingToolsTests
         Assert.Equal({"1,1-1,25", "1,25-20,25", "20,25-20,1", "20,1-1,1"}, EdEnts().Select(Function(e) EdDesc(e)).ToArray())
         Assert.Equal(4, out.Split({"[AutoCAD command not rebuilt] TRIM"}, StringSplitOptions.None).Length - 1)
         Assert.Contains("TRIM 1,1 F 0.9,0.9 0.9,25.1", out)
+        ' Every fence lies outside the rectangle, so only the parts outside it are trimmed.
+        Assert.Contains("TRIM 1,25 F 0.9,25.1 20.1,25.1", out)
+        Assert.Contains("TRIM 20,25 F 20.1,25.1 20.1,0.9", out)
+        Assert.Contains("TRIM 20,1 F 20.1,0.9 0.9,0.9", out)
     End Sub
 
     <Fact>
