@@ -58,7 +58,9 @@ Partial Public Class PipelineCommands
                         ' The first two characters are dropped and the rest is read as a number.
                         ' For example, "JS12" gives 12.
                         If Not IsNumeric(Microsoft.VisualBasic.Right(sName, Len(sName) - 2)) Then Continue For
+                        Err.Clear()
                         section_num = CLng(Microsoft.VisualBasic.Right(sName, Len(sName) - 2))
+                        Dim numok As Boolean = (Err.Number = 0)
                         ' The number is padded to six digits after the open project's code, so
                         ' "JS12" becomes "JS2016B00801000012" in project 2016B00801.
                         aname = Microsoft.VisualBasic.Left(sName, 2) & ProjectCode & section_num.ToString("000000")
@@ -74,7 +76,7 @@ Partial Public Class PipelineCommands
                         Dim dhc As Integer
                         Adp.Fill(myData)
                         dhc = myData.Tables(0).Rows.Count()
-                        If dhc > 0 Then
+                        If dhc > 0 AndAlso numok AndAlso Not IsDBNull(myData.Tables(0).Rows(0).Item("DH")) Then
                             ' If several rows match, only the first DH is used.
                             pointsql = myData.Tables(0).Rows(0).Item("DH")
                             ' A DH ending in "_" plus one character loses those two characters.
