@@ -29,8 +29,8 @@ Partial Public Class PipelineCommands
         Dim strConnString As String = SurveyDbPath
         Dim cmd As OleDbCommand
         conn = New OleDbConnection()
-        ' The ACE provider is tried first and Jet 4.0 second. If both fail, the command ends
-        ' without any message.
+        ' The ACE provider is tried first and Jet 4.0 second. If both fail, a message is shown
+        ' and the command ends.
         conn.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;" & "Data Source=" & strConnString
         Try
             conn.Open()
@@ -39,6 +39,7 @@ Partial Public Class PipelineCommands
             Try
                 conn.Open()
             Catch
+                MsgBox("无法打开数据库!")
                 Exit Sub
             End Try
         End Try
@@ -58,6 +59,7 @@ Partial Public Class PipelineCommands
         adp.Fill(dt2)
 
         Dim pm As New ProgressMeter
+        Dim failMsg As String = ""
         pm.Start("处理逻辑关系")
         pm.SetLimit(dt.Rows.Count + dt2.Rows.Count)
         Try
@@ -285,13 +287,13 @@ label1:
             cmd = New OleDbCommand(strSql, conn)
             cmd.ExecuteNonQuery()
 
-        Catch
-
+        Catch ex As System.Exception
+            failMsg = ex.Message
         End Try
-        ' An error in any of the SQL steps above skips all later steps, yet the completion message
-        ' is still shown.
+        ' An error in any of the SQL steps above skips all later steps, and its message is shown
+        ' instead of the completion message.
         pm.Stop()
-        MsgBox("处理完毕!")
+        If failMsg = "" Then MsgBox("处理完毕!") Else MsgBox("处理失败: " & failMsg)
 
         Try
             conn.Close()
@@ -370,7 +372,9 @@ label1:
         End If
         ' More than 3 entries means at least three vertices plus the closing copy.
         If pointList1.Count > 3 Then
+            Err.Clear()
             CutData1(pointList1, saveName, SurveyDbPath)
+            If Err.Number <> 0 Then MsgBox(Err.Description) : Exit Sub
         Else
             MsgBox("多段线不符合规范!")
             Exit Sub
@@ -430,6 +434,7 @@ label1:
 
         ' Points are removed before lines, so the orphan check at the end can find lines whose end
         ' points have gone.
+        Try
         sql = "delete * from Point where " & sqlw1
         CMD = New OleDbCommand(sql, conn)
         CMD.ExecuteNonQuery()
@@ -496,9 +501,11 @@ label1:
         Next
 
 
-        Try
-            conn.Close()
-        Catch
+        Finally
+            Try
+                conn.Close()
+            Catch
+            End Try
         End Try
     End Sub
 End Class
