@@ -14,6 +14,8 @@ Partial Public Class PipelineCommands
     Private Sub CutData1(ByVal pointList1 As List(Of Double()), ByVal saveName As String, ByVal sjk As String)
         ' The copy is made before any connection opens. If both providers fail below, the method
         ' exits and leaves an untrimmed copy at saveName.
+        ' At least three vertices are needed to form a region.
+        If pointList1.Count < 3 Then Exit Sub
         System.IO.File.Copy(sjk, saveName, True) '复制文件
         Dim cmd As OleDbCommand
         ' The Jet provider is tried first and ACE is the fallback. con1 reads the source file and
@@ -48,8 +50,6 @@ Partial Public Class PipelineCommands
                 Exit Sub
             End Try
         End Try
-        ' At least three vertices are needed to form a region.
-        If pointList1.Count < 3 Then Exit Sub
 
         Dim maxX, minX, maxY, minY As Double
         maxX = pointList1(0)(0) : minX = pointList1(0)(0)
@@ -170,7 +170,8 @@ Partial Public Class PipelineCommands
             Try
                 ' This runs on the source connection and copies the missing point rows into the
                 ' Point table of the copy through IN '...'. The placeholders are positional, so
-                ' parameters are added in listBH order. Any failure is swallowed.
+                ' parameters are added in listBH order. A failure closes both connections and
+                ' is passed to the caller.
                 sqlstr = "Insert into point(" + sf.ToString + ") in '" + saveName + "' select " + sf.ToString + _
                        " from point where dh in (" + sf2.ToString + ")"
                 cmd = New OleDbCommand(sqlstr, con1)
@@ -179,7 +180,9 @@ Partial Public Class PipelineCommands
                 Next
                 cmd.ExecuteNonQuery()
             Catch
-
+                con2.Close()
+                con1.Close()
+                Throw
             End Try
         End If
 
@@ -257,7 +260,9 @@ Partial Public Class PipelineCommands
             Dim subFM As ModifyAttributesForm = New ModifyAttributesForm
             subFM.pointlist1 = pointList1
             If subFM.ShowDialog = System.Windows.Forms.DialogResult.OK Then
+                Err.Clear()
                 UpdateRegionFieldValues(pointList1)
+                If Err.Number <> 0 Then MsgBox(Err.Description) : Exit Sub
                 MsgBox("修改完毕！")
                 Exit Sub
             End If
@@ -318,8 +323,8 @@ Partial Public Class PipelineCommands
                         sqlstr = "update Point set [" + fieldName + "]=? where dh = ?"
                         cmd = New OleDbCommand(sqlstr, con)
                         ' The value is first passed as it is. If the column rejects it, the update
-                        ' is retried as a Double for numeric fields. If that also fails, the row
-                        ' is silently left unchanged.
+                        ' is retried as a Double for numeric fields. If that also fails, the
+                        ' connection is closed and the error is passed to the caller.
                         cmd.Parameters.AddWithValue("@value", value)
                         cmd.Parameters.AddWithValue("@dh", dh)
                         cmd.ExecuteNonQuery()
@@ -331,6 +336,8 @@ Partial Public Class PipelineCommands
                             cmd.Parameters.AddWithValue("@dh", dh)
                             cmd.ExecuteNonQuery()
                         Catch
+                            con.Close()
+                            Throw
                         End Try
                     End Try
 
@@ -371,7 +378,8 @@ Partial Public Class PipelineCommands
                             cmd.Parameters.AddWithValue("@zdh", zdh)
                             cmd.ExecuteNonQuery()
                         Catch
-
+                            con.Close()
+                            Throw
                         End Try
                     End Try
 
