@@ -67,7 +67,9 @@ Partial Public Class PipelineCommands
         If f = "" Then Exit Sub
         acadapp = Acap.AcadApplication
         While f <> ""
+            Err.Clear()
             acadapp.Documents.Open(dxmulu & "\" & f, False)
+            If Err.Number <> 0 Then GoTo 1000
             mydoc = acadapp.ActiveDocument
             mydoc.SetVariable("CECOLOR", "ByLayer")
             mystyle = mydoc.TextStyles.Add("FS")
@@ -75,10 +77,10 @@ Partial Public Class PipelineCommands
             mydoc.ActiveTextStyle = mystyle
 
 
-            i = 0
-            While i < mydoc.SelectionSets.Count
-                mydoc.SelectionSets.Item(0).Delete()
-                i = i + 1
+            i = mydoc.SelectionSets.Count
+            While i > 0
+                mydoc.SelectionSets.Item(i - 1).Delete()
+                i = i - 1
             End While
 
 

@@ -73,6 +73,8 @@ Public Class SheetsExchangeTests
             Directory.CreateDirectory(d)
         Next
         File.Copy(Path.Combine(datamulu, "01203.dwg"), Path.Combine(gx, "01203.dwg"))
+        ' A pipe sheet without a base map is skipped.
+        File.Copy(Path.Combine(datamulu, "01203.dwg"), Path.Combine(gx, "01204.dwg"))
         ' The base map: its road title and a placeholder in the title band, a frame line (TK), a grid line
         ' (NET) and a kerb line.
         SheetsExchangeData.SxDrawing(Path.Combine(dx, "01203.dwg"),
@@ -94,6 +96,7 @@ Public Class SheetsExchangeTests
         Assert.Equal({"深南大道", "深南大道"}, SheetsExchangeData.SxTexts(result))
         Assert.Same(mine, app.ActiveDocument)
         Assert.Contains("我的标注", SheetsExchangeData.SxTexts(mine))
+        Assert.False(File.Exists(Path.Combine(cgt, "01204.dwg")))
         mine.Close(False)
     End Sub
 
