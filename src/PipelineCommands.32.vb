@@ -35,8 +35,11 @@ Partial Public Class PipelineCommands
         ' recreates the same path to write the filled workbook.
         Dim fs As FileStream = File.OpenRead(sourceMDB)
         Dim Workbook As NPOI.SS.UserModel.IWorkbook
-        Workbook = New NPOI.HSSF.UserModel.HSSFWorkbook(fs)
-        fs.Close()
+        Try
+            Workbook = New NPOI.HSSF.UserModel.HSSFWorkbook(fs)
+        Finally
+            fs.Close()
+        End Try
         Dim newFont As IFont
         newFont = Workbook.CreateFont
         newFont.FontHeightInPoints = 9
@@ -95,6 +98,7 @@ Partial Public Class PipelineCommands
             Try
                 cn.Open()
             Catch
+                cn200.Close()
                 Exit Sub
             End Try
         End Try
@@ -110,6 +114,7 @@ Partial Public Class PipelineCommands
         ' The limit is the number of all Point rows, while the meter steps once for each point of
         ' types 1-34.
         pm.SetLimit(dt200.Rows.Count)
+        Dim exportFailed As Boolean = False
         Try
             Dim scsheet As NPOI.SS.UserModel.ISheet
 
@@ -177,9 +182,8 @@ Partial Public Class PipelineCommands
                     Dim dh As String = dt20.Rows(i)("dh").ToString
                     Dim adh As String = dh
                     ' Strip a two-character suffix that starts with an underscore, so "A12_1"
-                    ' becomes "A12". dh must have at least two characters; a shorter value throws,
-                    ' and the outer Catch then ends the whole export.
-                    If dh.Substring(dh.Length - 2, 1) = "_" Then
+                    ' becomes "A12". A dh shorter than two characters is kept as it is.
+                    If dh.Length >= 2 AndAlso dh.Substring(dh.Length - 2, 1) = "_" Then
                         adh = dh.Substring(0, dh.Length - 2)
                     End If
                     Dim qydm As String = dt20.Rows(i)("Exp_No").ToString
@@ -302,9 +306,9 @@ Partial Public Class PipelineCommands
 
                         ' Elevation at this point's end of the line: rounded ground elevation
                         ' minus rounded depth. For example, High 12.35 and depth 1.20 give 11.15.
-                        ' A missing High leaves TopH at 0, so the result is minus the depth and is
-                        ' still written.
+                        ' A null or non-numeric High or depth leaves the elevation blank.
                         Dim rls As Double = Round(TopH, 2) - Round(bottom, 2)
+                        If Not IsNumeric(dt20.Rows(i)("High")) Or Not IsNumeric(dt220.Rows(t)("S_Deep")) Then rls = 0
 
                         ' The type group picks elevation column 11 or 12. Groups 8-13 and 17-25
                         ' use 12 only when the burial type is one of the listed trench kinds.
@@ -587,6 +591,7 @@ Partial Public Class PipelineCommands
                         End Try
 
                         Dim rls As Double = Round(TopH, 2) - Round(buttom, 2)
+                        If Not IsNumeric(dt20.Rows(i)("High")) Or Not IsNumeric(dt221.Rows(y)("E_Deep")) Then rls = 0
 
                         Select Case j
                             Case 1, 2, 3
@@ -845,11 +850,11 @@ Partial Public Class PipelineCommands
                 Dim CommonValue As String
                 Dim str_ml As String
                 ' Page ranges run on from one sheet to the next. A sheet of 75 padded rows after
-                ' one ending on page 3 gives pages 4-6. A sheet with no rows written gives
-                ' row_total 0 and an end page one less than its start page.
+                ' one ending on page 3 gives pages 4-6. A sheet with no rows written still takes
+                ' one page.
                 row_total = dic.ElementAt(xx).Value - 3
                 page_begin_total = pre_row + 1
-                page_end_total = page_begin_total + (row_total \ 25 - 1)
+                page_end_total = page_begin_total + Math.Max(row_total \ 25 - 1, 0)
                 str_ml = dic.ElementAt(xx).Key
                 CommonValue = GetCNName(str_ml)
 
@@ -885,21 +890,30 @@ Partial Public Class PipelineCommands
             End Try
 
 
-        Catch
-
+        Catch ex As System.Exception
+            exportFailed = True
+            MsgBox(ex.Message)
         Finally
-            ' This runs even after a failure in the Try, so the template is overwritten with
-            ' whatever was filled so far. The finish message shows only if writing succeeds; any
-            ' earlier exception goes to the empty Catch without a message.
+            ' The template is rewritten only when filling succeeded, and the finish message shows
+            ' only if writing succeeds too. The connections are closed and the meter stopped
+            ' either way.
             Try
-                Dim fsOut As FileStream = File.Create(sourceMDB)
-                Workbook.Write(fsOut)
-                fsOut.Close()
+                If Not exportFailed Then
+                    Dim outBytes As Byte()
+                    Using msOut As New MemoryStream
+                        Workbook.Write(msOut)
+                        outBytes = msOut.ToArray()
+                    End Using
+                    Using fsOut As FileStream = File.Create(sourceMDB)
+                        fsOut.Write(outBytes, 0, outBytes.Length)
+                    End Using
+                    MsgBox("导出总成果表完毕")
+                End If
+            Catch
+            Finally
                 cn200.Close()
                 cn.Close()
                 pm.Stop()
-                MsgBox("导出总成果表完毕")
-            Catch
             End Try
         End Try
 

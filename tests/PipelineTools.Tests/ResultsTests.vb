@@ -98,7 +98,9 @@ Public Class ResultsTests
 
     <Fact>
     Public Sub CgbWritesTheTotalTableAndOneWorkbookPerSheet()
-        Dim dir = Path.GetDirectoryName(ResultsProject())
+        Dim db = ResultsProject(), dir = Path.GetDirectoryName(db)
+        ' A point without a ground elevation gets no pipe elevation.
+        Exec(db, "update Point set High=null where DH='JS1'")
         SummaryExportPath = Path.Combine(dir, "总成果表.xls")
         Dim o = Run("_cgb ", CgbAnswers(dir, "zcgb fcgb ", "ButtonOK"))
         Assert.Contains("[MsgBox] 导出总成果表完毕", o)
@@ -114,6 +116,15 @@ Public Class ResultsTests
         Assert.Equal({"封面", "责任表", "目录", "JS", "YS"}, Enumerable.Range(0, sheet2.NumberOfSheets).Select(Function(i) sheet2.GetSheetName(i)).ToArray())
         Assert.Equal("0=JS3", RowText(sheet2.GetSheet("JS"), 3).Split("|"c)(0))
         Assert.True(File.Exists(Path.Combine(dir, "01205.xls")))
+        Dim js1 = "0=JS1|1=JS1|2=JS2|3=直埋|4=PE|5=DN100|6=直线点|8=100.00|9=200.00|13=1.20|17=" & New Date(2020, 5, 6).ToShortDateString()
+        Assert.Equal(js1, RowText(wb.GetSheet("JS"), 3))
+        Assert.Equal(js1, RowText(ReadBook(Path.Combine(dir, "01205.xls")).GetSheet("JS"), 3))
+        ' A type whose points have no '+' line still takes one page in the contents.
+        Exec(db, "delete from Line where qdh='GD1' and FlowDir='+'")
+        Run("_cgb ", CgbAnswers(dir, "zcgb fcgb ", "ButtonOK"))
+        For Each book In {SummaryExportPath, Path.Combine(dir, "01205.xls")}
+            Assert.Equal("3=第3-3页", RowText(ReadBook(book).GetSheet("目录"), 7).Split("|"c)(2))
+        Next
     End Sub
 
     <Fact>
