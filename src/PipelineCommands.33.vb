@@ -59,6 +59,7 @@ Partial Public Class PipelineCommands
             Try
                 szoledbconn.Open()
             Catch ex1 As System.Exception
+                oledbconn.Close()
                 Exit Sub
             End Try
         End Try
@@ -213,11 +214,8 @@ Partial Public Class PipelineCommands
                                 Dim cldh As String = DH
                                 ' Strips a one-character suffix after an underscore from the point
                                 ' number, so "J12_1" becomes "J12". A point number shorter than
-                                ' two characters throws here. That exception is not caught by the
-                                ' AutoCAD-only handler below, so the Finally block saves this
-                                ' workbook as it stands and the outer handler ends the export of
-                                ' every remaining map sheet.
-                                If DH.Substring(DH.Length - 2, 1) = "_" Then
+                                ' two characters is kept as it is.
+                                If DH.Length >= 2 AndAlso DH.Substring(DH.Length - 2, 1) = "_" Then
                                     cldh = DH.Substring(0, DH.Length - 2)
                                 End If
                                 Dim ExpNo As String = dstable_type.Rows(m).Item("Exp_No").ToString()
@@ -288,10 +286,12 @@ Partial Public Class PipelineCommands
                                     Catch
                                     End Try
                                     Dim f_high As Double = 0.0
+                                    Dim d_ok As Boolean = False
                                     Try
                                         ' f_high keeps 0.0 when High is null or non-numeric, and
-                                        ' that 0.0 enters the difference below.
+                                        ' the difference below is then not written.
                                         f_high = dstable_type.Rows(m).Item("High")
+                                        d_ok = True
                                         If f_high <> 0 Then
                                             Dim cell_8 As ICell = rows1.Cells(10)
                                             cell_8.SetCellValue(f_high)
@@ -331,13 +331,14 @@ Partial Public Class PipelineCommands
                                         cell_13.SetCellValue(s_Deep)
                                         cell_13.CellStyle = cellStyle3
                                     Catch
-
+                                        d_ok = False
                                     End Try
 
                                     ' d is High minus the depth, after both pass through
                                     ' Module1.Round with two decimals. A result of exactly zero is
                                     ' never written.
                                     Dim d As Double = Module1.Round(f_high, 2) - Module1.Round(s_Deep, 2)
+                                    If Not d_ok Then d = 0
 
                                     ' The column that receives d depends on j. Column 11 is used
                                     ' for j 1-3, 14-16 and 26-32, and column 12 for j 4-7. For j
@@ -557,8 +558,10 @@ Partial Public Class PipelineCommands
                                     Catch
                                     End Try
                                     Dim f_high As Double = 0.0
+                                    Dim d_ok As Boolean = False
                                     Try
                                         f_high = dstable_type.Rows(m).Item("High")
+                                        d_ok = True
                                         If f_high <> 0 Then
                                             Dim cell_10 As ICell = rows1.Cells(10)
                                             cell_10.SetCellValue(f_high)
@@ -596,10 +599,12 @@ Partial Public Class PipelineCommands
                                         cell_13.CellStyle = cellStyle3
 
                                     Catch
+                                        d_ok = False
                                     End Try
 
 
                                     Dim d As Double = Module1.Round(f_high, 2) - Module1.Round(e_Deep, 2)
+                                    If Not d_ok Then d = 0
 
                                     If j = 1 Or j = 2 Or j = 3 Then
                                         Try
@@ -836,7 +841,7 @@ Partial Public Class PipelineCommands
                         ' following page 4 covers pages 5 to 7, and the next type starts at page
                         ' 8.
                         Dim itemcounts As Integer = gxcount.ElementAt(ii).Value - 3
-                        Dim counts As Integer = itemcounts \ 25 - 1
+                        Dim counts As Integer = Math.Max(itemcounts \ 25 - 1, 0)
                         Dim page1 As Integer = page + 1
                         Dim epage As Integer = page1 + counts
                         Dim key As String = gxcount.ElementAt(ii).Key
