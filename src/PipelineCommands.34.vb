@@ -36,8 +36,8 @@ Partial Public Class PipelineCommands
         Dim progmeter As ProgressMeter
 
         adscon = New OleDb.OleDbConnection
-        ' The ACE provider is tried first and Jet 4.0 second. If both fail the method returns with
-        ' no message, before the progress meter starts.
+        ' The ACE provider is tried first and Jet 4.0 second. If both fail the method shows the
+        ' error and returns, before the progress meter starts.
         adscon.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & szkpath
         Try
             adscon.Open()
@@ -45,8 +45,8 @@ Partial Public Class PipelineCommands
             adscon.ConnectionString = "provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & szkpath
             Try
                 adscon.Open()
-            Catch
-
+            Catch ex As System.Exception
+                MsgBox(ex.Message)
                 Exit Sub
             End Try
         End Try
@@ -62,7 +62,7 @@ Partial Public Class PipelineCommands
             Try
                 sjbzkcon.Open()
             Catch
-
+                adscon.Close()
                 Exit Sub
             End Try
         End Try
@@ -311,10 +311,9 @@ Partial Public Class PipelineCommands
                                 pointdh = szdadt.Rows(j).Item("dh").ToString
                                 qddh = pointdh
                                 ' A number whose second-to-last character is "_" loses its last
-                                ' two characters, so "JS12_1" becomes "JS12". dh must be at least
-                                ' two characters long, because Substring throws on a shorter value
-                                ' and the export stops.
-                                If pointdh.Substring(pointdh.Length - 2, 1) = "_" Then
+                                ' two characters, so "JS12_1" becomes "JS12". A dh shorter than two
+                                ' characters is kept as it is.
+                                If pointdh.Length >= 2 AndAlso pointdh.Substring(pointdh.Length - 2, 1) = "_" Then
                                     qddh = pointdh.Substring(0, pointdh.Length - 2)
                                 End If
                                 zdszkh = szdadt.Rows(j).Item("Exp_No").ToString
@@ -453,9 +452,10 @@ Partial Public Class PipelineCommands
                                     ' Both values are rounded to two places before subtracting, so
                                     ' the cell shows the difference of the printed figures. For
                                     ' example, High 45.678 and depth 1.2 give 45.68 - 1.20 =
-                                    ' 44.48. If High failed to parse, pointvalue stays 0 instead
-                                    ' of carrying the previous point's value.
+                                    ' 44.48. If High or the depth failed to parse, no elevation is
+                                    ' written.
                                     h_deep = Round(pointvalue, 2) - Round(b_deep, 2)
+                                    If Not IsNumeric(szdadt.Rows(j).Item("High")) Or Not IsNumeric(shounamedt.Rows(k).Item("S_Deep")) Then h_deep = 0
 
                                     ' The depth column depends on the type code. Codes 1-3, 14-16
                                     ' and 26-32 use column 11, and codes 4-7 use column 12. Codes
@@ -742,6 +742,7 @@ Partial Public Class PipelineCommands
                                     End Try
 
                                     h_deep1 = Round(pointvalue1, 2) - Round(e_deep, 2)
+                                    If Not IsNumeric(szdadt.Rows(j).Item("High")) Or Not IsNumeric(shounamedt.Rows(k).Item("E_Deep")) Then h_deep1 = 0
 
                                     If fill1 = 1 Or fill1 = 2 Or fill1 = 3 Then
                                         Try
@@ -971,7 +972,7 @@ Partial Public Class PipelineCommands
                         ' page count. For example, sheets ending at rows 78 and 53 have 3 and 2
                         ' pages and are listed as pages 1-3 and 4-5.
                         currentPages = rowcodes.ElementAt(rowi).Value - 3
-                        pages = currentPages \ 25 - 1
+                        pages = Math.Max(currentPages \ 25, 1) - 1
                         begin_page = begintem + 1
                         end_page = begin_page + pages
                         sameinscodes = rowcodes.ElementAt(rowi).Key
@@ -1007,7 +1008,7 @@ Partial Public Class PipelineCommands
 
                     End Try
 
-                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                Catch ex As System.Exception
 
                     MsgBox(ex.Message)
 
