@@ -35,10 +35,13 @@ Partial Public Class PipelineCommands
         ' happen there until Finally writes it out.
         myfilestream = File.OpenRead(myFile)
         Dim mywork As IWorkbook
-        mywork = New HSSFWorkbook(myfilestream)
-        ' The stream must be closed here because the same path is recreated by File.Create in
-        ' Finally, and an open read handle would block that.
-        myfilestream.Close()
+        Try
+            mywork = New HSSFWorkbook(myfilestream)
+        Finally
+            ' The stream must be closed here because the same path is recreated by File.Create in
+            ' Finally, and an open read handle would block that.
+            myfilestream.Close()
+        End Try
 
         '设置  样式
         '构建字体
@@ -94,6 +97,7 @@ Partial Public Class PipelineCommands
             Try
                 cn.Open()
             Catch ex2 As Exception
+                MsgBox(ex2.Message)
                 Exit Sub
             End Try
         End Try
@@ -114,6 +118,8 @@ Partial Public Class PipelineCommands
                 cn1.Open()
             Catch ex2 As Exception
                 ' Returns without saving the workbook.
+                cn.Close()
+                MsgBox(ex2.Message)
                 Exit Sub
             End Try
         End Try
@@ -209,9 +215,8 @@ Partial Public Class PipelineCommands
                         dh_temp = dh
                         ' Drops a two-character suffix whose first character is an underscore,
                         ' e.g. "JS12_1" becomes "JS12". A point number shorter than two characters
-                        ' makes Substring throw. The outer Catch then stops every remaining sheet,
-                        ' and Finally still saves the workbook.
-                        If dh.Substring(dh.Length - 2, 1) = "_" Then
+                        ' is kept as it is.
+                        If dh.Length >= 2 AndAlso dh.Substring(dh.Length - 2, 1) = "_" Then
                             dh_temp = dh.Substring(0, dh.Length - 2)
                         End If
                         '-------------------------特征点填写
@@ -433,8 +438,10 @@ Partial Public Class PipelineCommands
                             Dim GJ As Double
                             ' Each input is rounded to two decimals before subtracting. For
                             ' example, High 45.678 and S_Deep 1.234 give 45.68 - 1.23 = 44.45. A
-                            ' zero result leaves the cell blank.
+                            ' zero result, or a null or non-numeric High or S_Deep, leaves the cell
+                            ' blank.
                             GJ = Round(HH1, 2) - Round(sdeep, 2)
+                            If Not IsNumeric(tempdatatable.Rows(I)("High")) Or Not IsNumeric(dataTemp.Rows(J)("S_Deep")) Then GJ = 0
 
                             '|高程
                             If Feature = 1 Or Feature = 2 Or Feature = 3 Then
@@ -555,6 +562,7 @@ Partial Public Class PipelineCommands
                             ' and 14.
                             Dim GJ1 As Double
                             GJ1 = Round(HH2, 2) - Round(Edeep, 2)
+                            If Not IsNumeric(dataTemp.Rows(J)("ENDH")) Or Not IsNumeric(dataTemp.Rows(J)("E_Deep")) Then GJ1 = 0
 
                             '|高程
                             If Feature = 1 Or Feature = 2 Or Feature = 3 Then
@@ -938,6 +946,7 @@ Partial Public Class PipelineCommands
                             ' Same rounding and column rule as for outgoing lines, applied to this
                             ' incoming line.
                             GJ = Round(HH1, 2) - Round(sdeep, 2)
+                            If Not IsNumeric(tempdatatable.Rows(I)("High")) Or Not IsNumeric(dataTemp.Rows(J)("E_Deep")) Then GJ = 0
 
                             '|高程
                             If Feature = 1 Or Feature = 2 Or Feature = 3 Then
@@ -1057,6 +1066,7 @@ Partial Public Class PipelineCommands
                             Dim GJ1 As Double
                             ' Same far-end rule as for outgoing lines, into columns 18 and 19.
                             GJ1 = Round(HH2, 2) - Round(Edeep, 2)
+                            If Not IsNumeric(dataTemp.Rows(J)("STARTH")) Or Not IsNumeric(dataTemp.Rows(J)("S_Deep")) Then GJ1 = 0
 
                             '|高程
                             If Feature = 1 Or Feature = 2 Or Feature = 3 Then
@@ -1366,9 +1376,8 @@ Partial Public Class PipelineCommands
                 Dim bgts As Integer
                 ' bgts is the sheet's page count minus one. Example: NM = 0 and hs = 78 give
                 ' total_hs = 75, which is 3 pages, so bgts = 2, sj = 1 and endje = 3, and the next
-                ' sheet starts on page 4. A sheet whose points had no lines has total_hs = 0, so
-                ' bgts = -1, the range reads one page backwards, and NM stays unchanged.
-                bgts = (total_hs \ 25) - 1
+                ' sheet starts on page 4. A sheet whose points had no lines still takes one page.
+                bgts = Math.Max((total_hs \ 25) - 1, 0)
                 Dim sj As Integer
                 sj = NM + 1
                 Dim endje As Integer
@@ -1416,10 +1425,10 @@ Partial Public Class PipelineCommands
         Catch
         Finally
             ' Finally runs after success and after the outer Catch, so a partly filled workbook is
-            ' still written. The first exception inside this block skips the steps after it:
-            ' closing both connections, stopping the meter and the message.
+            ' still written. If writing fails, the stream and both connections are still closed,
+            ' the meter is stopped and the error is shown.
+            Dim fsout2 As FileStream = Nothing
             Try
-                Dim fsout2 As FileStream
                 ' File.Create truncates and rewrites the template path itself. This only works
                 ' because the whole file was read into memory and its read stream closed right
                 ' after loading.
@@ -1430,7 +1439,12 @@ Partial Public Class PipelineCommands
                 cn1.Close()
                 pm.Stop()
                 MsgBox("导出总成果表完毕")
-            Catch
+            Catch ex As Exception
+                If fsout2 IsNot Nothing Then fsout2.Close()
+                cn.Close()
+                cn1.Close()
+                pm.Stop()
+                MsgBox(ex.Message)
             End Try
         End Try
 
