@@ -102,8 +102,7 @@ Partial Public Class PipelineCommands
             For i As Integer = 0 To dt.Rows.Count - 1
                 Try
                     ' A DBNull length or point number throws here. The Catch skips the row before
-                    ' CreateRow, but numberofpoint still advances, leaving an empty row in the
-                    ' sheet.
+                    ' CreateRow, and numberofpoint only advances for rows that are written.
                     Dim length As Double = dt.Rows(i).Item("PipeLength")
                     length = Math.Round(length, 2)
 
@@ -120,21 +119,27 @@ Partial Public Class PipelineCommands
                     Dim lc As ICell = gxrow.Cells(3)
                     lc.SetCellValue(length)
                     lc.CellStyle = style
+                    numberofpoint += 1
                 Catch
 
                 End Try
 
-                numberofpoint += 1
                 pm.MeterProgress()
             Next
         Next
         pm.Stop()
-        ' A failed write is ignored, and the completion message below still appears.
+        ' A failed write is reported, and the completion message below is skipped.
+        Dim written As Boolean = False
+        Dim newfs As FileStream = Nothing
         Try
-            Dim newfs As FileStream = File.Create(filename)
+            newfs = File.Create(filename)
             workbook.Write(newfs)
             newfs.Close()
-        Catch
+            written = True
+        Catch ex As System.Exception
+            MsgBox(ex.Message)
+        Finally
+            If newfs IsNot Nothing Then newfs.Dispose()
         End Try
 
 
@@ -143,7 +148,7 @@ Partial Public Class PipelineCommands
         Catch
         End Try
 
-        MsgBox("导出完毕")
+        If written Then MsgBox("导出完毕")
 
     End Sub
 
@@ -157,7 +162,7 @@ Partial Public Class PipelineCommands
         Try
             ' The blank template overwrites any earlier _rk file.
             IO.File.Copy(myrkmdb, rkmdb, True)
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As System.Exception
             Exit Sub
         End Try
 
@@ -215,6 +220,7 @@ Partial Public Class PipelineCommands
             Try
                 fromconn.Open()
             Catch
+                toconn.Close()
                 Exit Sub
             End Try
 
@@ -229,10 +235,13 @@ Partial Public Class PipelineCommands
             Try
                 szconn.Open()
             Catch
+                toconn.Close()
+                fromconn.Close()
                 Exit Sub
             End Try
 
         End Try
+        Try
         Dim sqlstr As String
         Dim myda As OleDbDataAdapter
         Dim mydt As System.Data.DataTable
@@ -436,8 +445,11 @@ Partial Public Class PipelineCommands
 
         Next
 
-        toconn.Close()
-        fromconn.Close()
+        Finally
+            toconn.Close()
+            fromconn.Close()
+            szconn.Close()
+        End Try
 
         Try
             ' A failed delete is ignored; the next run overwrites the file anyway.

@@ -205,11 +205,11 @@ Public Class ResultsTests
     <Fact>
     Public Sub DcgxcdWritesOneRowPerSegment()
         Dim db = ResultsProject()
-        ' A segment without a length leaves its row empty.
+        ' A segment without a length gets no row.
         Exec(db, "update Line set PipeLength=null where qdh='YS1'")
         Assert.Contains("[MsgBox] 导出完毕", Run("_dcgxcd ", ""))
         Dim sh = ReadBook(Path.Combine(datamulu, "管线长度.xls")).GetSheet("管线长度")
-        Assert.Equal({"0=管线类型|1=起点点号|2=终点点号|3=长度", "0=JS|1=JS1|2=JS2|3=10.00", "0=JS|1=JS2|2=JS3|3=20.00", "", "0=GD|1=GD1|2=GD2|3=15.50"},
+        Assert.Equal({"0=管线类型|1=起点点号|2=终点点号|3=长度", "0=JS|1=JS1|2=JS2|3=10.00", "0=JS|1=JS2|2=JS3|3=20.00", "0=GD|1=GD1|2=GD2|3=15.50", ""},
                      Enumerable.Range(0, 5).Select(Function(r) If(sh.GetRow(r) Is Nothing, "", RowText(sh, r))).ToArray())
     End Sub
 
