@@ -79,6 +79,7 @@ Partial Public Class PipelineCommands
             Try
                 cn3.Open()
             Catch
+                cn.Close()
                 Exit Sub
             End Try
         End Try
@@ -252,9 +253,9 @@ Partial Public Class PipelineCommands
                                 dhtmp = dh
                                 ' Drops a two-character "_x" suffix from the point number for
                                 ' display only. Example: "A12_1" becomes "A12". The unstripped dh
-                                ' is still used for the Line lookups. dh must be at least two
-                                ' characters long, or Substring throws.
-                                If dh.Substring(dh.Length - 2, 1) = "_" Then dhtmp = dh.Substring(0, dh.Length - 2)
+                                ' is still used for the Line lookups. A dh shorter than two
+                                ' characters is kept as it is.
+                                If dh.Length >= 2 AndAlso dh.Substring(dh.Length - 2, 1) = "_" Then dhtmp = dh.Substring(0, dh.Length - 2)
 
                                 Dim lno As Integer = 0
                                 ' Outgoing lines, where this point is qdh. Column 1 shows the
@@ -321,8 +322,8 @@ Partial Public Class PipelineCommands
 
                                     Dim dhz As Double = 0
                                     Try
-                                        ' dhz stays 0 when High cannot be read, and td is still
-                                        ' computed from it.
+                                        ' dhz stays 0 when High cannot be read, and td is then left
+                                        ' blank.
                                         dhz = dsdbhr.Rows(ks).Item("High")
                                         If dhz <> 0 Then
                                             Dim cellhig As ICell = row.Cells(9)
@@ -335,7 +336,7 @@ Partial Public Class PipelineCommands
                                     Dim s_point As String = dslddk.Rows(sj).Item("zdh").ToString
                                     Dim pno1 As String
                                     pno1 = s_point
-                                    If s_point.Substring(s_point.Length - 2, 1) = "_" Then pno1 = s_point.Substring(0, s_point.Length - 2)
+                                    If s_point.Length >= 2 AndAlso s_point.Substring(s_point.Length - 2, 1) = "_" Then pno1 = s_point.Substring(0, s_point.Length - 2)
                                     row.Cells(1).SetCellValue(pno1)
 
                                     Dim embed As String = dslddk.Rows(sj).Item("EmBed").ToString
@@ -362,8 +363,10 @@ Partial Public Class PipelineCommands
 
                                     ' td is the point's High minus this line's depth, each passed
                                     ' through Round(..., 2). Example: High 12.35 and depth 1.20
-                                    ' give 11.15. A zero result is left blank below.
+                                    ' give 11.15. A zero result, or a High or depth that cannot be
+                                    ' read, is left blank below.
                                     td = Round(dhz, 2) - Round(shenzhi, 2)
+                                    If Not IsNumeric(dsdbhr.Rows(ks).Item("High")) Or Not IsNumeric(dslddk.Rows(sj).Item("S_Deep")) Then td = 0
                                     ' The sheet type decides where td goes. Sheets 0, 3 and 6 use
                                     ' column 10. Sheets 1 and 2 use column 11. Sheets 4 and 5 use
                                     ' column 11 only when EmBed is one of the listed trench kinds,
@@ -579,7 +582,7 @@ Partial Public Class PipelineCommands
                                     Dim s_point As String = dslddk1.Rows(sj).Item("qdh").ToString
                                     Dim pno1 As String
                                     pno1 = s_point
-                                    If s_point.Substring(s_point.Length - 2, 1) = "_" Then pno1 = s_point.Substring(0, s_point.Length - 2)
+                                    If s_point.Length >= 2 AndAlso s_point.Substring(s_point.Length - 2, 1) = "_" Then pno1 = s_point.Substring(0, s_point.Length - 2)
                                     row.Cells(1).SetCellValue(pno1)
 
                                     Dim embed As String = dslddk1.Rows(sj).Item("EmBed").ToString
@@ -604,6 +607,7 @@ Partial Public Class PipelineCommands
                                     Dim td As Double
 
                                     td = Round(dhz, 2) - Round(shenzhi, 2)
+                                    If Not IsNumeric(dsdbhr.Rows(ks).Item("High")) Or Not IsNumeric(dslddk1.Rows(sj).Item("E_Deep")) Then td = 0
                                     If pagenum0 = 0 Then
                                         Try
                                             If td <> 0 Then
@@ -818,9 +822,8 @@ Partial Public Class PipelineCommands
                         Dim fz As Integer
                         fz = hshtsz.ElementAt(i1).Value - 3
                         Dim y As Integer
-                        ' If a kept sheet got no rows, fz is 0 and y is -1, so the range ends one
-                        ' page before it starts.
-                        y = (fz \ 25) - 1
+                        ' A kept sheet that got no rows still takes one page.
+                        y = Math.Max((fz \ 25) - 1, 0)
                         Dim ksy As Integer
                         ksy = ys + 1
                         Dim jsy As Integer
@@ -855,7 +858,7 @@ Partial Public Class PipelineCommands
                 End Try
 
             Next
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As System.Exception
             MsgBox(ex.Message)
         End Try
         ' Connections close and the meter stops only after all map sheets are done. Errors here
