@@ -59,6 +59,7 @@ Partial Public Class PipelineCommands
             Try
                 mycon.Open()
             Catch
+                accessconn.Close()
                 Exit Sub
             End Try
         End Try
@@ -187,8 +188,8 @@ Partial Public Class PipelineCommands
                             Dim name As String = dt1.Rows(kk)("dh").ToString
                             Dim pxdh As String = name
                             ' Drops a trailing two-character "_n" suffix, so "A12_1" is shown as
-                            ' "A12". A name shorter than two characters makes Substring throw.
-                            If name.Substring(name.Length - 2, 1) = "_" Then
+                            ' "A12". A name shorter than two characters is kept as it is.
+                            If name.Length >= 2 AndAlso name.Substring(name.Length - 2, 1) = "_" Then
                                 pxdh = name.Substring(0, name.Length - 2)
                             End If
 
@@ -262,7 +263,7 @@ Partial Public Class PipelineCommands
 
                                 Dim name1 As String = dtt2.Rows(hh)("zdh").ToString()
                                 Dim wjzdh As String = name1
-                                If name1.Substring(name1.Length - 2, 1) = "_" Then
+                                If name1.Length >= 2 AndAlso name1.Substring(name1.Length - 2, 1) = "_" Then
                                     wjzdh = name1.Substring(0, name1.Length - 2)
                                 End If
 
@@ -293,9 +294,9 @@ Partial Public Class PipelineCommands
                                 ' Depth is worked from values already rounded to two places, so it
                                 ' matches the two-decimal cells. Example: High 12.346 and S_Deep
                                 ' 1.204 give 12.35 - 1.20 = 11.15. If either field could not be
-                                ' read it counts as 0, so a missing S_Deep yields the bare
-                                ' elevation.
+                                ' read, no depth is written.
                                 Dim burieddeepth As Double = Round(high, 2) - Round(sburieddeep, 2)
+                                If Not IsNumeric(dt1.Rows(kk)("High")) Or Not IsNumeric(dtt2.Rows(hh)("S_Deep")) Then burieddeepth = 0
 
                                 ' Column choice by ii: 1-3 go to column 10 and 4-7 go to column
                                 ' 11. For 8-13 and 17-27 the value goes to column 11 when EmBed is
@@ -513,7 +514,7 @@ Partial Public Class PipelineCommands
 
                                 Dim name1 As String = dtt3.Rows(hh)("qdh").ToString()
                                 Dim wjzdh As String = name1
-                                If name1.Substring(name1.Length - 2, 1) = "_" Then
+                                If name1.Length >= 2 AndAlso name1.Substring(name1.Length - 2, 1) = "_" Then
                                     wjzdh = name1.Substring(0, name1.Length - 2)
                                 End If
 
@@ -540,6 +541,7 @@ Partial Public Class PipelineCommands
                                 End Try
 
                                 Dim burieddeepth As Double = Round(high, 2) - Round(eburieddeep, 2)
+                                If Not IsNumeric(dt1.Rows(kk)("High")) Or Not IsNumeric(dtt3.Rows(hh)("E_Deep")) Then burieddeepth = 0
 
                                 If ii = 1 Or ii = 2 Or ii = 3 Then
                                     Try
@@ -728,11 +730,11 @@ Partial Public Class PipelineCommands
                     ' The page ranges assume every type sheet holds whole 25-row pages, which the
                     ' padding above ensures. Example: a first sheet of 75 rows gives pages 1-3,
                     ' and a second sheet of 50 rows gives pages 4-5. A sheet with no data rows
-                    ' gives a range such as "第4-3页" and does not move the page count on.
+                    ' still takes one page.
                     Dim startpage As Integer = 0
                     For ff = 0 To dict.Count - 1
                         Dim ccount As Integer = dict.ElementAt(ff).Value - 3
-                        Dim pagecount As Integer = ccount \ 25 - 1
+                        Dim pagecount As Integer = Math.Max(ccount \ 25 - 1, 0)
                         Dim start1 As Integer = startpage + 1
                         Dim endpage As Integer = start1 + pagecount
 
@@ -776,14 +778,14 @@ Partial Public Class PipelineCommands
                     ' This runs even when an exception leaves the loop part way through, so the
                     ' file is overwritten with whatever the workbook holds at that point. Only
                     ' AutoCAD runtime exceptions are caught and shown. Any other exception still
-                    ' saves the file and then leaves the method.
+                    ' saves the file and then ends the loop over the remaining map codes.
                     Dim fs1 As FileStream = System.IO.File.Create(file)
                     workbook.Write(fs1)
                     fs1.Close()
 
                 End Try
             Next
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As System.Exception
             MsgBox(ex.Message)
         End Try
         ' Any error while closing is swallowed together with the final message, which is then not
