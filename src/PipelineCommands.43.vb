@@ -74,6 +74,7 @@ Partial Public Class PipelineCommands
             Try
                 cnna.Open()
             Catch ex1 As System.Exception
+                cnn.Close()
                 Exit Sub
             End Try
         End Try
@@ -114,8 +115,8 @@ Partial Public Class PipelineCommands
         pxdh = ""
         id = 1
         ' Any exception ends both loops. Rows already updated keep their new Code, because there
-        ' is no transaction. The remaining rows keep their old value, and the completion message
-        ' is still shown.
+        ' is no transaction. The remaining rows keep their old value, and the error is shown
+        ' instead of the completion message.
         Try
             For i = 0 To progress_sum_rows - 1 Step 1
                 j = j + 1
@@ -219,6 +220,11 @@ Partial Public Class PipelineCommands
                 pm.MeterProgress()
             Next
         Catch ex As System.Exception
+            cnn.Close()
+            cnna.Close()
+            pm.Stop()
+            MsgBox(ex.Message)
+            Exit Sub
         End Try
         DS_gxdbm.Clear()
         DA_gxdbm.Dispose()
@@ -233,7 +239,8 @@ Partial Public Class PipelineCommands
     ''' <summary>
     ''' Trims the drawing at the border of sheet SheetNumber, erases everything outside it and
     ''' inserts the TK1000 frame. Then it saves and closes the active drawing. Because of On Error
-    ''' Resume Next, a failed step does not stop the rest. With an empty SheetNumber the drawing is
+    ''' Resume Next, a failed step does not stop the rest, except that a SheetNumber that cannot be
+    ''' converted ends the command without saving. With an empty SheetNumber the drawing is
     ''' still saved and closed.
     ''' </summary>
     <CommandMethod("gxffxj")>
@@ -250,8 +257,10 @@ Partial Public Class PipelineCommands
         If tfstr <> "" Then
             ' For "06145", Left gives 61, so (61+160)*500 = 110500. Right gives 45, so (45+16)*500
             ' = 30500. That is the lower-left corner of a 500 by 500 sheet.
+            Err.Clear()
             cdtfwz(0) = (CLng(Left(tfstr, 3)) + 160) * 500
             cdtfwz(1) = (CLng(Right(tfstr, 2)) + 16) * 500
+            If Err.Number <> 0 Then Exit Sub
             cdtfwz(2) = 0.0
             cdtfwz1(0) = cdtfwz(0) + 500
             cdtfwz1(1) = cdtfwz1(0) + 500
