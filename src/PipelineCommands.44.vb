@@ -113,6 +113,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
                     ' than holding the previous start point's values.
                     startfeatiure = ""
                     startsubsid = ""
+                    startaddress = ""
                     Startwelldeep = 0.0
                     startwellshape = ""
                     startmaterial = ""
@@ -245,9 +246,9 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
             ElseIf i = 26 Or i = 27 Or i = 28 Or i = 29 Or i = 30 Or i = 31 Or i = 32 Then
                 col2 = "V"
             End If
-            ' row1 is now one past the last data row. With 3 segments, the range is A4:U7.
-            xlsheet.Range("A4", col2 & row1).Font.Size = 9
-            xlsheet.Range("A4", col2 & row1).Borders.LineStyle = 1
+            ' row1 is now one past the last data row. With 3 segments, the range is A4:U6.
+            xlsheet.Range("A4", col2 & (row1 - 1)).Font.Size = 9
+            xlsheet.Range("A4", col2 & (row1 - 1)).Borders.LineStyle = 1
             xlsheet = Nothing
             ' Saving after each sheet keeps the finished sheets on disk, whatever happens to later
             ' types.
@@ -264,6 +265,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
         xlapp.DisplayAlerts = True
         xlapp.Quit()
         dm.Stop()
+        conn.Close()
         MsgBox("管线点成果表生成完成!", MsgBoxStyle.OkOnly, "管线GX")
     End Sub
 
