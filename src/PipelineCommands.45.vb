@@ -246,10 +246,10 @@ Partial Public Class PipelineCommands
                     End If
                     With xlsheet
                         ' kk is one past the last written row. With 3 rows, data fills rows
-                        ' 4–6 and the range is A4:N7.
-                        .Range("A4", mcell & CStr(kk)).Font.Size = 9
+                        ' 4–6 and the range is A4:N6.
+                        .Range("A4", mcell & CStr(kk - 1)).Font.Size = 9
 
-                        .Range("A4", mcell & CStr(kk)).Borders.LineStyle = XlLineStyle.xlContinuous
+                        .Range("A4", mcell & CStr(kk - 1)).Borders.LineStyle = XlLineStyle.xlContinuous
                     End With
 
                     xlsheet = Nothing
@@ -271,6 +271,8 @@ Partial Public Class PipelineCommands
         xlapp.Quit()
 
         pm.Stop()
+        conn.Close()
+        conn.Dispose()
 
         MsgBox("管线点成果表生成完成!", , "管线GX")
     End Sub
