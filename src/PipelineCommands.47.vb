@@ -89,6 +89,7 @@ Partial Public Class PipelineCommands
             Try
                 sjkc.Open()      '打开数据库
             Catch ex1 As System.Exception
+                sr.Close()
                 Exit Sub
 
             End Try
@@ -114,18 +115,18 @@ Partial Public Class PipelineCommands
         Try
 
             ' Each distinct ZType is exported in turn, each to its own sheet.
-            strsql = "select distinct ZType from Point"
+            strsql = "select distinct IIf(ZType Is Null, '', ZType) as PType from Point"
             datatable = New System.Data.DataTable
             dataadapter = New System.Data.OleDb.OleDbDataAdapter(strsql, sjkc)
             dataadapter.Fill(datatable)
             Dim i As Integer
+            Dim sheetrows As New System.Collections.Generic.Dictionary(Of String, Integer)
 
             For i = 0 To datatable.Rows.Count - 1
 
-                ' A Null ZType becomes "" here and falls to the unknown-type sheet. The "ZType =
-                ' ?" query below then matches none of the Null rows, so those points get no sheet
-                ' rows, no CSV line and no progress step.
-                Dim linetype As String = datatable.Rows(i).Item("ZType").ToString
+                ' A Null ZType is read as "" here and falls to the unknown-type sheet. The query
+                ' below reads Null the same way, so those points are exported with the empty code.
+                Dim linetype As String = datatable.Rows(i).Item("PType").ToString
                 Dim sheetname As String
 
                 ' Codes outside this list go to "不明管线" and use the last branch's column layout.
@@ -159,7 +160,7 @@ Partial Public Class PipelineCommands
                 ' OleDb binds "?" markers by position, so the name passed to AddWithValue is
                 ' ignored and only the order of the Add calls matters. Rows come back sorted by
                 ' PXDH, then DH, and the sheet rows follow that order.
-                strsql = "select * from Point where ZType = ? order by PXDH,DH"
+                strsql = "select * from Point where IIf(ZType Is Null, '', ZType) = ? order by PXDH,DH"
                 Dim datatable1 As New System.Data.DataTable
                 Dim dataadapter1 As New System.Data.OleDb.OleDbDataAdapter(strsql, sjkc)
                 dataadapter1.SelectCommand.Parameters.AddWithValue("@ZType", linetype)
@@ -168,9 +169,10 @@ Partial Public Class PipelineCommands
                 Dim row As NPOI.SS.UserModel.IRow
                 ' Row 0 is left to the template header, so each type starts at row 1. rw keeps
                 ' counting across all points of this type, so each point's rows sit directly below
-                ' the previous point's. rw restarts for every ZType, so two codes that map to the
-                ' same sheet would write over each other's rows.
+                ' the previous point's. A sheet already filled by an earlier code continues below
+                ' that code's rows.
                 Dim rw As Integer = 1
+                If sheetrows.ContainsKey(sheetname) Then rw = sheetrows(sheetname)
                 Dim dh As String  '点号
                 Dim describe As String  '类型
                 Dim row1 As Integer '循环参数
@@ -1724,10 +1726,17 @@ Partial Public Class PipelineCommands
                     ' query.
                     progress.MeterProgress()
                 Next
+                sheetrows(sheetname) = rw
 
             Next
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex2 As System.Exception
+            sr.Close()
+            sjkc.Close()
+            progress.Stop()
+            MsgBox(ex2.Message)
+            Exit Sub
         End Try
 
         Try
@@ -1749,8 +1758,12 @@ Partial Public Class PipelineCommands
             progress.Stop()
             MsgBox("导出完毕")
 
-        Catch
+        Catch ex As System.Exception
+            If sr IsNot Nothing Then sr.Close()
+            progress.Stop()
+            MsgBox(ex.Message)
         End Try
+        sjkc.Close()
 
     End Sub
 End Class

@@ -227,5 +227,9 @@ Public Class ResultsTests
         File.Delete(xls)
         Run("_dcysjl ", "")
         Assert.False(File.Exists(xls))
+        ' A point without ZType is still exported.
+        Exec(SurveyDbPath, "update Point set ZType=null where DH='GD2'")
+        Assert.Contains("[MsgBox] 导出完毕", Run("_dcysjl ", xls, ""))
+        Assert.Contains("115.5,240,10.5,GD2", File.ReadAllLines(Path.ChangeExtension(xls, ".csv")))
     End Sub
 End Class
