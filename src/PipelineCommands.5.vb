@@ -81,13 +81,15 @@ Public Sub gxct()
             gs1 = ds3.Tables(0).Rows.Count
             gs3 = ds4.Tables(0).Rows.Count
         Else
-            Dim command3 As String = "select distinct ztype from point"
+            ' Points and pipes both use their group's line and text layers, so each loop below
+            ' takes the groups of both tables, and every group gets its pair as zjgxtc makes them.
+            Dim command3 As String = "select distinct ztype from point union select ztype from line"
             Dim da3 As New OleDbDataAdapter(command3, Connection)
             ds3 = New DataSet
             da3.Fill(ds3)
 
-            Dim Command4 As String = "select distinct type from line"
-            Dim da4 As New OleDbDataAdapter(command3, Connection)
+            Dim Command4 As String = "select distinct ztype from line union select ztype from point"
+            Dim da4 As New OleDbDataAdapter(Command4, Connection)
             ds4 = New DataSet
             da4.Fill(ds4)
             gs1 = ds3.Tables(0).Rows.Count
@@ -100,6 +102,7 @@ Public Sub gxct()
             ' An empty database ends the command here, before any layer or entity is created.
             If pitnum + linenum + gs1 + gs3 = 0 Then
                 MsgBox("没有管线数据！")
+                Connection.Close()
                 Exit Sub
             End If
             ' The limit counts one step per point row, per pipe row, and per distinct point and
@@ -719,8 +722,12 @@ Public Sub gxct()
                                 ss = "BMT"
                             End If
 
-                            ltr = trans.GetObject(layertb(ss), OpenMode.ForWrite)
-                            adb.Clayer = ltr.ObjectId
+                            Try
+                                ltr = trans.GetObject(layertb(ss), OpenMode.ForWrite)
+                                adb.Clayer = ltr.ObjectId
+                            Catch ex As Exception
+
+                            End Try
                         End If
 
 
@@ -729,7 +736,7 @@ Public Sub gxct()
                             ' The label uses hole counts when TotalHole is neither "0" nor empty,
                             ' so 6 and 4 give "6/4". Otherwise it uses CabNum under the same test,
                             ' and otherwise PSize.
-                            If ss1 = "GD" Or ss1 = "SD" Or ss1 = "FD" Or ss1 = "LD" Or ss1 = "ZX" Or ss1 = "QD" Or ss1 = "DX" Or ss1 = "DX" Or ss1 = "YD" Or ss1 = "LT" Or ss1 = "GB" Or ss1 = "EX" Or ss1 = "JX" Or ss1 = "JT" Or ss1 = "KX" Or ss1 = "SZ" Or ss1 = "QT" Then
+                            If ss1 = "GD" Or ss1 = "SD" Or ss1 = "FD" Or ss1 = "LD" Or ss1 = "ZX" Or ss1 = "QD" Or ss1 = "DX" Or ss1 = "TV" Or ss1 = "YD" Or ss1 = "LT" Or ss1 = "GB" Or ss1 = "EX" Or ss1 = "JX" Or ss1 = "JT" Or ss1 = "KX" Or ss1 = "SZ" Or ss1 = "QT" Then
                                 If ds2.Tables(0).Rows(i2)("TotalHole").ToString <> "0" And ds2.Tables(0).Rows(i2)("TotalHole").ToString <> "" Then
                                     ftext = "" & ds2.Tables(0).Rows(i2)("TotalHole").ToString & "/" & ds2.Tables(0).Rows(i2)("UsedHole").ToString
                                 ElseIf ds2.Tables(0).Rows(i2)("CabNum").ToString <> "0" And ds2.Tables(0).Rows(i2)("CabNum").ToString <> "" Then
@@ -1065,7 +1072,7 @@ nextline:
                                     blkname = "PS_HFC"
                                 ElseIf sdh = "隔油池" Then
                                     blkname = "PS_CDC"
-                                ElseIf texth = "沉淀池" Then
+                                ElseIf sdh = "沉淀池" Then
                                     blkname = "PS_CDC"
                                 ElseIf sdh = "雨水篦" Or sdh = "雨篦" Or sdh = "污水篦" Or sdh = "污篦" Then
                                     blkname = "PS_YSB"
@@ -1358,8 +1365,12 @@ nextline:
                             End If
 
 
-                            ltr = trans.GetObject(layertb(ss), OpenMode.ForWrite)
-                            adb.Clayer = ltr.ObjectId
+                            Try
+                                ltr = trans.GetObject(layertb(ss), OpenMode.ForWrite)
+                                adb.Clayer = ltr.ObjectId
+                            Catch ex As Exception
+
+                            End Try
                         End If
                         Try
                             rotation1 = 0
@@ -1370,6 +1381,7 @@ nextline:
 
                             ' ybzsdh decides which source wins. "0" prefers DH and falls back to
                             ' Exp_No; any other value prefers Exp_No and falls back to DH.
+                            ftext1 = ""
                             If ybzsdh = "0" Then
                                 If Not IsDBNull(ds1.Tables(0).Rows(i1)("DH")) Then
                                     ftext1 = ds1.Tables(0).Rows(i1)("DH").ToString
