@@ -65,19 +65,24 @@ Partial Public Class PipelineCommands
             myConnection.ConnectionString = "provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & dataSource
             Try
                 myConnection.Open()
-            Catch
-                ' If neither provider opens the database, the method returns silently: no sheet is
-                ' read and no message is shown.
+            Catch ex As System.Exception
+                ' If neither provider opens the database, the provider's error is shown and the
+                ' method returns without reading any sheet.
+                MsgBox(ex.Message)
                 Exit Sub
             End Try
 
         End Try
         ' HSSFWorkbook reads only the binary .xls format. The whole workbook is loaded into
         ' memory, so the stream can be closed straight after. A missing or unreadable file throws
-        ' to the caller after the connection has already been opened.
+        ' to the caller, and the connection is closed on the way out.
+        Try
         fs = System.IO.File.OpenRead(filename)
-        workbook = New HSSFWorkbook(fs)
-        fs.Close()
+        Try
+            workbook = New HSSFWorkbook(fs)
+        Finally
+            fs.Close()
+        End Try
         ' Sheets are found by exact name. A sheet with any other name returns Nothing and is
         ' skipped everywhere below.
         ws_gs = workbook.GetSheet("给水")
@@ -86,16 +91,16 @@ Partial Public Class PipelineCommands
         ws_dl = workbook.GetSheet("电力")
         ws_dx = workbook.GetSheet("电信")
         ws_gy = workbook.GetSheet("工业")
-        ' Row 0 is treated as the header. Each sheet present adds LastRowNum - 1 to the meter
+        ' Row 0 is treated as the header. Each sheet present adds LastRowNum to the meter
         ' limit. LastRowNum is the zero-based index of the last row, so a sheet with rows 0 to 10
-        ' adds 9, while its loop below makes 10 steps.
+        ' adds 10, matching the 10 steps of its loop below.
         rowmax = 0
-        If Not ws_gs Is Nothing Then rowmax = rowmax + (ws_gs.LastRowNum - 1)
-        If Not ws_ps Is Nothing Then rowmax = rowmax + (ws_ps.LastRowNum - 1)
-        If Not ws_mq Is Nothing Then rowmax = rowmax + (ws_mq.LastRowNum - 1)
-        If Not ws_dl Is Nothing Then rowmax = rowmax + (ws_dl.LastRowNum - 1)
-        If Not ws_dx Is Nothing Then rowmax = rowmax + (ws_dx.LastRowNum - 1)
-        If Not ws_gy Is Nothing Then rowmax = rowmax + (ws_gy.LastRowNum - 1)
+        If Not ws_gs Is Nothing Then rowmax = rowmax + ws_gs.LastRowNum
+        If Not ws_ps Is Nothing Then rowmax = rowmax + ws_ps.LastRowNum
+        If Not ws_mq Is Nothing Then rowmax = rowmax + ws_mq.LastRowNum
+        If Not ws_dl Is Nothing Then rowmax = rowmax + ws_dl.LastRowNum
+        If Not ws_dx Is Nothing Then rowmax = rowmax + ws_dx.LastRowNum
+        If Not ws_gy Is Nothing Then rowmax = rowmax + ws_gy.LastRowNum
         pm = New ProgressMeter
         ' A failure to start the meter is ignored and the import goes on.
         Try
@@ -757,9 +762,12 @@ Partial Public Class PipelineCommands
                     Dim v_date As String
                     v_date = ws_dl.GetRow(i).GetCell(12, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
                     Dim Voltage As String
-                    ' Voltage is read as text only, so a numeric voltage cell throws and the whole
-                    ' row is skipped.
-                    Voltage = ws_dl.GetRow(i).GetCell(13, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
+                    ' Voltage accepts a text or a numeric cell, and a numeric 10 is stored as "10kV".
+                    Try
+                        Voltage = ws_dl.GetRow(i).GetCell(13, MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim
+                    Catch
+                        Voltage = ws_dl.GetRow(i).GetCell(13, MissingCellPolicy.CREATE_NULL_AS_BLANK).NumericCellValue & "kV"
+                    End Try
                     mdate = "9999/12/31"
                     Try
                         mdate = ws_dl.GetRow(i).GetCell(14, MissingCellPolicy.CREATE_NULL_AS_BLANK).DateCellValue.Value.ToLongDateString
@@ -933,8 +941,8 @@ Partial Public Class PipelineCommands
             Next
         End If
         ' Replaces the sentinel with NULL in both tables. A genuine date of 31 December 9999 is
-        ' cleared too. These updates are outside any Try, so a failure here propagates to the
-        ' caller and the completion message is never shown.
+        ' cleared too. A failure here propagates to the caller after the connection is closed,
+        ' and the completion message is never shown.
         sql = "update point set MDate= null where MDate =CDate('9999/12/31')"
         myCommand = New OleDbCommand(sql, myConnection)
         myCommand.ExecuteNonQuery()
@@ -947,10 +955,12 @@ Partial Public Class PipelineCommands
         ' The message box is modal, so the meter is stopped only after the message is dismissed.
         MsgBox("完毕！")
         pm.Stop()
+        Finally
         Try
             myConnection.Close()
         Catch
 
+        End Try
         End Try
 
 

@@ -187,6 +187,12 @@ Public Class ImportDrawingTests
         Dim lines = Query(db, "select qdh || '-' || zdh || FlowDir as seg, S_Deep from Line order by ID")
         Assert.Equal({"J1-J2+", "J2-J1+", "J2-J3-", "R1-R2+", "R2-R1+"}, ColumnOf(lines, "seg"))
         Assert.Equal(-99.0, CDbl(lines.Rows(1)("S_Deep")))
+        ' The power sheet's voltage (column 13) typed as a number is stored in the kV form.
+        db = NewProject()
+        s.Clear()
+        s("电力") = New String()() {head, New String() {"L1", "L2", "供电局", "铜", "", "", "直埋", "", "", "", "", "0.8", "", "10", ""}}
+        Run("_gxsjdrj ", SurveyXls(s), "")
+        Assert.Equal({"10kV"}, ColumnOf(Query(db, "select Voltage from Line where qdh='L1'"), "Voltage"))
     End Sub
 
     <Fact>
