@@ -73,6 +73,7 @@ Partial Public Class PipelineCommands
             Try
                 oledberr.Open()
             Catch
+                oledbjj.Close()
                 Return
             End Try
 
@@ -96,7 +97,14 @@ Partial Public Class PipelineCommands
          "having count(gxbh)>1) order by type,Pxdh,ID"
         Dim gxjcda As New OleDbDataAdapter(ddstr1, oledbjj)
         Dim gxjcds As New DataSet
-        gxjcda.Fill(gxjcds)
+        Try
+            gxjcda.Fill(gxjcds)
+        Catch ex As System.Exception
+            MsgBox(ex.Message)
+            oledbjj.Close()
+            oledberr.Close()
+            Return
+        End Try
         Dim gxctm As Long = gxjcds.Tables(0).Rows.Count
         '检查控制点
         Dim ddstr2 As String
@@ -105,7 +113,14 @@ Partial Public Class PipelineCommands
         ddstr2 = "select * from zb where dh in (select dh from zb group by dh having count(dh)>1) order by DH,ID"
         Dim zdjcda As New OleDbDataAdapter(ddstr2, oledbjj)
         Dim zdjcds As New DataSet
-        zdjcda.Fill(zdjcds)
+        Try
+            zdjcda.Fill(zdjcds)
+        Catch ex As System.Exception
+            MsgBox(ex.Message)
+            oledbjj.Close()
+            oledberr.Close()
+            Return
+        End Try
         ctm = zdjcds.Tables(0).Rows.Count
         '检查管线点
         Dim ddstr3 As String
@@ -114,7 +129,14 @@ Partial Public Class PipelineCommands
 
         Dim gxdjcda As New OleDbDataAdapter(ddstr3, oledbjj)
         Dim gxdjcds As New DataSet
-        gxdjcda.Fill(gxdjcds)
+        Try
+            gxdjcda.Fill(gxdjcds)
+        Catch ex As System.Exception
+            MsgBox(ex.Message)
+            oledbjj.Close()
+            oledberr.Close()
+            Return
+        End Try
         Dim gxdctm As Long = gxdjcds.Tables(0).Rows.Count
         Dim pm As New ProgressMeter
         Try
@@ -144,7 +166,7 @@ Partial Public Class PipelineCommands
                     ' ys numbers entries continuously across all three sections. It is stored as
                     ' IID padded to three digits, so 7 becomes "007" and 1234 stays "1234".
                     ys = ys + 1
-                    PrintLine(1, ys & " 点号 " & dh & " -> " & zdh & " 管线记录重复")
+                    WriteCheckLog(ys & " 点号 " & dh & " -> " & zdh & " 管线记录重复")
                     Try
                         Dim istr As String = "管线记录重复数据"
                         Dim todbstr As String = "重复数据"
@@ -167,7 +189,7 @@ Partial Public Class PipelineCommands
                 For i As Integer = 0 To gxdctm - 1
                     dh = gxdjcds.Tables(0).Rows(i)("dh").ToString
                     ys = ys + 1
-                    PrintLine(1, ys & " 点号 " & dh & " 管线点记录重复")
+                    WriteCheckLog(ys & " 点号 " & dh & " 管线点记录重复")
                     Try
                         Dim istr As String = "管线点记录重复数据"
                         Dim todbstr As String = "重复数据"
@@ -209,7 +231,7 @@ Partial Public Class PipelineCommands
                         If Not IsDBNull(zdjcds.Tables(0).Rows(i)("h")) Then h = zdjcds.Tables(0).Rows(i)("h")
                         zbs = y & "," & x & "," & h
                         ys = ys + 1
-                        PrintLine(1, ys & " 点号 " & dh & " -> " & zbs & " 坐标重复点号")
+                        WriteCheckLog(ys & " 点号 " & dh & " -> " & zbs & " 坐标重复点号")
 
 
                     Catch ex As System.Exception
@@ -280,6 +302,11 @@ Partial Public Class PipelineCommands
             Try
                 PrintLine(1, "**********" + DateTime.Now.ToString + "*********")
                 FileClose(1)
+            Catch ex As System.Exception
+            End Try
+            Try
+                oledbjj.Close()
+                oledberr.Close()
             Catch ex As System.Exception
             End Try
             Try
