@@ -51,6 +51,7 @@ Partial Public Class PipelineCommands
             Try
                 Conn.Open()
             Catch
+                myconn.Close()
                 Exit Sub
             End Try
         End Try
@@ -67,7 +68,14 @@ Partial Public Class PipelineCommands
         sqlstr = "select * from line order by type,Pxdh,ID"
         myadapter = New OleDbDataAdapter(sqlstr, myconn)
         ds = New DataSet
-        myadapter.Fill(ds)
+        Try
+            myadapter.Fill(ds)
+        Catch ex As System.Exception
+            myconn.Close()
+            Conn.Close()
+            MsgBox(ex.Message)
+            Exit Sub
+        End Try
         RowCount = ds.Tables(0).Rows.Count()
         Dim aPm As New ProgressMeter()
         Try
@@ -88,7 +96,7 @@ Partial Public Class PipelineCommands
                 FileOpen(1, datamulu + "\" + "往返记录检查.txt", Microsoft.VisualBasic.OpenMode.Append)
                 PrintLine(1, "")
                 PrintLine(1, "**********" & System.DateTime.Now.ToString & "*********")
-            Catch ex As Exception
+            Catch ex As System.Exception
             End Try
             ' If the line table is empty, the loop is skipped and the log gets only the two
             ' timestamp banners.
@@ -111,7 +119,10 @@ Partial Public Class PipelineCommands
                         ' jdh counts only segments that were reported, so IIDs run 001, 002, ...
                         ' with no gaps.
                         jdh = jdh + 1
-                        PrintLine(1, jdh & " 点号 " & d1 & " -> " & d2 & " 少往返记录")
+                        Try
+                            PrintLine(1, jdh & " 点号 " & d1 & " -> " & d2 & " 少往返记录")
+                        Catch ex As System.Exception
+                        End Try
                         Dim Errtype1 As String = "往返记录"
                         Dim StrErr1 As String = "少往返记录"
                         str = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -153,7 +164,7 @@ Partial Public Class PipelineCommands
                 ' Runs even after an exception, so every run in the log is closed with a banner.
                 PrintLine(1, "**********" & System.DateTime.Now.ToString & "*********")
                 FileClose(1)
-            Catch ex As Exception
+            Catch ex As System.Exception
 
             End Try
 
@@ -229,6 +240,7 @@ Partial Public Class PipelineCommands
             Try
                 Conn.Open()
             Catch
+                myconn.Close()
                 Exit Sub
             End Try
         End Try
@@ -244,7 +256,14 @@ Partial Public Class PipelineCommands
         sqlstr1 = "SELECT * FROM Line AS a, line AS b WHERE a.qdh =b.zdh and a.zdh =b.qdh and a.FlowDir =b.FlowDir order by a.pxdh,a.id"
         myadapter = New OleDbDataAdapter(sqlstr1, myconn)
         ds = New DataSet
-        myadapter.Fill(ds)
+        Try
+            myadapter.Fill(ds)
+        Catch ex As System.Exception
+            myconn.Close()
+            Conn.Close()
+            MsgBox(ex.Message)
+            Exit Sub
+        End Try
         RowCount = ds.Tables(0).Rows.Count()
         Dim aPm As New ProgressMeter()
         Try
@@ -264,7 +283,7 @@ Partial Public Class PipelineCommands
                 FileOpen(1, datamulu + "\" + "记录对流检查.txt", Microsoft.VisualBasic.OpenMode.Append)
                 PrintLine(1, "")
                 PrintLine(1, "**********" & System.DateTime.Now.ToString & "*********")
-            Catch ex As Exception
+            Catch ex As System.Exception
             End Try
             For i As Integer = 0 To RowCount - 1
                 dl1 = ""
@@ -277,7 +296,10 @@ Partial Public Class PipelineCommands
                     ' Every row returned already breaks the rule, so each one is counted and
                     ' logged with no further test.
                     jdh = jdh + 1
-                    PrintLine(1, jdh & " 点号 " & d1 & " -> " & d2 & " 记录往返对流")
+                    Try
+                        PrintLine(1, jdh & " 点号 " & d1 & " -> " & d2 & " 记录往返对流")
+                    Catch ex As System.Exception
+                    End Try
                     Dim Errtype1 As String = "记录对流"
                     Dim StrErr1 As String = "往返记录对流"
                     str = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -311,7 +333,7 @@ Partial Public Class PipelineCommands
             Try
                 PrintLine(1, "**********" & System.DateTime.Now.ToString & "*********")
                 FileClose(1)
-            Catch ex As Exception
+            Catch ex As System.Exception
 
             End Try
 
