@@ -107,7 +107,7 @@ Partial Public Class PipelineCommands
             t = sub_cd_3.AddMenuItem(4, "编制管线信息编码", "_bzgxbm ")
             sub_cd_3.AddSeparator(5)
             ' This macro runs two commands in sequence.
-            t = sub_cd_3.AddMenuItem(6, "图形分幅整饰", "_gxff _gxffzs")
+            t = sub_cd_3.AddMenuItem(6, "图形分幅整饰", "_gxff _gxffzs ")
             t = sub_cd_3.AddMenuItem(7, "管线综合成果图", "_zscgtck ")
             t = sub_cd_3.AddMenuItem(8, "编制管线成果表", "_cgb ")
             sub_cd_3.AddSeparator(9)
@@ -333,6 +333,7 @@ Partial Public Class PipelineCommands
                 Try
                     conn1.Open()
                 Catch
+                    conn.Close()
                     Exit Sub
                 End Try
             End Try
@@ -360,7 +361,7 @@ Partial Public Class PipelineCommands
                     ProjectName = dt.Rows.Item(0).Item("Prj_Name").ToString
                     sunit = dt.Rows.Item(0).Item("TCUnit").ToString
                 End If
-            Catch ex As Autodesk.AutoCAD.Runtime.Exception
+            Catch ex As System.Exception
 
             End Try
             Try
@@ -454,6 +455,7 @@ Partial Public Class PipelineCommands
             Try
                 conn1.Open()
             Catch
+                conn.Close()
                 Exit Sub
             End Try
         End Try
