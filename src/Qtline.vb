@@ -291,20 +291,24 @@ Partial Public Class GXLine
                                             Try
                                                 conn1.Open()
                                             Catch ex1 As Exception
+                                                conn.Close()
                                                 Return
                                             End Try
                                         End Try
 
-                                        Me.Insert(conn, conn1, Prj_Name, Prj_No)
                                         Try
-                                            conn.Close()
-                                        Catch
+                                            Me.Insert(conn, conn1, Prj_Name, Prj_No)
+                                        Finally
+                                            Try
+                                                conn.Close()
+                                            Catch
 
-                                        End Try
-                                        Try
-                                            conn1.Close()
-                                        Catch
+                                            End Try
+                                            Try
+                                                conn1.Close()
+                                            Catch
 
+                                            End Try
                                         End Try
                                     End If
                                 End If
@@ -349,8 +353,8 @@ Partial Public Class GXLine
             str.Append("[Note] = ?,")
             args.Add(Note)
             str.Append("status = '" & status.ToString + "',")
-            str.Append("MDate = '" & MDate.ToLongDateString + "',")
-            str.Append("SDate = '" & SDate.ToLongDateString + "',")
+            str.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & MDate.ToLongDateString + "'") & ",")
+            str.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & SDate.ToLongDateString + "'") & ",")
             str.Append("Belong = ?,")
             args.Add(Belong)
             str.Append("SUnit = ?,")
@@ -399,8 +403,8 @@ Partial Public Class GXLine
             sql = "update Line set startx=" + startx.ToString + ",starty=" + starty.ToString + ",starth=" + starth.ToString + ",endx=" + endx.ToString + ",endy=" + endy.ToString + ",endh=" + endh.ToString + " where line.ID=" + _firstRecordId.ToString
             ocall = New OracleClient.OleDbCommand(sql, conn1)
             ocall.ExecuteNonQuery()
-            ' Any error while computing or writing the bottom and crown elevations is swallowed,
-            ' so the attribute and coordinate updates above still stand.
+            ' Any error while computing or writing the bottom and crown elevations is shown in a
+            ' message box; the attribute and coordinate updates above still stand.
             Try
                 If Type <> "" Then
                     Dim Pipesize As String = PSize
@@ -463,8 +467,8 @@ Partial Public Class GXLine
                     ocall = New OracleClient.OleDbCommand(sql, conn1)
                     ocall.ExecuteNonQuery()
                 End If
-            Catch
-
+            Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
             ' This rebuilds the update for the reverse record. Point codes, depths and coordinates
             ' are swapped, while Code and dalei are reused from the first pass.
@@ -490,8 +494,8 @@ Partial Public Class GXLine
             str.Append("[Note] = ?,")
             args.Add(Note)
             str.Append("status = '" & status.ToString + "',")
-            str.Append("MDate = '" & MDate.ToLongDateString + "',")
-            str.Append("SDate = '" & SDate.ToLongDateString + "',")
+            str.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & MDate.ToLongDateString + "'") & ",")
+            str.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & SDate.ToLongDateString + "'") & ",")
             str.Append("Belong = ?,")
             args.Add(Belong)
             str.Append("SUnit = ?,")

@@ -464,6 +464,17 @@ Public Class EditingToolsTests
         EdPress(PointSettings, "ToolStripButton2")
         Assert.Contains(EdEnts(), Function(e) EdDesc(e) = "2000,1060-2000,1100")
         Assert.Contains(EdEnts(), Function(e) EdDesc(e) = "2000,1040-2030,1040")
+        ' A water line copied the same way (no point numbers, like the drain copy): the second save edits each new row in its own direction.
+        Run("_sxcx ", EdLineFrom(2000, 1000))
+        EdPress(PointSettings, "ToolStripDropDownButton1")
+        ClickStatus = "起点Y"
+        Run("", "2060,1060")
+        ClickStatus = "终点Y"
+        Run("", "2060,1090")
+        EdPress(PointSettings, "ToolStripButton2")
+        EdGrid().终点X = 1100
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Equal({"+,1060,1100", "-,1100,1060"}, EdRows(db, "select FlowDir,startx,endx from Line where Type='JS' and qdh='' order by ID"))
     End Sub
 
     <Fact>
@@ -492,6 +503,7 @@ Public Class EditingToolsTests
         grid.SelectedObject.材质 = "PVC"
         EdPress(f, "ToolStripButton1")
         Assert.Equal({"JS2,JS1,PVC"}, EdRows(db, "select qdh,zdh,Material from Line where qdh='JS2' and zdh='JS1'"))
+        Assert.Equal({""}, EdRows(db, "select ifnull(MDate,'') || ifnull(SDate,'') from Line where qdh='JS2' and zdh='JS1'")) ' no dates were stored: none are made up
         EdPress(f, "ToolStripSplitButton1")
         grid.SelectedObject.终点预编点号 = "JS4"
         grid.SelectedObject.终点X = 1000
