@@ -232,21 +232,25 @@ Partial Public Class GXPoint
                 Try
                     conn2.Open()
                 Catch
+                    conn1.Close()
                     Exit Sub
                 End Try
             End Try
             ' Insert runs only after both the project database and the configuration database are
             ' open.
-            Insert(conn1, conn2, Prj_Name, Prj_No)
             Try
-                conn1.Close()
-            Catch
+                Insert(conn1, conn2, Prj_Name, Prj_No)
+            Finally
+                Try
+                    conn1.Close()
+                Catch
 
-            End Try
-            Try
-                conn2.Close()
-            Catch
+                End Try
+                Try
+                    conn2.Close()
+                Catch
 
+                End Try
             End Try
         End Sub
 
@@ -262,7 +266,7 @@ Partial Public Class GXPoint
         ''' <summary>
         ''' Writes the edited point back under its old code and carries the new code, height change
         ''' and coordinates into Line and ZB. Order matters: depth shifts by old code, then the
-        ''' Point row, then the Line renames, then coordinates by new code.
+        ''' Point row, then the Line and ZB renames, then coordinates by new code.
         ''' </summary>
         Public Sub Update(ByVal conn1 As System.Data.OleDb.OleDbConnection, ByVal conn2 As System.Data.OleDb.OleDbConnection)
             Dim cmd As OleDb.OleDbCommand
@@ -287,10 +291,9 @@ Partial Public Class GXPoint
             strSet.Append("Address = '" & SqlText(Me.Address) & "',")
             strSet.Append("Belong = '" & SqlText(Me.Belong) & "',")
             strSet.Append("SUnit = '" & SqlText(Me.SUnit) & "',")
-            ' Long date strings follow the current culture, so the database must parse dates in
-            ' that culture.
-            strSet.Append("MDate = '" & Me.MDate.ToLongDateString & "',")
-            strSet.Append("SDate = '" & Me.SDate.ToLongDateString & "',")
+            ' Dates keep their time of day and are written as invariant text.
+            strSet.Append("MDate = " & If(Me.MDate = Date.MinValue, "Null", "'" & Me.MDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'") & ",")
+            strSet.Append("SDate = " & If(Me.SDate = Date.MinValue, "Null", "'" & Me.SDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'") & ",")
             strSet.Append("status = '" & Me.status.ToString & "',")
             strSet.Append("PointPosition = '" & Me.PointPosition.ToString & "',")
             strSet.Append("Operator = '" & SqlText(If(Me.Operator, "")) & "',")
@@ -318,13 +321,13 @@ Partial Public Class GXPoint
             Dim X1, Y1 As Integer
             zbdm = ""
             Try
-                ' Map sheet code: X1 is (Y - 80000) rounded and integer-divided by 500, padded to
+                ' Map sheet code: X1 is (Y - 80000) divided by 500 and truncated, padded to
                 ' three digits; Y1 is (X - 8000) the same way, padded to two. Y = 81234.6 and X =
-                ' 9100.2 give 1235 \ 500 = 2 and 1100 \ 500 = 2, so "00202". Values below the
+                ' 9100.2 give 1234.6 / 500 -> 2 and 1100.2 / 500 -> 2, so "00202". Values below the
                 ' offsets truncate toward zero or carry a minus sign, and an overflow leaves
                 ' MapCode empty.
-                X1 = (Math.Round(Convert.ToDouble(_yCoordinate) - 80000) \ 500)
-                Y1 = (Math.Round(Convert.ToDouble(_xCoordinate) - 8000) \ 500)
+                X1 = Fix((Convert.ToDouble(_yCoordinate) - 80000) / 500)
+                Y1 = Fix((Convert.ToDouble(_xCoordinate) - 8000) / 500)
                 zbdm = X1.ToString("000") + Y1.ToString("00")
             Catch
             End Try
@@ -363,9 +366,9 @@ Partial Public Class GXPoint
             End If
             strSet.Append("Code = '" & SqlText(Code) & "'")
 
-            oldX = Convert.ToDouble(CurrentRow("X"))
-            oldY = Convert.ToDouble(CurrentRow("Y"))
-            oldH = Convert.ToDouble(CurrentRow("High"))
+            oldX = If(IsDBNull(CurrentRow("X")), 0.0, Convert.ToDouble(CurrentRow("X")))
+            oldY = If(IsDBNull(CurrentRow("Y")), 0.0, Convert.ToDouble(CurrentRow("Y")))
+            oldH = If(IsDBNull(CurrentRow("High")), 0.0, Convert.ToDouble(CurrentRow("High")))
             dh1 = CurrentRow("dh").ToString
             If Not _xCoordinate = oldX Or Not _yCoordinate = oldY Or Not High = oldH Then
                 changeZB = True
@@ -375,9 +378,9 @@ Partial Public Class GXPoint
                 Catch
                 End Try
             End If
-            ' Cz is old height minus new height and is added to bottom and crown depths of
-            ' attached lines: 10.50 changed to 10.20 gives 0.30.
-            Cz = oldH - High
+            ' Cz is new height minus old height and is added to bottom and crown elevations of
+            ' attached lines: 10.50 changed to 10.20 gives -0.30.
+            Cz = If(High <> 0, High - oldH, 0)
             '管线表管线和点表里原来的点号在Line表里如果在qdh位置，将高程和埋深一块修改
             sqlstr = "update line set startbottom= startbottom +  " & Cz & ",startcrow = startcrow  + " & Cz & " where qdh = '" & SqlText(dh1) & "'"
             cmd = New OleDb.OleDbCommand(sqlstr, conn1)
@@ -403,18 +406,33 @@ Partial Public Class GXPoint
             sqlstr = "update Line set Gxbh =qdh + zdh where qdh = '" & SqlText(Me._pointCode) & "' or zdh = '" & SqlText(Me._pointCode) & "'"
             cmd = New OleDb.OleDbCommand(sqlstr, conn1)
             cmd.ExecuteNonQuery()
+            sqlstr = "update ZB set DH ='" & SqlText(Me._pointCode) & "' where DH = '" & SqlText(dh1) & "'"
+            cmd = New OleDb.OleDbCommand(sqlstr, conn1)
+            cmd.ExecuteNonQuery()
             '修改坐标的点号，坐标和zbdm
             If changeZB Then
-                sqlstr = "update ZB set X=" & _xCoordinate & ",Y=" & _yCoordinate & ",H=" & High & ",tfbh=" & zbdm & " where DH='" & SqlText(_pointCode) & "'"
+                ' A zero coordinate or height keeps the stored value, as in the Point row.
+                Dim nx As Double = If(_xCoordinate <> 0, _xCoordinate, oldX)
+                Dim ny As Double = If(_yCoordinate <> 0, _yCoordinate, oldY)
+                Dim nh As Double = If(High <> 0, High, oldH)
+                sqlstr = "update ZB set X=" & nx & ",Y=" & ny & ",H=" & nh & ",tfbh='" & zbdm & "' where DH='" & SqlText(_pointCode) & "'"
                 cmd = New OleDb.OleDbCommand(sqlstr, conn1)
                 cmd.ExecuteNonQuery()
-                sqlstr = "update Line set startx=" & _xCoordinate & ",starty=" & _yCoordinate & ",starth=" & High & " where qdh='" & SqlText(_pointCode) & "'"
+                sqlstr = "update Line set startx=" & nx & ",starty=" & ny & ",starth=" & nh & " where qdh='" & SqlText(_pointCode) & "'"
 
                 cmd = New OleDb.OleDbCommand(sqlstr, conn1)
                 cmd.ExecuteNonQuery()
-                sqlstr = "update Line set endx=" & _xCoordinate & ",endy=" & _yCoordinate & ",endh=" & High & " where zdh='" & SqlText(_pointCode) & "'"
+                sqlstr = "update Line set endx=" & nx & ",endy=" & ny & ",endh=" & nh & " where zdh='" & SqlText(_pointCode) & "'"
                 cmd = New OleDb.OleDbCommand(sqlstr, conn1)
                 cmd.ExecuteNonQuery()
+            End If
+            ' The saved row is read back, so a later Update compares against it and finds it by
+            ' its new code.
+            Dim xltable As New DataTable()
+            Dim ada As New OleDb.OleDbDataAdapter("select * from Point where dh = '" & SqlText(_pointCode) & "'", conn1)
+            ada.Fill(xltable)
+            If xltable.Rows.Count > 0 Then
+                CurrentRow = xltable.Rows(0)
             End If
 
         End Sub
@@ -492,8 +510,8 @@ Partial Public Class GXPoint
             Try
                 ' Same map sheet derivation as in Update; both must stay identical so inserted and
                 ' updated points get the same code.
-                X1 = (Math.Round(Convert.ToDouble(_yCoordinate) - 80000) \ 500)
-                Y1 = (Math.Round(Convert.ToDouble(_xCoordinate) - 8000) \ 500)
+                X1 = Fix((Convert.ToDouble(_yCoordinate) - 80000) / 500)
+                Y1 = Fix((Convert.ToDouble(_xCoordinate) - 8000) / 500)
                 zbdm = X1.ToString("000") + Y1.ToString("00")
             Catch
             End Try
@@ -556,6 +574,7 @@ Partial Public Class GXPoint
             sqlstr = "select * from Point where dh = '" & SqlText(_pointCode) & "'"
             xltable = New DataTable()
             Dim ada As New OleDb.OleDbDataAdapter(sqlstr, conn1)
+            ada.Fill(xltable)
             If xltable.Rows.Count > 0 Then
                 CurrentRow = xltable.Rows(0)
             End If
