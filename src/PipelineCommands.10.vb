@@ -92,7 +92,7 @@ Partial Public Class PipelineCommands
                 FileOpen(1, datamulu & "\排水倒流检查.txt", Microsoft.VisualBasic.OpenMode.Append, OpenAccess.Default, OpenShare.Default, -1)
                 PrintLine(1, "")
                 PrintLine(1, "**********" + System.DateTime.Now.ToString + "*********")
-            Catch ex As Exception
+            Catch ex As System.Exception
             End Try
             For i As Integer = 0 To rowcount - 1
                 Try
@@ -105,7 +105,7 @@ Partial Public Class PipelineCommands
                     ' k counts only rows that got this far, so the numbers stay consecutive. IID
                     ' pads it to three digits, for example 7 becomes "007".
                     k = k + 1
-                    PrintLine(1, CStr(k) & " 点号 " & qdh & "/" & Format(tanz, "0.00") & " -> " & zdh & "/" & Format(tanz1, "0.00") & " 倒流 " & Format(tanz1 - tanz, "0.00") & " m")
+                    WriteCheckLog(CStr(k) & " 点号 " & qdh & "/" & Format(tanz, "0.00") & " -> " & zdh & "/" & Format(tanz1, "0.00") & " 倒流 " & Format(tanz1 - tanz, "0.00") & " m")
                     Dim errstyle = "排水倒流" '错误类型
                     Dim strerr = "排水倒流 " & Format(tanz, "0.00") & "->" & Format(tanz1, "0.00") & "倒流" & Format(tanz1 - tanz, "0.00") & "m"
                     ' OleDb binds ? markers by position, not by name, so the parameters must be
@@ -145,7 +145,7 @@ Partial Public Class PipelineCommands
             Try
                 PrintLine(1, "**********" + System.DateTime.Now.ToString + "*********")
                 FileClose(1)
-            Catch ex As Exception
+            Catch ex As System.Exception
 
             End Try
             Try
@@ -251,7 +251,7 @@ Partial Public Class PipelineCommands
                 FileOpen(1, datamulu & "\管线点间距检查.txt", Microsoft.VisualBasic.OpenMode.Append, OpenAccess.Default, OpenShare.Default, -1)
                 PrintLine(1, "")
                 PrintLine(1, "*******************" + System.DateTime.Now.ToString + "******************")
-            Catch ex As Exception
+            Catch ex As System.Exception
             End Try
             For i As Integer = 0 To rowcount - 1
                 Try
@@ -260,7 +260,7 @@ Partial Public Class PipelineCommands
                     linelen = myDS.Tables(0).Rows(i)("PipeLength")
                     k = k + 1
                     ' The length is shown to one decimal, for example 52.37 becomes 52.4.
-                    PrintLine(1, CStr(k) & " 点号 " & qdh & " -> " & zdh & " 长度 " & Format(linelen, "0.0") & " m 管线点间距超长")
+                    WriteCheckLog(CStr(k) & " 点号 " & qdh & " -> " & zdh & " 长度 " & Format(linelen, "0.0") & " m 管线点间距超长")
 
                     Dim errstyle = "管线点间距" '错误类型
                     Dim strerr = "长度" & Format(linelen, "0.0") & "m管线点间距超长"
@@ -295,7 +295,7 @@ Partial Public Class PipelineCommands
             Try
                 PrintLine(1, "*******************" + System.DateTime.Now.ToString + "******************")
                 FileClose(1)
-            Catch ex As Exception
+            Catch ex As System.Exception
 
             End Try
             Try
