@@ -121,8 +121,8 @@ Partial Public Class PipelineCommands
         Try
             Try
                 ' File number 1 is opened in append mode, so each run adds a block between two
-                ' timestamp banners. If the open fails, every later PrintLine throws inside its
-                ' check's Try, and the err insert that follows it is skipped too.
+                ' timestamp banners. If the open fails, the findings are still stored in err;
+                ' WriteCheckLog just skips their log lines.
                 FileOpen(1, datamulu + "\管线规范性检查.txt", Microsoft.VisualBasic.OpenMode.Append)
                 PrintLine(1, "")
                 PrintLine(1, "**********" + Date.Now.ToString + "*********")
@@ -154,7 +154,7 @@ Partial Public Class PipelineCommands
                         ' No matching row in the reference table means the value is nonstandard.
                         If myds2h.Tables(0).Rows.Count = 0 Then
                             mycount2 = mycount2 + 1
-                            PrintLine(1, mycount2 & " 点号 " & dh & " -> " & dh22 & " 管线埋设方式不规范： " & Emmbed)
+                            WriteCheckLog(mycount2 & " 点号 " & dh & " -> " & dh22 & " 管线埋设方式不规范： " & Emmbed)
                             Dim IType As String = "数据规范性"
                             Dim STRERR As String = "管线埋设方式不规范：" + Emmbed
                             strSql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -186,7 +186,7 @@ Partial Public Class PipelineCommands
                         mydatasource.Fill(myds2h)
                         If myds2h.Tables(0).Rows.Count = 0 Then
                             mycount2 = mycount2 + 1
-                            PrintLine(1, mycount2 & " 点号 " & dh & " -> " & dh22 & " 管线材质不规范： " & Material)
+                            WriteCheckLog(mycount2 & " 点号 " & dh & " -> " & dh22 & " 管线材质不规范： " & Material)
                             Dim IType As String = "数据规范性"
                             Dim STRERR As String = " 管线材质不规范：" + Material
                             strSql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -211,7 +211,7 @@ Partial Public Class PipelineCommands
                         ' is flagged as well.
                         If Voltage <> "0.22kV" And Voltage <> "0.38kV" And Voltage <> "10kV" And Voltage <> "110kV" And Voltage <> "220kV" And Voltage <> "500kV" And Voltage <> "0kV" Then
                             mycount2 = mycount2 + 1
-                            PrintLine(1, mycount2 & " 点号 " & dh & " -> " & dh22 & " 管线电压不规范：" & Voltage)
+                            WriteCheckLog(mycount2 & " 点号 " & dh & " -> " & dh22 & " 管线电压不规范：" & Voltage)
                             ' Voltage findings use their own error type, separate from the
                             ' reference-table checks.
                             Dim IType As String = "电压规范性"
@@ -257,7 +257,7 @@ Partial Public Class PipelineCommands
                         mydatasource.Fill(myds2h)
                         If myds2h.Tables(0).Rows.Count = 0 Then
                             mycount2 = mycount2 + 1
-                            PrintLine(1, mycount2 & " 点号 " & dh & " 井盖形状不规范： " & WellShape)
+                            WriteCheckLog(mycount2 & " 点号 " & dh & " 井盖形状不规范： " & WellShape)
                             Dim IType As String = "数据规范性"
                             Dim STRERR As String = "井盖形状不规范：" + WellShape
                             strSql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -283,7 +283,7 @@ Partial Public Class PipelineCommands
                         mydatasource.Fill(myds2h)
                         If myds2h.Tables(0).Rows.Count = 0 Then
                             mycount2 = mycount2 + 1
-                            PrintLine(1, mycount2 & " 点号 " & dh & " 井盖材质不规范： " & WellMaterial)
+                            WriteCheckLog(mycount2 & " 点号 " & dh & " 井盖材质不规范： " & WellMaterial)
                             Dim IType As String = "数据规范性"
                             Dim STRERR As String = "井盖材质不规范：" + WellMaterial
                             strSql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -312,7 +312,7 @@ Partial Public Class PipelineCommands
                         mydatasource.Fill(myds2h)
                         If myds2h.Tables(0).Rows.Count = 0 Then
                             mycount2 = mycount2 + 1
-                            PrintLine(1, mycount2 & " 点号 " & dh & " 点特征不规范： " & Feature)
+                            WriteCheckLog(mycount2 & " 点号 " & dh & " 点特征不规范： " & Feature)
                             Dim IType As String = "数据规范性"
                             Dim STRERR As String = "点特征不规范：" + Feature
                             strSql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
@@ -339,7 +339,7 @@ Partial Public Class PipelineCommands
                         mydatasource.Fill(myds2h)
                         If myds2h.Tables(0).Rows.Count = 0 Then
                             mycount2 = mycount2 + 1
-                            PrintLine(1, mycount2 & " 点号 " & dh & " 附属物不规范： " & Subsid)
+                            WriteCheckLog(mycount2 & " 点号 " & dh & " 附属物不规范： " & Subsid)
                             Dim IType As String = "数据规范性"
                             Dim STRERR As String = "附属物不规范：" + Subsid
                             strSql = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
