@@ -341,7 +341,7 @@ Partial Public Class PipelineCommands
 
 
         Catch ex As Exception
-
+            Exit Sub
 
         End Try
         System.Windows.Forms.Application.DoEvents()
