@@ -188,9 +188,8 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
                         zdh = zdtjdt.Rows(j)("dh").ToString
                         zdh2 = zdh
                         ' Drops a one-character suffix after an underscore, e.g. "J12_1"
-                        ' becomes "J12". A dh shorter than two characters throws here, which
-                        ' ends the export through the outer Catch.
-                        If zdh.Substring(zdh.Length - 2, 1) = "_" Then
+                        ' becomes "J12". A dh shorter than two characters is kept as it is.
+                        If zdh.Length >= 2 AndAlso zdh.Substring(zdh.Length - 2, 1) = "_" Then
                             zdh2 = zdh.Substring(0, zdh.Length - 2)
                         End If
                         ' Counts the rows written for this point, so only its first row,
@@ -255,7 +254,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
 
                             zdh3 = linedt.Rows(jj)("zdh").ToString
                             qdh = zdh3
-                            If zdh3.Substring(zdh3.Length - 2, 1) = "_" Then
+                            If zdh3.Length >= 2 AndAlso zdh3.Substring(zdh3.Length - 2, 1) = "_" Then
                                 qdh = zdh3.Substring(0, zdh3.Length - 2)
                             End If
                             row.Cells(1).SetCellValue(qdh)
@@ -286,9 +285,9 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
 
                             ' Elevation at this point's end: ground height minus the line's
                             ' depth there. Example: High 45.68 and S_Deep 1.20 give 44.48.
-                            ' When High is missing or zero, dbgddb stays 0 and the value is
-                            ' minus the depth. It is still written unless the depth is also 0.
+                            ' A null or non-numeric High or depth leaves the elevation blank.
                             Dim zdmgd As Double = Round(dbgddb, 2) - Round(sdgd, 2)
+                            If Not IsNumeric(zdtjdt.Rows(j)("High")) Or Not IsNumeric(linedt.Rows(jj)("S_Deep")) Then zdmgd = 0
                             ' Water, gas, industrial, and power or telecom lines outside the
                             ' listed trench types go to column 10. Sewer, rain, and power or
                             ' telecom trenches go to column 11. A zero result is left blank.
@@ -484,7 +483,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
 
                             zdh3 = linedt.Rows(k2)("qdh").ToString
                             qdh = zdh3
-                            If zdh3.Substring(zdh3.Length - 2, 1) = "_" Then
+                            If zdh3.Length >= 2 AndAlso zdh3.Substring(zdh3.Length - 2, 1) = "_" Then
                                 qdh = zdh3.Substring(0, zdh3.Length - 2)
                             End If
                             '-- 起点号
@@ -506,6 +505,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
                             Catch
                             End Try
                             Dim zdmgd As Double = Round(dbgddb, 2) - Round(egd, 2)
+                            If Not IsNumeric(zdtjdt.Rows(j)("High")) Or Not IsNumeric(linedt.Rows(k2)("E_Deep")) Then zdmgd = 0
                             If i = 0 Then  '给水
                                 Try
                                     If zdmgd <> 0 Then
@@ -706,10 +706,9 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
                 ' Page range for each kept sheet, numbered on from the previous sheet.
                 ' Example: a 50-row block gives fzs2 = 1 and pages 1-2, and a following 25-row
                 ' block gives pages 3-3. A sheet with points but no lines has a 0-row block,
-                ' so its end is one below its start, as in 第3-2页, and the next sheet starts at
-                ' that same page.
+                ' which still takes one page.
                 fz2 = psxdic.ElementAt(i).Value - 3
-                fzs2 = (fz2 \ 25) - 1
+                fzs2 = Math.Max((fz2 \ 25) - 1, 0)
                 yStartxh2 = startxh + 1
                 yendxh2 = yStartxh2 + fzs2
 

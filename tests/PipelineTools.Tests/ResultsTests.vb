@@ -130,9 +130,12 @@ Public Class ResultsTests
     <Fact>
     Public Sub CgbCountyTablesTakeTheOwnerFromAPointThatHasOne()
         Dim dir = Path.GetDirectoryName(ResultsProject())
+        ' A point without a ground elevation gets no pipe elevation.
+        Exec(SurveyDbPath, "update Point set High=null where DH='JS1'")
         SummaryExportPath = Path.Combine(dir, "总成果表.xls")
         Dim o = Run("_cgb ", CgbAnswers(dir, "zcgb fcgb xccgb xcdlcgb ", "ButtonOK"))
         Assert.Contains("[MsgBox] 导出详查分幅成果表完毕", o)
+        Assert.Equal("0=JS1|1=JS2|2=直埋|3=PE|4=DN100|5=直线点|7=100.00|8=200.00|12=1.20|16=" & New Date(2020, 5, 6).ToShortDateString(), RowText(ReadBook(SummaryExportPath).GetSheet("给水"), 3))
         ' GD1 (first in order) has owner 无; the sheet shows GD2's E01.
         Assert.Equal("0=测区：测区A|9=权属单位：E01|15=调查日期：", RowText(ReadBook(SummaryExportPath).GetSheet("电力"), 0))
         Assert.Equal("0=测区：测区A|7=图幅号：01206|9=权属单位：R01|15=调查日期：", RowText(ReadBook(Path.Combine(dir, "01206.xls")).GetSheet("雨水"), 0))
