@@ -146,9 +146,8 @@ Partial Public Class PipelineCommands
                     Dim dh As String = Dt_kc.Rows(k6)("dh").ToString
                     Dim dhmc As String = dh
                     ' Drops a two-character "_x" suffix from the point name, so "J12_1" is shown
-                    ' as "J12". A name shorter than 2 characters makes Substring throw, which ends
-                    ' the remaining export through the outer Catch.
-                    If dh.Substring(dh.Length - 2, 1) = "_" Then
+                    ' as "J12". A name shorter than 2 characters is kept as it is.
+                    If dh.Length >= 2 AndAlso dh.Substring(dh.Length - 2, 1) = "_" Then
                         dhmc = dh.Substring(0, dh.Length - 2)
                     End If
                     ' Counts rows written for this point across both the start and end lists, so
@@ -215,7 +214,7 @@ Partial Public Class PipelineCommands
 
                         Dim zdh As String = dt3.Rows(k8)("zdh").ToString
                         Dim zdhmc As String = zdh
-                        If zdh.Substring(zdh.Length - 2, 1) = "_" Then
+                        If zdh.Length >= 2 AndAlso zdh.Substring(zdh.Length - 2, 1) = "_" Then
                             zdhmc = zdh.Substring(0, zdh.Length - 2)
                         End If
                         currentRow.Cells(1).SetCellValue(zdhmc)
@@ -236,9 +235,10 @@ Partial Public Class PipelineCommands
                         Catch
                         End Try
                         ' Elevation minus depth, each rounded to two places by Round. For example,
-                        ' High 12.347 and depth 1.204 give 12.35 - 1.20 = 11.15. A missing depth
-                        ' leaves mzs at 0, so the result is the rounded elevation alone.
+                        ' High 12.347 and depth 1.204 give 12.35 - 1.20 = 11.15. A null or
+                        ' non-numeric High or depth leaves the result blank.
                         Dim gzmgx As Double = Round(Sbmgd, 2) - Round(mzs, 2)
+                        If Not IsNumeric(Dt_kc.Rows(k6)("High")) Or Not IsNumeric(dt3.Rows(k8)("S_Deep")) Then gzmgx = 0
                         ' The type index picks the elevation column: 10 for types 1-3, 14-16 and
                         ' 28-32, and 11 for types 4-7. Types 8-13 and 17-27 use 11 only when EmBed
                         ' is one of the six channel kinds, otherwise 10. Types 33 and 34 fill
@@ -429,7 +429,7 @@ Partial Public Class PipelineCommands
                         End Try
                         Dim qdh As String = dt3.Rows(k9)("qdh").ToString
                         Dim qdhm As String = qdh
-                        If qdh.Substring(qdh.Length - 2, 1) = "_" Then
+                        If qdh.Length >= 2 AndAlso qdh.Substring(qdh.Length - 2, 1) = "_" Then
                             qdhm = qdh.Substring(0, qdh.Length - 2)
                         End If
                         currentRow.Cells(1).SetCellValue(qdhm)
@@ -448,6 +448,7 @@ Partial Public Class PipelineCommands
                         Catch
                         End Try
                         Dim gzmgx As Double = Round(Smgd, 2) - Round(mzs, 2)
+                        If Not IsNumeric(Dt_kc.Rows(k6)("High")) Or Not IsNumeric(dt3.Rows(k9)("E_Deep")) Then gzmgx = 0
                         If i = 1 Or i = 2 Or i = 3 Then
                             Try
                                 If gzmgx <> 0 Then
@@ -643,9 +644,9 @@ t:              ''跳出
                 ' Page range for the contents sheet. jsym is the padded data-row count and qsym is
                 ' pages minus one. A stored value of 78 gives jsym 75 and qsym 2, so the first
                 ' type covers pages 1-3 and the next starts at 4. A type sheet with no data rows
-                ' gives qsym -1, so its range ends one page before it starts.
+                ' still takes one page.
                 Dim jsym As Integer = dihao1.ElementAt(j2).Value - 3
-                Dim qsym As Integer = jsym \ 25 - 1
+                Dim qsym As Integer = Math.Max(jsym \ 25 - 1, 0)
                 Dim sym As Integer = dihao2 + 1
                 Dim eym As Integer = dihao2 + 1 + qsym
                 Dim gzmc As String = dihao1.ElementAt(j2).Key
