@@ -692,9 +692,9 @@ Public Property 是否按规划() As String
             ' because it opens and closes the connection itself.
             cmd.ExecuteNonQuery()
 
-            ' The new record is found again by its start and end hole numbers, and the first
-            ' matching row is kept as this line's record.
-            sql = "select * from Line where qdh = ? and zdh = ?"
+            ' The new record is found again by its start and end hole numbers, and the matching
+            ' row with the highest ID is kept as this line's record.
+            sql = "select * from Line where qdh = ? and zdh = ? order by ID desc"
             Dim da As New OleDb.OleDbDataAdapter(sql, conn1)
             da.SelectCommand.Parameters.AddWithValue("?", If(StartHoleNo, ""))
             da.SelectCommand.Parameters.AddWithValue("?", If(EndHoleNo, ""))
