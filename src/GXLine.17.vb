@@ -31,8 +31,8 @@ Partial Public Class GXLine
             str.Append("[Note] = '" & Note & "',")
             str.Append("status = '" & status.ToString & "',")
             str.Append("Pressure = '" & Pressure & "',")
-            str.Append("MDate = '" & MDate.ToLongDateString & "',")
-            str.Append("SDate = '" & SDate.ToLongDateString & "',")
+            str.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & MDate.ToLongDateString & "'") & ",")
+            str.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & SDate.ToLongDateString & "'") & ",")
             str.Append("Belong = '" & Belong & "',")
             str.Append("SUnit = '" & SUnit & "',")
             str.Append("Operator = '" & [Operator] & "',")
@@ -105,6 +105,7 @@ Partial Public Class GXLine
                     cmd.ExecuteNonQuery()
                 End If
             Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
             str = New Text.StringBuilder
             str.Append("Type = '" & Type & "',")
@@ -120,8 +121,8 @@ Partial Public Class GXLine
             str.Append("[Note] = '" & Note & "',")
             str.Append("status = '" & status.ToString & "',")
             str.Append("Pressure = '" & Pressure & "',")
-            str.Append("MDate = '" & MDate.ToLongDateString & "',")
-            str.Append("SDate = '" & SDate.ToLongDateString & "',")
+            str.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & MDate.ToLongDateString & "'") & ",")
+            str.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & SDate.ToLongDateString & "'") & ",")
             str.Append("Belong = '" & Belong & "',")
             str.Append("SUnit = '" & SUnit & "',")
             str.Append("Operator = '" & [Operator] & "',")
@@ -176,8 +177,8 @@ Partial Public Class GXLine
             str.Append("[Note] = '" & Note & "',")
             str.Append("status = '" & status.ToString & "',")
             str.Append("Pressure = '" & Pressure & "',")
-            str.Append("MDate = '" & MDate.ToLongDateString & "',")
-            str.Append("SDate = '" & SDate.ToLongDateString & "',")
+            str.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & MDate.ToLongDateString & "'") & ",")
+            str.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & SDate.ToLongDateString & "'") & ",")
             str.Append("Belong = '" & Belong & "',")
             str.Append("SUnit = '" & SUnit & "',")
             str.Append("Operator = '" & [Operator] & "',")
@@ -250,6 +251,7 @@ Partial Public Class GXLine
                 End If
 
             Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
 
 
@@ -404,7 +406,7 @@ Partial Public Class GXLine
             sql = "insert into Line(" & str2.ToString & ") values(" & str.ToString & ")"
             cmd = New OleDbCommand(sql, conn1)
             cmd.ExecuteNonQuery()
-            sql = "select * from Line where qdh = ? and zdh = ?"
+            sql = "select * from Line where qdh = ? and zdh = ? and FlowDir = '+' order by ID desc"
             ldt = New System.Data.DataTable
             lda = New OleDbDataAdapter(sql, conn1)
             lda.SelectCommand.Parameters.AddWithValue("@qdh", If(_startNodeId, ""))
@@ -415,7 +417,7 @@ Partial Public Class GXLine
                 _firstRecordId = Row(0)
             End If
 
-            sql = "select * from Line where qdh = ? and zdh = ?"
+            sql = "select * from Line where qdh = ? and zdh = ? and FlowDir = '-' order by ID desc"
             ldt = New System.Data.DataTable
             lda = New OleDbDataAdapter(sql, conn1)
             lda.SelectCommand.Parameters.AddWithValue("@qdh", If(_endNodeId, ""))
