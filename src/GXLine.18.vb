@@ -223,9 +223,9 @@ Partial Public Class GXLine
             Next
             comm.ExecuteNonQuery()
             ' The row just inserted is read back by start and end node id to get its record
-            ' id. If several rows share these ids, the first one returned is kept. If none is
-            ' found, Row and _firstRecordId keep their earlier values.
-            sql = "select * from Line where qdh = ? and zdh = ?"
+            ' id. If several rows share these ids, the one with the highest ID is kept. If none
+            ' is found, Row and _firstRecordId keep their earlier values.
+            sql = "select * from Line where qdh = ? and zdh = ? order by ID desc"
             dt = New DataTable
             da = New OleDbDataAdapter(sql, conn1)
             da.SelectCommand.Parameters.AddWithValue("@qdh", If(_startNodeId, ""))
