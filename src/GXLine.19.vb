@@ -46,8 +46,8 @@ Partial Public Class GXLine
             ' changes the text that is written.
             buildercolumn.Append("status = '" & Me.status.ToString & "',")
             ' ToLongDateString follows the current culture and drops the time of day.
-            buildercolumn.Append("MDate = '" & Me.MDate.ToLongDateString & "',")
-            buildercolumn.Append("SDate = '" & Me.SDate.ToLongDateString & "',")
+            buildercolumn.Append("MDate = " & If(Me.MDate = Date.MinValue, "Null", "'" & Me.MDate.ToLongDateString & "'") & ",")
+            buildercolumn.Append("SDate = " & If(Me.SDate = Date.MinValue, "Null", "'" & Me.SDate.ToLongDateString & "'") & ",")
             buildercolumn.Append("Belong = '" & SqlText(Me.Belong) & "',")
             buildercolumn.Append("SUnit = '" & SqlText(Me.SUnit) & "',")
             buildercolumn.Append("Operator = '" & SqlText(Me.Operator) & "',")
@@ -87,9 +87,9 @@ Partial Public Class GXLine
             '更新底部标高
             Try
                 ' This step runs only when Type is set. Any conversion failure, such as
-                ' non-numeric PSize or a lowercase "x", ends the step before the update. The four
-                ' elevation columns then keep their old values, while the earlier attribute and
-                ' coordinate updates stay written.
+                ' non-numeric PSize or a lowercase "x", ends the step before the update and is
+                ' shown in a message box. The four elevation columns then keep their old values,
+                ' while the earlier attribute and coordinate updates stay written.
                 If Not Me.Type = "" Then
                     Dim pipeSize, pSize1, EmBed As String
                     Dim startbottom, endbottom As String
@@ -157,7 +157,8 @@ Partial Public Class GXLine
                     cmd = New OleDbCommand(sqlstr, conn1)
                     cmd.ExecuteNonQuery()
                 End If
-            Catch
+            Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
 
             ' The key update needs both point ids longer than 6 characters. Lno = Type + Prj_No of
@@ -342,9 +343,9 @@ Partial Public Class GXLine
             cmd.ExecuteNonQuery()
 
             Dim sqlstr1 As String
-            ' With several rows sharing this qdh/zdh pair, the first row the query returns is
-            ' taken, since there is no ORDER BY.
-            sqlstr1 = "select * from Line where qdh = '" & SqlText(_startPointCode) & "' and zdh = '" + SqlText(_endPointCode) + "'"
+            ' With several rows sharing this qdh/zdh pair and Flowdir, the one with the highest ID
+            ' is taken.
+            sqlstr1 = "select * from Line where qdh = '" & SqlText(_startPointCode) & "' and zdh = '" + SqlText(_endPointCode) + "' and FlowDir = '+' order by ID desc"
             Dim dt1 As New System.Data.DataTable
             Dim da1 As New OleDbDataAdapter(sqlstr1, conn1)
             da1.Fill(dt1)
@@ -356,7 +357,7 @@ Partial Public Class GXLine
                 _firstRecordId = Row(0)
 
             End If
-            sqlstr1 = "select * from Line where qdh = '" + SqlText(_endPointCode) + "' and zdh = '" + SqlText(_startPointCode) + "'"
+            sqlstr1 = "select * from Line where qdh = '" + SqlText(_endPointCode) + "' and zdh = '" + SqlText(_startPointCode) + "' and FlowDir = '-' order by ID desc"
             dt1 = New System.Data.DataTable
             da1 = New OleDbDataAdapter(sqlstr1, conn1)
             da1.Fill(dt1)
@@ -516,7 +517,7 @@ Partial Public Class GXLine
             cmd.ExecuteNonQuery()
 
             Dim sqlstr1 As String
-            sqlstr1 = "select * from Line where qdh = '" & SqlText(_startPointCode) & "' and zdh = '" + SqlText(_endPointCode) + "'"
+            sqlstr1 = "select * from Line where qdh = '" & SqlText(_startPointCode) & "' and zdh = '" + SqlText(_endPointCode) + "' order by ID desc"
             Dim dt1 As New System.Data.DataTable
             Dim da1 As New OleDbDataAdapter(sqlstr1, conn1)
             da1.Fill(dt1)
