@@ -98,8 +98,8 @@ Partial Public Class GXLine
             ' name, not as 1 to 4.
             sql.Append("status = '" & status.ToString & "',")
             ' Only the long date text is stored; the time of day is dropped.
-            sql.Append("MDate = '" & MDate.ToLongDateString & "',")
-            sql.Append("SDate = '" & SDate.ToLongDateString & "',")
+            sql.Append("MDate = " & If(MDate = Date.MinValue, "Null", "'" & MDate.ToLongDateString & "'") & ",")
+            sql.Append("SDate = " & If(SDate = Date.MinValue, "Null", "'" & SDate.ToLongDateString & "'") & ",")
             sql.Append("Belong = " & SqlText(values, Belong) & ",")
             sql.Append("SUnit = " & SqlText(values, SUnit) & ",")
             sql.Append("Operator = " & SqlText(values, [Operator]) & ",")
@@ -143,7 +143,8 @@ Partial Public Class GXLine
             '添加开始和结束的管块深度，注意判断是否是管沟
             Dim b1 As Boolean = startx > 0 And starty > 0 And endx > 0 And endy > 0
             ' Any conversion failure in this block (blank size part, "X" in lower case or first,
-            ' units inside PSize) is swallowed, and only the bottom/crown update is skipped.
+            ' units inside PSize) is shown in a message box, and only the bottom/crown update is
+            ' skipped.
             Try
                 ' A blank or Nothing type skips the elevation step.
                 If Type <> "" Then
@@ -213,7 +214,8 @@ Partial Public Class GXLine
                     odcommand = New OleDbCommand(sqlupdate, conn1)
                     odcommand.ExecuteNonQuery()
                 End If
-            Catch
+            Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
             ' Lno is rebuilt only when both connecting point numbers are longer than six
             ' characters; shorter or missing ones leave the stored Lno as it is.
@@ -412,10 +414,10 @@ Partial Public Class GXLine
             AddSqlValues(odcommand, values2)
             odcommand.ExecuteNonQuery()
 
-            ' IDs are read back by their codes. If several rows share them, the first returned is
-            ' taken; if none is found, the previous ID stays.
+            ' IDs are read back by their codes and Flowdir. If several rows share them, the one
+            ' with the highest ID is taken; if none is found, the previous ID stays.
             keyValues = New List(Of String)
-            sqlselect = "select * from Line where qdh = " & SqlText(keyValues, StartPreCode) & " and zdh = " & SqlText(keyValues, EndPreCode)
+            sqlselect = "select * from Line where qdh = " & SqlText(keyValues, StartPreCode) & " and zdh = " & SqlText(keyValues, EndPreCode) & " and FlowDir = '+' order by ID desc"
             myTable = New DataTable
             myAdapter = New OleDbDataAdapter(sqlselect, conn1)
             AddSqlValues(myAdapter.SelectCommand, keyValues)
@@ -430,7 +432,7 @@ Partial Public Class GXLine
             End If
 
             keyValues = New List(Of String)
-            sqlselect = "select * from Line where qdh = " & SqlText(keyValues, EndPreCode) & " and zdh = " & SqlText(keyValues, StartPreCode)
+            sqlselect = "select * from Line where qdh = " & SqlText(keyValues, EndPreCode) & " and zdh = " & SqlText(keyValues, StartPreCode) & " and FlowDir = '-' order by ID desc"
             myTable = New DataTable
             myAdapter = New OleDbDataAdapter(sqlselect, conn1)
             AddSqlValues(myAdapter.SelectCommand, keyValues)
@@ -560,7 +562,7 @@ Partial Public Class GXLine
                 AddSqlValues(odcommand, values)
                 odcommand.ExecuteNonQuery()
                 keyValues = New List(Of String)
-                sqlselect = "select * from Line where qdh = " & SqlText(keyValues, StartPreCode) & " and zdh = " & SqlText(keyValues, EndPreCode)
+                sqlselect = "select * from Line where qdh = " & SqlText(keyValues, StartPreCode) & " and zdh = " & SqlText(keyValues, EndPreCode) & " order by ID desc"
                 myTable = New DataTable
                 myAdapter = New OleDbDataAdapter(sqlselect, conn1)
                 AddSqlValues(myAdapter.SelectCommand, keyValues)

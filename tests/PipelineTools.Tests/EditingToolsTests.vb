@@ -464,6 +464,7 @@ Public Class EditingToolsTests
         EdPress(PointSettings, "ToolStripButton2")
         Assert.Contains(EdEnts(), Function(e) EdDesc(e) = "2000,1060-2000,1100")
         Assert.Contains(EdEnts(), Function(e) EdDesc(e) = "2000,1040-2030,1040")
+        Assert.Equal({"+,1060,1100", "-,1100,1060"}, EdRows(db, "select FlowDir,startx,endx from Line where Type='YS' and qdh='' order by ID"))
         ' A water line copied the same way (no point numbers, like the drain copy): the second save edits each new row in its own direction.
         Run("_sxcx ", EdLineFrom(2000, 1000))
         EdPress(PointSettings, "ToolStripDropDownButton1")
