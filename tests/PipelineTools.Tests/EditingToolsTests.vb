@@ -251,6 +251,10 @@ Public Class EditingToolsTests
         Assert.Equal({"1,1-1,25", "1,25-20,25", "20,25-20,1", "20,1-1,1"}, EdEnts().Select(Function(e) EdDesc(e)).ToArray())
         Assert.Equal(4, out.Split({"[AutoCAD command not rebuilt] TRIM"}, StringSplitOptions.None).Length - 1)
         Assert.Contains("TRIM 1,1 F 0.9,0.9 0.9,25.1", out)
+        ' Every fence lies outside the rectangle, so only the parts outside it are trimmed.
+        Assert.Contains("TRIM 1,25 F 0.9,25.1 20.1,25.1", out)
+        Assert.Contains("TRIM 20,25 F 20.1,25.1 20.1,0.9", out)
+        Assert.Contains("TRIM 20,1 F 20.1,0.9 0.9,0.9", out)
     End Sub
 
     <Fact>
@@ -370,9 +374,12 @@ Public Class EditingToolsTests
     Public Sub SaveUpdatesThePointAndMovesItsSymbolAndLines()
         Dim db = EdPaletteProject()
         Run("_sxcx ", EdBlockAt(2030, 1000))
+        Exec(db, "INSERT INTO ZB(DH,X,Y,H,tfbh) VALUES('JS2',1000,2030,5,'')")
         EdGrid().X坐标 = 1005.5
         EdPress(PointSettings, "ToolStripButton2")
         Assert.Equal({"1005.5,2030"}, EdRows(db, "select X,Y from Point where DH='JS2'"))
+        Assert.Equal({""}, EdRows(db, "select ifnull(MDate,'') || ifnull(SDate,'') from Point where DH='JS2'")) ' no dates were stored: none are made up
+        Assert.Equal(EdRows(db, "select DH,X,MapCode from Point where DH='JS2'"), EdRows(db, "select DH,X,tfbh from ZB")) ' the sheet code is stored as text
         Assert.Equal("GS_TCD@2030,1005.5", EdDesc(EdEnts().First(Function(e) EdHx(e) = EdBlockAt(2030, 1005.5))))
         Assert.Equal(2, EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.Line)().Count(Function(l) EdDesc(l).Contains("2030,1005.5")))
         ' 新增 of a copy, then 保存 twice: the second save moves the copy it drew, not the point 查询 picked.
@@ -383,6 +390,33 @@ Public Class EditingToolsTests
         EdPress(PointSettings, "ToolStripButton2")
         Assert.Equal({"GS_TCD@2000,1000", "GS_TCD@2030,1005.5", "GS_TCD@2031,1010"}, EdEnts().Select(Function(e) EdDesc(e)).Where(Function(d) d.StartsWith("GS_TCD@")).ToArray())
         Assert.Equal(2, EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.Line)().Count(Function(l) EdDesc(l).Contains("2030,1005.5")))
+        ' A save that renames the copy, then one that moves it: the second still finds the renamed row.
+        EdGrid().管点预编点号 = "JS8"
+        EdPress(PointSettings, "ToolStripButton2")
+        EdGrid().X坐标 = 1012
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Equal({"JS8,1012"}, EdRows(db, "select DH,X from Point where DH='JS8'"))
+        ' A drain point renumbered and moved: its ZB row follows, with the sheet of the 500-unit cell it lies in.
+        Exec(db, "insert into ZB(DH,X,Y,H) values('YS2',1040,2030,5)")
+        Run("_sxcx ", EdBlockAt(2030, 1040))
+        EdGrid().管点预编点号 = "YS9"
+        EdGrid().X坐标 = 9499.6
+        EdGrid().Y坐标 = 81250
+        EdGrid().地面高程 = 6 ' raised by 1: the bottom of the line ending here (3.5) rises with it
+        Exec(db, "update Line set endbottom=3.5 where zdh='YS2'")
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Equal({"YS9,9499.6,81250,00202"}, EdRows(db, "select DH,X,Y,tfbh from ZB where X=9499.6"))
+        Assert.Equal({"4.5"}, EdRows(db, "select endbottom from Line where zdh='YS9'"))
+        ' Saving the same point again finds it under its new number.
+        EdGrid().备注 = "复测"
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Equal({"YS9,复测"}, EdRows(db, "select DH,Note from Point where DH like 'YS_' and X=9499.6"))
+        ' A power line saved from the palette keeps its 行X列.
+        Exec(db, "update Line set Type='GD',ZType='DL',HXL='2X3' where qdh='YS1'")
+        Run("_sxcx ", EdLineFrom(2000, 1040))
+        EdGrid().材质 = "铜"
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Equal({"铜,2X3"}, EdRows(db, "select Material,HXL from Line where qdh='YS1'"))
     End Sub
 
     <Fact>
@@ -430,6 +464,18 @@ Public Class EditingToolsTests
         EdPress(PointSettings, "ToolStripButton2")
         Assert.Contains(EdEnts(), Function(e) EdDesc(e) = "2000,1060-2000,1100")
         Assert.Contains(EdEnts(), Function(e) EdDesc(e) = "2000,1040-2030,1040")
+        Assert.Equal({"+,1060,1100", "-,1100,1060"}, EdRows(db, "select FlowDir,startx,endx from Line where Type='YS' and qdh='' order by ID"))
+        ' A water line copied the same way (no point numbers, like the drain copy): the second save edits each new row in its own direction.
+        Run("_sxcx ", EdLineFrom(2000, 1000))
+        EdPress(PointSettings, "ToolStripDropDownButton1")
+        ClickStatus = "起点Y"
+        Run("", "2060,1060")
+        ClickStatus = "终点Y"
+        Run("", "2060,1090")
+        EdPress(PointSettings, "ToolStripButton2")
+        EdGrid().终点X = 1100
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Equal({"+,1060,1100", "-,1100,1060"}, EdRows(db, "select FlowDir,startx,endx from Line where Type='JS' and qdh='' order by ID"))
     End Sub
 
     <Fact>
@@ -458,6 +504,7 @@ Public Class EditingToolsTests
         grid.SelectedObject.材质 = "PVC"
         EdPress(f, "ToolStripButton1")
         Assert.Equal({"JS2,JS1,PVC"}, EdRows(db, "select qdh,zdh,Material from Line where qdh='JS2' and zdh='JS1'"))
+        Assert.Equal({""}, EdRows(db, "select ifnull(MDate,'') || ifnull(SDate,'') from Line where qdh='JS2' and zdh='JS1'")) ' no dates were stored: none are made up
         EdPress(f, "ToolStripSplitButton1")
         grid.SelectedObject.终点预编点号 = "JS4"
         grid.SelectedObject.终点X = 1000

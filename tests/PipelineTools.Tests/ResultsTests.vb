@@ -98,7 +98,9 @@ Public Class ResultsTests
 
     <Fact>
     Public Sub CgbWritesTheTotalTableAndOneWorkbookPerSheet()
-        Dim dir = Path.GetDirectoryName(ResultsProject())
+        Dim db = ResultsProject(), dir = Path.GetDirectoryName(db)
+        ' A point without a ground elevation gets no pipe elevation.
+        Exec(db, "update Point set High=null where DH='JS1'")
         SummaryExportPath = Path.Combine(dir, "总成果表.xls")
         Dim o = Run("_cgb ", CgbAnswers(dir, "zcgb fcgb ", "ButtonOK"))
         Assert.Contains("[MsgBox] 导出总成果表完毕", o)
@@ -114,14 +116,26 @@ Public Class ResultsTests
         Assert.Equal({"封面", "责任表", "目录", "JS", "YS"}, Enumerable.Range(0, sheet2.NumberOfSheets).Select(Function(i) sheet2.GetSheetName(i)).ToArray())
         Assert.Equal("0=JS3", RowText(sheet2.GetSheet("JS"), 3).Split("|"c)(0))
         Assert.True(File.Exists(Path.Combine(dir, "01205.xls")))
+        Dim js1 = "0=JS1|1=JS1|2=JS2|3=直埋|4=PE|5=DN100|6=直线点|8=100.00|9=200.00|13=1.20|17=" & New Date(2020, 5, 6).ToShortDateString()
+        Assert.Equal(js1, RowText(wb.GetSheet("JS"), 3))
+        Assert.Equal(js1, RowText(ReadBook(Path.Combine(dir, "01205.xls")).GetSheet("JS"), 3))
+        ' A type whose points have no '+' line still takes one page in the contents.
+        Exec(db, "delete from Line where qdh='GD1' and FlowDir='+'")
+        Run("_cgb ", CgbAnswers(dir, "zcgb fcgb ", "ButtonOK"))
+        For Each book In {SummaryExportPath, Path.Combine(dir, "01205.xls")}
+            Assert.Equal("3=第3-3页", RowText(ReadBook(book).GetSheet("目录"), 7).Split("|"c)(2))
+        Next
     End Sub
 
     <Fact>
     Public Sub CgbCountyTablesTakeTheOwnerFromAPointThatHasOne()
         Dim dir = Path.GetDirectoryName(ResultsProject())
+        ' A point without a ground elevation gets no pipe elevation.
+        Exec(SurveyDbPath, "update Point set High=null where DH='JS1'")
         SummaryExportPath = Path.Combine(dir, "总成果表.xls")
         Dim o = Run("_cgb ", CgbAnswers(dir, "zcgb fcgb xccgb xcdlcgb ", "ButtonOK"))
         Assert.Contains("[MsgBox] 导出详查分幅成果表完毕", o)
+        Assert.Equal("0=JS1|1=JS2|2=直埋|3=PE|4=DN100|5=直线点|7=100.00|8=200.00|12=1.20|16=" & New Date(2020, 5, 6).ToShortDateString(), RowText(ReadBook(SummaryExportPath).GetSheet("给水"), 3))
         ' GD1 (first in order) has owner 无; the sheet shows GD2's E01.
         Assert.Equal("0=测区：测区A|9=权属单位：E01|15=调查日期：", RowText(ReadBook(SummaryExportPath).GetSheet("电力"), 0))
         Assert.Equal("0=测区：测区A|7=图幅号：01206|9=权属单位：R01|15=调查日期：", RowText(ReadBook(Path.Combine(dir, "01206.xls")).GetSheet("雨水"), 0))
@@ -194,11 +208,11 @@ Public Class ResultsTests
     <Fact>
     Public Sub DcgxcdWritesOneRowPerSegment()
         Dim db = ResultsProject()
-        ' A segment without a length leaves its row empty.
+        ' A segment without a length gets no row.
         Exec(db, "update Line set PipeLength=null where qdh='YS1'")
         Assert.Contains("[MsgBox] 导出完毕", Run("_dcgxcd ", ""))
         Dim sh = ReadBook(Path.Combine(datamulu, "管线长度.xls")).GetSheet("管线长度")
-        Assert.Equal({"0=管线类型|1=起点点号|2=终点点号|3=长度", "0=JS|1=JS1|2=JS2|3=10.00", "0=JS|1=JS2|2=JS3|3=20.00", "", "0=GD|1=GD1|2=GD2|3=15.50"},
+        Assert.Equal({"0=管线类型|1=起点点号|2=终点点号|3=长度", "0=JS|1=JS1|2=JS2|3=10.00", "0=JS|1=JS2|2=JS3|3=20.00", "0=GD|1=GD1|2=GD2|3=15.50", ""},
                      Enumerable.Range(0, 5).Select(Function(r) If(sh.GetRow(r) Is Nothing, "", RowText(sh, r))).ToArray())
     End Sub
 
@@ -216,5 +230,9 @@ Public Class ResultsTests
         File.Delete(xls)
         Run("_dcysjl ", "")
         Assert.False(File.Exists(xls))
+        ' A point without ZType is still exported.
+        Exec(SurveyDbPath, "update Point set ZType=null where DH='GD2'")
+        Assert.Contains("[MsgBox] 导出完毕", Run("_dcysjl ", xls, ""))
+        Assert.Contains("115.5,240,10.5,GD2", File.ReadAllLines(Path.ChangeExtension(xls, ".csv")))
     End Sub
 End Class
