@@ -20,7 +20,7 @@ Partial Public Class PipelineCommands
             For Each r As System.Data.DataRow In ds.Tables(0).Rows
                 Dim code As String = r("mapcode").ToString
                 If code <> "" Then
-                    ' The square exactly as gxffzs computes tfxx (PipelineCommands.29.vb).
+                    ' The square exactly as gxffzs computes tfxx (PipelineCommands.SheetFinishing.vb).
                     Dim x As Long = (CLng(Left(code, 3)) + 160) * 500, y As Long = (CLng(Right(code, 2)) + 16) * 500
                     copyent(New Autodesk.AutoCAD.Geometry.Point3d(x, y, 0), New Autodesk.AutoCAD.Geometry.Point3d(x + 500, y + 500, 0), db, ed, datamulu & "\" & code & ".dwg")
                 End If
@@ -33,7 +33,7 @@ Partial Public Class PipelineCommands
 
     ''' <summary>
     ''' 管线点线正式编号, on the open project: Point Exp_No from DH as zshtoybh builds it
-    ''' (PipelineCommands.23.vb), Line S_Point/E_Point from the Exp_No of its qdh/zdh points, Gxbh,
+    ''' (PipelineCommands.CoordinateExportTools.vb), Line S_Point/E_Point from the Exp_No of its qdh/zdh points, Gxbh,
     ''' Lno as the GXLine classes build it, Gxzsbh = Lno. DH, qdh, zdh and Pxdh stay.
     ''' </summary>
     <Autodesk.AutoCAD.Runtime.CommandMethod("bzzsdxh")> _
