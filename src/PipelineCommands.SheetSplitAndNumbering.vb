@@ -59,7 +59,7 @@ Partial Public Class PipelineCommands
                 Call New System.Data.OleDb.OleDbCommand(s, cn).ExecuteNonQuery()
             Next
             ' Lno = Type & Prj_No & the last six characters of S_Point and of E_Point, only when both
-            ' are longer than six (GXLine.15.vb:171-181); otherwise Lno stays.
+            ' are longer than six (GXLine.TXLineInsert.GYLineProperties.vb); otherwise Lno stays.
             Dim lines As New System.Data.DataTable
             Call New System.Data.OleDb.OleDbDataAdapter("select ID,Type,Prj_No,S_Point,E_Point from Line", cn).Fill(lines)
             For Each r As System.Data.DataRow In lines.Rows
