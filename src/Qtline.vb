@@ -1,6 +1,6 @@
 Imports Microsoft.VisualBasic.FileIO
 Imports System.Math
-Imports OracleClient = System.Data.OleDb
+Imports OleDb = System.Data.OleDb
 Partial Public Class GXLine
     Partial Public Class QTLine
         Private dbSource As String
@@ -44,7 +44,7 @@ Partial Public Class GXLine
         Public Sub New(dr As System.Data.DataRow, dbSource As String)
             Me.Row = dr
             Me.dbSource = dbSource
-            Dim conn As New OracleClient.OleDbConnection
+            Dim conn As New OleDb.OleDbConnection
             ' The ACE provider is tried first, with Jet as the fallback. If both fail, the
             ' constructor returns with only Row and dbSource set.
             conn.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" + dbSource
@@ -84,7 +84,7 @@ Partial Public Class GXLine
                 ' Each direction is stored as its own Line record. When several records match, the
                 ' first one returned is used.
                 Dim sql = "select * from Line where qdh = ? and zdh = ?"
-                Dim oda As New OracleClient.OleDbDataAdapter(sql, conn)
+                Dim oda As New OleDb.OleDbDataAdapter(sql, conn)
                 oda.SelectCommand.Parameters.AddWithValue("?", _startPointCode)
                 oda.SelectCommand.Parameters.AddWithValue("?", _endPointCode)
                 Dim dt As New DataTable
@@ -93,7 +93,7 @@ Partial Public Class GXLine
                     _firstRecordId = dt.Rows(0)("ID")
                 End If
                 sql = "select * from Line where qdh = ? and zdh = ?"
-                oda = New OracleClient.OleDbDataAdapter(sql, conn)
+                oda = New OleDb.OleDbDataAdapter(sql, conn)
                 oda.SelectCommand.Parameters.AddWithValue("?", _endPointCode)
                 oda.SelectCommand.Parameters.AddWithValue("?", _startPointCode)
                 dt = New DataTable
@@ -265,7 +265,7 @@ Partial Public Class GXLine
                                         Me.是否长输 = "0"
                                         Me.是否预埋 = "0"
                                         Me.是否按规划 = "1"
-                                        Dim conn As New OracleClient.OleDbConnection
+                                        Dim conn As New OleDb.OleDbConnection
                                         conn.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" + dbSource
                                         Try
                                             conn.Open()
@@ -282,7 +282,7 @@ Partial Public Class GXLine
                                         ' survey database. If it can't be opened, the constructor
                                         ' returns before inserting.
                                         Dim gxpath = syspath & "\gxsystem\GXSJBZK_SZ.mdb"
-                                        Dim conn1 As New OracleClient.OleDbConnection
+                                        Dim conn1 As New OleDb.OleDbConnection
                                         conn1.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" + gxpath
                                         Try
                                             conn1.Open()
@@ -322,7 +322,7 @@ Partial Public Class GXLine
         ''' OLE DB binds "?" placeholders by position, not by name. The args list must be in exactly
         ''' the order its "?" fragments were appended. A null entry is sent as "".
         ''' </summary>
-        Private Shared Sub AddTextParameters(cmd As OracleClient.OleDbCommand, args As List(Of String))
+        Private Shared Sub AddTextParameters(cmd As OleDb.OleDbCommand, args As List(Of String))
             For Each arg As String In args
                 cmd.Parameters.AddWithValue("?", If(arg, ""))
             Next
@@ -330,7 +330,7 @@ Partial Public Class GXLine
         ''' <summary>
         ''' conn1 is the survey database holding Line. conn2 is the code database holding gxbm.
         ''' </summary>
-        Public Sub Update(conn1 As OracleClient.OleDbConnection, conn2 As OracleClient.OleDbConnection)
+        Public Sub Update(conn1 As OleDb.OleDbConnection, conn2 As OleDb.OleDbConnection)
             Dim str As New Text.StringBuilder
             Dim args As New List(Of String)
             str.Append("Type = ?,")
@@ -372,7 +372,7 @@ Partial Public Class GXLine
             ' This looks up the code for the pipeline type in gxbm. When nothing matches, Code is
             ' written as "".
             Dim sql = "select * from gxbm where GXZL = ?"
-            Dim oda As New OracleClient.OleDbDataAdapter(sql, conn2)
+            Dim oda As New OleDb.OleDbDataAdapter(sql, conn2)
             oda.SelectCommand.Parameters.AddWithValue("?", If(Type, ""))
             Dim dt As New DataTable
             oda.Fill(dt)
@@ -395,13 +395,13 @@ Partial Public Class GXLine
             ' This first statement updates only the record running start to end. The reverse
             ' record gets its own statement further down, with start and end swapped.
             sql = "update Line set " + str.ToString + " where ID=" + _firstRecordId.ToString
-            Dim ocall As New OracleClient.OleDbCommand(sql, conn1)
+            Dim ocall As New OleDb.OleDbCommand(sql, conn1)
             AddTextParameters(ocall, args)
             ocall.ExecuteNonQuery()
             ' The first record's coordinates are written in a separate statement, after the
             ' attribute update.
             sql = "update Line set startx=" + startx.ToString + ",starty=" + starty.ToString + ",starth=" + starth.ToString + ",endx=" + endx.ToString + ",endy=" + endy.ToString + ",endh=" + endh.ToString + " where line.ID=" + _firstRecordId.ToString
-            ocall = New OracleClient.OleDbCommand(sql, conn1)
+            ocall = New OleDb.OleDbCommand(sql, conn1)
             ocall.ExecuteNonQuery()
             ' Any error while computing or writing the bottom and crown elevations is shown in a
             ' message box; the attribute and coordinate updates above still stand.
@@ -459,12 +459,12 @@ Partial Public Class GXLine
                     End If
 
                     sql = "update line set startbottom='" & startbottom & "',endbottom='" & endbottom & "',startcrow='" & startcrow & "',endcrow='" & endcrow & "' where ID=" & _firstRecordId
-                    ocall = New OracleClient.OleDbCommand(sql, conn1)
+                    ocall = New OleDb.OleDbCommand(sql, conn1)
                     ocall.ExecuteNonQuery()
                     ' The reverse record runs end to start, so its start values take this
                     ' segment's end values and its end values take the start values.
                     sql = "update line set startbottom='" & endbottom & "',endbottom='" & startbottom & "',startcrow='" & endcrow & "',endcrow='" & startcrow & "' where ID=" & _secondRecordId
-                    ocall = New OracleClient.OleDbCommand(sql, conn1)
+                    ocall = New OleDb.OleDbCommand(sql, conn1)
                     ocall.ExecuteNonQuery()
                 End If
             Catch ex As Exception
@@ -525,7 +525,7 @@ Partial Public Class GXLine
             str.Append("endh = " & starth & ",")
             str.Length -= 1
             sql = "update Line set " + str.ToString + " where ID=" + _secondRecordId.ToString
-            ocall = New OracleClient.OleDbCommand(sql, conn1)
+            ocall = New OleDb.OleDbCommand(sql, conn1)
             AddTextParameters(ocall, args)
             ocall.ExecuteNonQuery()
             ' The line numbers need both point names to be longer than six characters. Each Lno is
@@ -540,13 +540,13 @@ Partial Public Class GXLine
                     _lineNo = Type + Prj_No + S_Point.Substring(S_Point.Length - 6) + E_Point.Substring(E_Point.Length - 6)
                     Dim Lno2 = Type + Prj_No + E_Point.Substring(E_Point.Length - 6) + S_Point.Substring(S_Point.Length - 6)
                     sql = "update Line set S_Point=?,E_Point=?,Lno=? where ID=" & _firstRecordId
-                    ocall = New OracleClient.OleDbCommand(sql, conn1)
+                    ocall = New OleDb.OleDbCommand(sql, conn1)
                     ocall.Parameters.AddWithValue("?", S_Point)
                     ocall.Parameters.AddWithValue("?", E_Point)
                     ocall.Parameters.AddWithValue("?", _lineNo)
                     ocall.ExecuteNonQuery()
                     sql = "update Line set S_Point=?,E_Point=?,Lno=? where ID=" & _secondRecordId
-                    ocall = New OracleClient.OleDbCommand(sql, conn1)
+                    ocall = New OleDb.OleDbCommand(sql, conn1)
                     ocall.Parameters.AddWithValue("?", E_Point)
                     ocall.Parameters.AddWithValue("?", S_Point)
                     ocall.Parameters.AddWithValue("?", Lno2)
