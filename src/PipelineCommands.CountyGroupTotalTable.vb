@@ -173,10 +173,10 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
                     ' Looks the Belong code up in the lookup database. Without a match the
                     ' code itself stays as the owner text, and with no rows it is empty.
                     mysql3 = "select * from jsunit where bm = ?"
-                    Dim jsunatdp As OleDbDataAdapter = New OleDbDataAdapter(mysql3, con2)
-                    jsunatdp.SelectCommand.Parameters.AddWithValue("@bm", bzdws)
+                    Dim jsunitadp As OleDbDataAdapter = New OleDbDataAdapter(mysql3, con2)
+                    jsunitadp.SelectCommand.Parameters.AddWithValue("@bm", bzdws)
                     Dim jsunitdt As New System.Data.DataTable
-                    jsunatdp.Fill(jsunitdt)
+                    jsunitadp.Fill(jsunitdt)
                     If jsunitdt.Rows.Count > 0 Then
                         bzdws = jsunitdt.Rows(0)("mingcheng").ToString
                     End If

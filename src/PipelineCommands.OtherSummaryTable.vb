@@ -10,26 +10,26 @@ Partial Public Class PipelineCommands
 
 
     ''' <summary>
-    ''' Fills the summary template at elemets(0) from the survey database at elemets(1), then saves
+    ''' Fills the summary template at elements(0) from the survey database at elements(1), then saves
     ''' it back over the same file. arg must be an Object array of at least 11 non-null entries in
     ''' the order read below. For any other type TryCast yields Nothing, and indexing it then throws
     ''' before anything is opened.
     ''' </summary>
     Public Sub ExportSummaryWorkbook(ByVal arg As Object)
-        Dim elemets As Object() = TryCast(arg, Object()) '将参数arg转换成对象数组  
-        Dim myFile As String = elemets(0).ToString           '总成果表文件
-        Dim MDBfile As String = elemets(1).ToString        'MDB数据表文件 
-        Dim gxmc As String = elemets(2).ToString          '项目名称
-        Dim date1 As String = elemets(3).ToString         '日期
-        Dim quname1 As String = elemets(4).ToString         '质检人员
-        Dim jiaodui As String = elemets(5).ToString         '校对人员
-        Dim jiancha As String = elemets(6).ToString         '检查人员
-        Dim fuzeren As String = elemets(7).ToString         '负责人
-        Dim gxmz As String = elemets(8).ToString         '工程名称
+        Dim elements As Object() = TryCast(arg, Object()) '将参数arg转换成对象数组  
+        Dim myFile As String = elements(0).ToString           '总成果表文件
+        Dim MDBfile As String = elements(1).ToString        'MDB数据表文件 
+        Dim gxmc As String = elements(2).ToString          '项目名称
+        Dim date1 As String = elements(3).ToString         '日期
+        Dim quname1 As String = elements(4).ToString         '质检人员
+        Dim jiaodui As String = elements(5).ToString         '校对人员
+        Dim jiancha As String = elements(6).ToString         '检查人员
+        Dim fuzeren As String = elements(7).ToString         '负责人
+        Dim gxmz As String = elements(8).ToString         '工程名称
 
         Dim date2 As String = ""
-        Dim year As String = elemets(9).ToString         '年
-        Dim Month As String = elemets(10).ToString         '月
+        Dim year As String = elements(9).ToString         '年
+        Dim Month As String = elements(10).ToString         '月
         Dim myfilestream As FileStream
         ' The template is read whole into an HSSF (.xls) workbook in memory, and all later edits
         ' happen there until Finally writes it out.
@@ -685,10 +685,10 @@ Partial Public Class PipelineCommands
                                 ' The cable count is filled only for types 8-13 and 17-25. A zero
                                 ' or unconvertible CabNum leaves the cell blank.
                                 Try
-                                    Dim Convert_1 As Integer
-                                    Convert_1 = Convert.ToInt32(dataTemp.Rows(J)("CabNum"))
-                                    If Convert_1 <> 0 Then
-                                        xrow.Cells(22).SetCellValue(Convert_1)
+                                    Dim cableCount As Integer
+                                    cableCount = Convert.ToInt32(dataTemp.Rows(J)("CabNum"))
+                                    If cableCount <> 0 Then
+                                        xrow.Cells(22).SetCellValue(cableCount)
                                     End If
 
                                 Catch ex As Exception
@@ -702,14 +702,14 @@ Partial Public Class PipelineCommands
                                 Try
                                     Dim total_num As String      '|已用/未用孔数
                                     Dim used_num As String
-                                    Dim Convert_1 As Integer
+                                    Dim totalHoles As Integer
                                     total_num = dataTemp.Rows(J)("TotalHole").ToString
                                     used_num = dataTemp.Rows(J)("UsedHole").ToString
                                     ' Only the total is checked: a zero or non-numeric TotalHole
                                     ' leaves the cell blank. UsedHole is copied as text unchecked,
                                     ' so 6 and 2 give "6/2".
-                                    Convert_1 = Convert.ToInt32(total_num)
-                                    If Convert_1 <> 0 Then
+                                    totalHoles = Convert.ToInt32(total_num)
+                                    If totalHoles <> 0 Then
                                         xrow.Cells(23).SetCellValue(total_num & "/" & used_num)
                                     End If
 
@@ -1187,10 +1187,10 @@ Partial Public Class PipelineCommands
                                  Or Feature = 13 Or Feature = 17 Or Feature = 18 Or Feature = 19 Or Feature = 20 _
                                  Or Feature = 21 Or Feature = 22 Or Feature = 23 Or Feature = 24 Or Feature = 25 Then
                                 Try
-                                    Dim Convert_1 As Integer
-                                    Convert_1 = Convert.ToInt32(dataTemp.Rows(J)("CabNum"))
-                                    If Convert_1 <> 0 Then
-                                        xrow1.Cells(22).SetCellValue(Convert_1)
+                                    Dim cableCount As Integer
+                                    cableCount = Convert.ToInt32(dataTemp.Rows(J)("CabNum"))
+                                    If cableCount <> 0 Then
+                                        xrow1.Cells(22).SetCellValue(cableCount)
                                     End If
 
                                 Catch ex As Exception
@@ -1204,11 +1204,11 @@ Partial Public Class PipelineCommands
                                 Try
                                     Dim total_num As String      '|已用/未用孔数
                                     Dim used_num As String
-                                    Dim Convert_1 As Integer
+                                    Dim totalHoles As Integer
                                     total_num = dataTemp.Rows(J)("TotalHole").ToString
                                     used_num = dataTemp.Rows(J)("UsedHole").ToString
-                                    Convert_1 = Convert.ToInt32(total_num)
-                                    If Convert_1 <> 0 Then
+                                    totalHoles = Convert.ToInt32(total_num)
+                                    If totalHoles <> 0 Then
                                         xrow1.Cells(23).SetCellValue(total_num & "/" & used_num)
                                     End If
 
@@ -1280,12 +1280,12 @@ Partial Public Class PipelineCommands
                         k1 = 25 - rr
 
                         For I = 0 To k1 - 1
-                            Dim xxx As IRow
-                            xxx = tempsheet.CreateRow(H)
-                            xxx.HeightInPoints = 14.5
+                            Dim blankRow As IRow
+                            blankRow = tempsheet.CreateRow(H)
+                            blankRow.HeightInPoints = 14.5
                             '创建单元格，并设置值
                             For K = 0 To 26
-                                xxx.CreateCell(K).CellStyle = style0
+                                blankRow.CreateCell(K).CellStyle = style0
                             Next
                             H = H + 1
                         Next
@@ -1383,28 +1383,28 @@ Partial Public Class PipelineCommands
                 Dim endje As Integer
                 endje = sj + bgts
                 Dim CName_TaoS As String
-                Dim xxx As String
-                Dim xxxText As String
-                xxx = sigmadic.ElementAt(X).Key
-                CName_TaoS = GetCNName(xxx)
+                Dim sheetName As String
+                Dim contentsText As String
+                sheetName = sigmadic.ElementAt(X).Key
+                CName_TaoS = GetCNName(sheetName)
 
 
                 ' Dot padding depends only on the length of the returned name: 2 characters get 7
                 ' dots, 3 get 5, 4 get 3, and anything else gets none.
                 If CName_TaoS.Length = 2 Then
-                    xxxText = xxx & "（" & CName_TaoS & "）......."
+                    contentsText = sheetName & "（" & CName_TaoS & "）......."
                 ElseIf CName_TaoS.Length = 3 Then
-                    xxxText = xxx & "（" & CName_TaoS & "）....."
+                    contentsText = sheetName & "（" & CName_TaoS & "）....."
                 ElseIf CName_TaoS.Length = 4 Then
-                    xxxText = xxx & "（" & CName_TaoS & "）..."
+                    contentsText = sheetName & "（" & CName_TaoS & "）..."
                 Else
-                    xxxText = xxx & "（" & CName_TaoS & "）"
+                    contentsText = sheetName & "（" & CName_TaoS & "）"
                 End If
 
 
                 ' Contents rows start at row 5, one per kept sheet in sigmadic order. The template
                 ' must already have these rows, with cells up to index 3.
-                sheet3.GetRow(X + 5).Cells(1).SetCellValue(xxxText)
+                sheet3.GetRow(X + 5).Cells(1).SetCellValue(contentsText)
                 sheet3.GetRow(X + 5).Cells(2).SetCellValue(".........................................................................")
                 sheet3.GetRow(X + 5).Cells(3).SetCellValue("第" & sj.ToString & "-" & endje.ToString & "页")
 

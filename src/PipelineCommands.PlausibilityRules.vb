@@ -47,7 +47,7 @@ Partial Public Class PipelineCommands
         For i = 0 To res1.Rows.Count - 1
 
             Dim Feature = res1.Rows(i).Item("Feature").ToString
-            Dim ZTpye = res1.Rows(i).Item("ZType").ToString
+            Dim ZType = res1.Rows(i).Item("ZType").ToString
 
             ' Only code rows with BZ = 'new' count. A pair found only in rows with another BZ
             ' value is reported as an error.
@@ -58,13 +58,13 @@ Partial Public Class PipelineCommands
             ' before Feature, so its parameters are added in the reverse order. Every lookup in
             ' this method depends on this pairing of order.
             da3.SelectCommand.Parameters.AddWithValue("?", Feature)
-            da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
+            da3.SelectCommand.Parameters.AddWithValue("?", ZType)
             Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from Point where ZType = ? and Feature = ?"
                 Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
-                da2.SelectCommand.Parameters.AddWithValue("?", ZTpye)
+                da2.SelectCommand.Parameters.AddWithValue("?", ZType)
                 da2.SelectCommand.Parameters.AddWithValue("?", Feature)
                 Dim res2 = New System.Data.DataTable()
                 da2.Fill(res2)
@@ -72,7 +72,7 @@ Partial Public Class PipelineCommands
                     ' Point rows fill only QDH, with their dh value. ZDH is left out of the
                     ' insert.
                     Dim QDH1 As String = res2.Rows(j).Item("dh").ToString
-                    ConStrErr = "点特征错误:" & ZTpye & "," & Feature
+                    ConStrErr = "点特征错误:" & ZType & "," & Feature
                     num1 = num1 + 1
                     sqlstr = "insert into err (Errtype,IID,QDH,STRERR) values(?,?,?,?)"
                     sqlcmd = New OleDbCommand(sqlstr, conn2)
@@ -98,25 +98,25 @@ Partial Public Class PipelineCommands
         For i = 0 To res1.Rows.Count - 1
 
             Dim zcw = res1.Rows(i).Item("Subsid").ToString
-            Dim ZTpye = res1.Rows(i).Item("ZType").ToString
+            Dim ZType = res1.Rows(i).Item("ZType").ToString
             ' Fittings are keyed by pipeline type and, like features, only BZ = 'new' code rows
             ' count.
             sqlstr = "select * from gxdfsw where FSW = ? and GXZL = ? and BZ ='new'"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", zcw)
-            da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
+            da3.SelectCommand.Parameters.AddWithValue("?", ZType)
             Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from Point where ZType = ? and Subsid = ?"
                 Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
-                da2.SelectCommand.Parameters.AddWithValue("?", ZTpye)
+                da2.SelectCommand.Parameters.AddWithValue("?", ZType)
                 da2.SelectCommand.Parameters.AddWithValue("?", zcw)
                 Dim res2 = New System.Data.DataTable()
                 da2.Fill(res2)
                 For j = 0 To res2.Rows.Count - 1
                     Dim QDH As String = res2.Rows(j).Item("dh").ToString
-                    ConStrErr = "附属物错误:" & ZTpye & "," & zcw
+                    ConStrErr = "附属物错误:" & ZType & "," & zcw
                     num1 = num1 + 1
                     sqlstr = "insert into err (Errtype,IID,QDH,STRERR) values(?,?,?,?)"
                     sqlcmd = New OleDbCommand(sqlstr, conn2)
@@ -140,17 +140,17 @@ Partial Public Class PipelineCommands
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim GXCL = res1.Rows(i).Item("Material").ToString
-            Dim ZTpye = res1.Rows(i).Item("ZType").ToString
+            Dim ZType = res1.Rows(i).Item("ZType").ToString
             sqlstr = "select * from gxcl where GXCL = ? and GXZL = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", GXCL)
-            da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
+            da3.SelectCommand.Parameters.AddWithValue("?", ZType)
             Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from Line where ZType = ? and Material = ?"
                 Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
-                da2.SelectCommand.Parameters.AddWithValue("?", ZTpye)
+                da2.SelectCommand.Parameters.AddWithValue("?", ZType)
                 da2.SelectCommand.Parameters.AddWithValue("?", GXCL)
                 Dim res2 = New System.Data.DataTable()
                 da2.Fill(res2)
@@ -158,7 +158,7 @@ Partial Public Class PipelineCommands
                     ' Line rows fill both QDH and ZDH, from qdh and zdh.
                     Dim QDH As String = res2.Rows(j).Item("qdh").ToString
                     Dim ZDH As String = res2.Rows(j).Item("zdh").ToString
-                    ConStrErr = "管线材料错误:" & ZTpye & "," & GXCL
+                    ConStrErr = "管线材料错误:" & ZType & "," & GXCL
                     num1 = num1 + 1
                     sqlstr = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
                     sqlcmd = New OleDbCommand(sqlstr, conn2)
@@ -290,18 +290,18 @@ Partial Public Class PipelineCommands
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim Inter = res1.Rows(i).Item("Interface").ToString
-            Dim ZTpye = res1.Rows(i).Item("ZType").ToString
+            Dim ZType = res1.Rows(i).Item("ZType").ToString
             sqlstr = "select * from jkfs where mingcheng = ? and gxzl = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", Inter)
-            da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
+            da3.SelectCommand.Parameters.AddWithValue("?", ZType)
             Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from jkfs where bm = ? and gxzl = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", Inter)
-                da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
+                da3.SelectCommand.Parameters.AddWithValue("?", ZType)
                 res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
@@ -310,13 +310,13 @@ Partial Public Class PipelineCommands
                     sqlstr = "select * from Line where Interface = ? and Ztype = ?"
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", Inter)
-                    da2.SelectCommand.Parameters.AddWithValue("?", ZTpye)
+                    da2.SelectCommand.Parameters.AddWithValue("?", ZType)
                     Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim QDH As String = res2.Rows(j).Item("qdh").ToString
                         Dim ZDH As String = res2.Rows(j).Item("zdh").ToString
-                        ConStrErr = "接口方式错误:" & ZTpye & "," & Inter
+                        ConStrErr = "接口方式错误:" & ZType & "," & Inter
                         num1 = num1 + 1
                         sqlstr = "insert into err (Errtype,IID,QDH,ZDH,STRERR) values(?,?,?,?,?)"
                         sqlcmd = New OleDbCommand(sqlstr, conn2)
@@ -339,30 +339,30 @@ Partial Public Class PipelineCommands
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim Inter = res1.Rows(i).Item("Interface").ToString
-            Dim ZTpye = res1.Rows(i).Item("ZType").ToString
+            Dim ZType = res1.Rows(i).Item("ZType").ToString
             sqlstr = "select * from jkfs where mingcheng = ? and gxzl = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", Inter)
-            da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
+            da3.SelectCommand.Parameters.AddWithValue("?", ZType)
             Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
                 sqlstr = "select * from jkfs where bm = ? and gxzl = ?"
                 da3 = New OleDbDataAdapter(sqlstr, conn3)
                 da3.SelectCommand.Parameters.AddWithValue("?", Inter)
-                da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
+                da3.SelectCommand.Parameters.AddWithValue("?", ZType)
                 res3 = New System.Data.DataTable()
                 da3.Fill(res3)
                 If res3.Rows.Count = 0 Then
                     sqlstr = "select * from Point where Interface = ? and Ztype = ?"
                     Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                     da2.SelectCommand.Parameters.AddWithValue("?", Inter)
-                    da2.SelectCommand.Parameters.AddWithValue("?", ZTpye)
+                    da2.SelectCommand.Parameters.AddWithValue("?", ZType)
                     Dim res2 = New System.Data.DataTable()
                     da2.Fill(res2)
                     For j = 0 To res2.Rows.Count - 1
                         Dim QDH As String = res2.Rows(j).Item("dh").ToString
-                        ConStrErr = "接口方式错误:" & ZTpye & "," & Inter
+                        ConStrErr = "接口方式错误:" & ZType & "," & Inter
                         num1 = num1 + 1
                         sqlstr = "insert into err (Errtype,IID,QDH,STRERR) values(?,?,?,?)"
                         sqlcmd = New OleDbCommand(sqlstr, conn2)
@@ -907,11 +907,11 @@ Partial Public Class PipelineCommands
         da1.Fill(res1)
         For i = 0 To res1.Rows.Count - 1
             Dim Pressure = res1.Rows(i).Item("Pressure").ToString
-            Dim ZTpye = res1.Rows(i).Item("ZType").ToString
+            Dim ZType = res1.Rows(i).Item("ZType").ToString
             sqlstr = "select * from gxyl where YL = ? and GXZL = ?"
             Dim da3 = New OleDbDataAdapter(sqlstr, conn3)
             da3.SelectCommand.Parameters.AddWithValue("?", Pressure)
-            da3.SelectCommand.Parameters.AddWithValue("?", ZTpye)
+            da3.SelectCommand.Parameters.AddWithValue("?", ZType)
             Dim res3 = New System.Data.DataTable()
             da3.Fill(res3)
             If res3.Rows.Count = 0 Then
@@ -920,7 +920,7 @@ Partial Public Class PipelineCommands
                 sqlstr = "select * from Line where Pressure = ?  and Ztype = ?"
                 Dim da2 = New OleDbDataAdapter(sqlstr, conn1)
                 da2.SelectCommand.Parameters.AddWithValue("?", Pressure)
-                da2.SelectCommand.Parameters.AddWithValue("?", ZTpye)
+                da2.SelectCommand.Parameters.AddWithValue("?", ZType)
                 Dim res2 = New System.Data.DataTable()
                 da2.Fill(res2)
                 For j = 0 To res2.Rows.Count - 1

@@ -33,7 +33,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
 
         Dim qdstr, zdstr As String
         Dim isnum As Integer
-        Dim startfeatiure As String
+        Dim startFeature As String
         Dim startsubsid As String
         Dim startaddress As String
         Dim Startwelldeep As Double
@@ -95,7 +95,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
             row1 = 4
             qdstr = ""
             zdstr = ""
-            startfeatiure = ""
+            startFeature = ""
             startsubsid = ""
             startaddress = ""
             Startwelldeep = ""
@@ -111,7 +111,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
 
                     ' Clearing these fields means a failed lookup below leaves them empty rather
                     ' than holding the previous start point's values.
-                    startfeatiure = ""
+                    startFeature = ""
                     startsubsid = ""
                     startaddress = ""
                     Startwelldeep = 0.0
@@ -123,7 +123,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
                     da2.SelectCommand.Parameters.AddWithValue("@dh", qdstr)
                     Dim ds2 As DataSet = New DataSet
                     da2.Fill(ds2)
-                    startfeatiure = ds2.Tables(0).Rows(0).Item("Feature").ToString
+                    startFeature = ds2.Tables(0).Rows(0).Item("Feature").ToString
                     startsubsid = ds2.Tables(0).Rows(0).Item("Subsid").ToString
                     startaddress = ds2.Tables(0).Rows(0).Item("Address").ToString
                     ' Format returns a string, which is converted back to Double and rounded to
@@ -142,7 +142,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
                 xlsheet.Range("D" & row1).Value = ds1.Tables(0).Rows(line1).Item("EmBed").ToString
                 xlsheet.Range("E" & row1).Value = ds1.Tables(0).Rows(line1).Item("Material").ToString
                 xlsheet.Range("F" & row1).Value = ds1.Tables(0).Rows(line1).Item("PSize").ToString
-                xlsheet.Range("G" & row1).Value = startfeatiure
+                xlsheet.Range("G" & row1).Value = startFeature
                 xlsheet.Range("H" & row1).Value = startsubsid
                 xlsheet.Range("I" & row1).Value = Format(ds1.Tables(0).Rows(line1).Item("startx"), "0.00")
                 xlsheet.Range("J" & row1).Value = Format(ds1.Tables(0).Rows(line1).Item("starty"), "0.00")

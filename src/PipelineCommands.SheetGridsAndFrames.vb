@@ -401,12 +401,12 @@ line1:
         End If
         If et.ObjectName = "AcDbPolyline" Then
             ' UBound / 2 is the last vertex index, so 3 means a four-vertex frame.
-            Dim CoodsCount As Integer = UBound(et.Coordinates) \ 2
-            If CoodsCount = 3 Then
+            Dim lastVertexIndex As Integer = UBound(et.Coordinates) \ 2
+            If lastVertexIndex = 3 Then
 
 
                 ' Vertices 0 and 2 are taken as opposite corners of the frame.
-                For JJ As Integer = 0 To CoodsCount
+                For JJ As Integer = 0 To lastVertexIndex
 
                     If JJ = 0 Then
                         dblXY1(0) = et.Coordinates(2 * JJ)

@@ -100,10 +100,10 @@ Partial Public Class PipelineCommands
                     Dim jdz, jjg, jdgd As String
                     Dim jd1 As Double
                     Dim mcell As String
-                    Dim abc As String
+                    Dim embedText As String
                     Dim n As Integer
                     qdd1 = ""
-                    abc = ""
+                    embedText = ""
                     fbh = ""
                     jht = ""
                     jha = ""
@@ -140,8 +140,8 @@ Partial Public Class PipelineCommands
                     xlsheet.Range("K1", "N1").Value = "日期：" + gx
 
                     For n = 0 To iCount - 1
-                        abc = ""
-                        abc = dsLine.Tables(0).Rows(n).Item("EmBed").ToString
+                        embedText = ""
+                        embedText = dsLine.Tables(0).Rows(n).Item("EmBed").ToString
 
                         ' The point lookup runs only when qdh differs from the previous row.
                         ' Following rows with the same qdh reuse the G and H values and leave

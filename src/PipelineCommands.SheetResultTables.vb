@@ -303,14 +303,14 @@ Partial Public Class PipelineCommands
 
                                     ' The far end's number is shortened the same way as Exp_No.
                                     ' When E_Point is under eight characters, zdh is used instead.
-                                    Dim s_Poinitt As String = dstable.Rows(k).Item("E_Point").ToString()
-                                    Dim test1 As String = ""
-                                    If s_Poinitt.Length < 8 Then
-                                        test1 = dstable.Rows(k).Item("zdh").ToString()
+                                    Dim endPointNo As String = dstable.Rows(k).Item("E_Point").ToString()
+                                    Dim shortPointNo As String = ""
+                                    If endPointNo.Length < 8 Then
+                                        shortPointNo = dstable.Rows(k).Item("zdh").ToString()
                                     Else
-                                        test1 = s_Poinitt.Substring(0, 2) & s_Poinitt.Substring(s_Poinitt.Length - 6)
+                                        shortPointNo = endPointNo.Substring(0, 2) & endPointNo.Substring(endPointNo.Length - 6)
                                     End If
-                                    rows1.Cells(2).SetCellValue(test1)
+                                    rows1.Cells(2).SetCellValue(shortPointNo)
                                     Dim EmBed As String = dstable.Rows(k).Item("EmBed").ToString()
                                     rows1.Cells(3).SetCellValue(EmBed)
 
@@ -572,14 +572,14 @@ Partial Public Class PipelineCommands
                                     End Try
                                     ' Same shortening for the near end. When S_Point is under
                                     ' eight characters, qdh is used instead.
-                                    Dim S_Poinitt As String = dstable.Rows(k).Item("S_Point").ToString()
-                                    Dim test1 As String = ""
-                                    If S_Poinitt.Length < 8 Then
-                                        test1 = dstable.Rows(k).Item("qdh").ToString()
+                                    Dim startPointNo As String = dstable.Rows(k).Item("S_Point").ToString()
+                                    Dim shortPointNo As String = ""
+                                    If startPointNo.Length < 8 Then
+                                        shortPointNo = dstable.Rows(k).Item("qdh").ToString()
                                     Else
-                                        test1 = S_Poinitt.Substring(0, 2) & S_Poinitt.Substring(S_Poinitt.Length - 6)
+                                        shortPointNo = startPointNo.Substring(0, 2) & startPointNo.Substring(startPointNo.Length - 6)
                                     End If
-                                    rows1.Cells(2).SetCellValue(test1)
+                                    rows1.Cells(2).SetCellValue(shortPointNo)
                                     Dim EmBed As String = dstable.Rows(k).Item("EmBed").ToString()
                                     rows1.Cells(3).SetCellValue(EmBed)
 

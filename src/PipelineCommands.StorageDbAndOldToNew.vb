@@ -155,8 +155,8 @@ Partial Public Class PipelineCommands
         Dim cmdOb11 As New OleDbCommand(sjfff, conn1)
         resu1 = cmdOb11.ExecuteNonQuery
 
-        Dim Dvpjbddsj As String = "INSERT INTO ProjectInfo (ID,[Prj_No],[Area],[PCoord],[ECoord],[JSUnit],[KCUnit],[SJUnit],[SGUnit],[TCUnit],[StartDate],[FinishDate],[PLNumber],[PLLength],[EPoints],[HPoints],[JPoints],[Principal],[Surveyor],[Checker],[SuperUnit],[Supervisor])" + " IN '" + filestr + "' " + "SELECT ID,[Prj_No],[Area],[PCoord],[ECoord],[JSUnit],[KCUnit],[SJUnit],[SGUnit],[TCUnit],[StartDate],[FinishDate],[PLNumber],[PLLength],[EPoints],[HPoints],[JPoints],[Principal],[Surveyor],[Checker],[SuperUnit],[Supervisor] FROM ProjectInfo"
-        DelcmdOb = New OleDbCommand(Dvpjbddsj, conn1)
+        Dim projectInfoSql As String = "INSERT INTO ProjectInfo (ID,[Prj_No],[Area],[PCoord],[ECoord],[JSUnit],[KCUnit],[SJUnit],[SGUnit],[TCUnit],[StartDate],[FinishDate],[PLNumber],[PLLength],[EPoints],[HPoints],[JPoints],[Principal],[Surveyor],[Checker],[SuperUnit],[Supervisor])" + " IN '" + filestr + "' " + "SELECT ID,[Prj_No],[Area],[PCoord],[ECoord],[JSUnit],[KCUnit],[SJUnit],[SGUnit],[TCUnit],[StartDate],[FinishDate],[PLNumber],[PLLength],[EPoints],[HPoints],[JPoints],[Principal],[Surveyor],[Checker],[SuperUnit],[Supervisor] FROM ProjectInfo"
+        DelcmdOb = New OleDbCommand(projectInfoSql, conn1)
         resu = DelcmdOb.ExecuteNonQuery
 
         ' Taken once, so every point and line table gets the same UpdateTime.
@@ -285,7 +285,7 @@ Partial Public Class PipelineCommands
         Dim resu As Integer
         Dim resu1 As Integer
         Dim DT As New DataSet
-        Dim Dvpjbddsj As String
+        Dim projectInfoSql As String
         Dim filestr As String
         Dim i As Integer
         Dim j As Integer

@@ -183,8 +183,8 @@ Partial Public Class PipelineCommands
                 rowcount = ds1.Tables(0).Rows.Count
                 If rowcount > 0 Then
                     For i = 0 To rowcount - 1
-                        Dim ssss As String = ds1.Tables(0).Rows(i).Item("Type").ToString
-                        If ssss <> "" Then
+                        Dim typeCode As String = ds1.Tables(0).Rows(i).Item("Type").ToString
+                        If typeCode <> "" Then
                             qdh = ds1.Tables(0).Rows(i).Item("qdh").ToString
                             zdh = ds1.Tables(0).Rows(i).Item("zdh").ToString
                             Dim Size As String = ""
@@ -221,7 +221,7 @@ Partial Public Class PipelineCommands
                             ' depth and bottom = crown - size. With ground 10.0, depth 1.5 and
                             ' PSize 300, the first rule gives bottom 8.5 and crown 8.8, and the
                             ' other gives bottom 8.2 and crown 8.5.
-                            If ssss = "HS" Or ssss = "YS" Or ssss = "WS" Or ssss = "AS" Then
+                            If typeCode = "HS" Or typeCode = "YS" Or typeCode = "WS" Or typeCode = "AS" Then
                                 pipdepth = Convert.ToString(Convert.ToDouble(starth) - Convert.ToDouble(startdepth)).Trim
                                 pipheight = Convert.ToString(Convert.ToDouble(starth) - Convert.ToDouble(startdepth) + Convert.ToDouble(p)).Trim
                             ElseIf embed = "方沟" Or embed = "管沟" Or embed = "矩形管沟" Then
@@ -231,7 +231,7 @@ Partial Public Class PipelineCommands
                                 pipdepth = Convert.ToString(Convert.ToDouble(starth) - Convert.ToDouble(startdepth) - Convert.ToDouble(p)).Trim
                                 pipheight = Convert.ToString(Convert.ToDouble(starth) - Convert.ToDouble(startdepth)).Trim
                             End If
-                            If ssss = "HS" Or ssss = "YS" Or ssss = "WS" Or ssss = "AS" Then
+                            If typeCode = "HS" Or typeCode = "YS" Or typeCode = "WS" Or typeCode = "AS" Then
                                 sdepth = Convert.ToString(Convert.ToDouble(endh) - Convert.ToDouble(enddepth)).Trim
                                 sheight = Convert.ToString(Convert.ToDouble(endh) - Convert.ToDouble(enddepth) + Convert.ToDouble(p)).Trim
                             ElseIf embed = "方沟" Or embed = "管沟" Or embed = "矩形管沟" Then

@@ -453,8 +453,8 @@ Partial Public Class PipelineCommands
                                 ' only when the total parses to a nonzero integer.
                                 Dim ydms As String = dt220.Rows(t)("TotalHole").ToString
                                 Dim ydkgs As String = dt220.Rows(t)("UsedHole").ToString
-                                Dim ddd_ As Integer = Convert.ToInt32(ydms)
-                                If ddd_ <> 0 Then
+                                Dim totalHoles As Integer = Convert.ToInt32(ydms)
+                                If totalHoles <> 0 Then
                                     row.Cells(15).SetCellValue(ydms & "/" & ydkgs)
                                 End If
 
@@ -728,8 +728,8 @@ Partial Public Class PipelineCommands
                             Try
                                 Dim ydms As String = dt221.Rows(y)("TotalHole").ToString
                                 Dim ydkgs As String = dt221.Rows(y)("UsedHole").ToString
-                                Dim ddd_ As Integer = Convert.ToInt32(ydms)
-                                If ddd_ <> 0 Then
+                                Dim totalHoles As Integer = Convert.ToInt32(ydms)
+                                If totalHoles <> 0 Then
                                     row.Cells(15).SetCellValue(ydms & "/" & ydkgs)
                                 End If
 

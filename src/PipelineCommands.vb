@@ -183,11 +183,11 @@ Partial Public Class PipelineCommands
 
 
         Try
-            Dim aa As String = "C:\Program Files\KEY管线成图系统\ACAD.lsp"
-            Dim ab As String = "C:\Program Files\Autodesk\AutoCAD 2014\ACAD.lsp"
+            Dim keyLspPath As String = "C:\Program Files\KEY管线成图系统\ACAD.lsp"
+            Dim acadLspPath As String = "C:\Program Files\Autodesk\AutoCAD 2014\ACAD.lsp"
             ' Only this ACAD.lsp is removed when the add-in unloads.
-            If File.Exists(ab) Then
-                File.Delete(ab)
+            If File.Exists(acadLspPath) Then
+                File.Delete(acadLspPath)
             End If
         Catch ex As System.Exception
         End Try
@@ -365,11 +365,11 @@ Partial Public Class PipelineCommands
 
             End Try
             Try
-                Dim ilikust As Integer
+                Dim typeIndex As Integer
                 ' Pipe types are indexed 1 to 34 through GetPipeTypeCode. A new project starts
                 ' every type's running number at 1.
-                For ilikust = 1 To 34
-                    Dim lstr As String = GetPipeTypeCode(ilikust)
+                For typeIndex = 1 To 34
+                    Dim lstr As String = GetPipeTypeCode(typeIndex)
                     SerialNumberTable(lstr) = 1
                 Next
 
