@@ -222,7 +222,7 @@ Partial Public Class PipelineCommands
                 ' Str always writes a period as the decimal point, so these literals parse in SQL
                 ' whatever the locale. 1.5 * 3.1415926 is about 4.712 and is used when the segment
                 ' runs toward smaller X with equal Y.
-                str_SQL = "update line set BZJD=" & Trim(Str(1.5 * 3.1415926)) & ",LXJD=" & Trim(Str(1.5 * 3.1415926)) & " where STARTY=ENDY and STARTX>ENDX"
+                str_SQL = "update line set BZJD=" & Trim(Str(1.5 * PI)) & ",LXJD=" & Trim(Str(1.5 * PI)) & " where STARTY=ENDY and STARTX>ENDX"
 
                 myCmd = New System.Data.OleDb.OleDbCommand(str_SQL, cn)
                 nOK = myCmd.ExecuteNonQuery()

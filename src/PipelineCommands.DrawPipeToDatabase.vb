@@ -201,16 +201,16 @@ qd:
             ' their earlier values.
             If qdzb(1) > qdzb_next(1) And qdzb(0) = qdzb_next(0) Then
                 '直线角度
-                ang_line = Trim(Str(1.5 * 3.1415926))
+                ang_line = Trim(Str(1.5 * PI))
                 '文字角度
-                ang_line2 = Trim(Str(1.5 * 3.1415926))
+                ang_line2 = Trim(Str(1.5 * PI))
 
             End If
             If qdzb(1) < qdzb_next(1) And qdzb(0) = qdzb_next(0) Then
                 '直线角度
-                ang_line = Trim(Str(0.5 * 3.1415926))
+                ang_line = Trim(Str(0.5 * PI))
                 '文字角度
-                ang_line2 = Trim(Str(0.5 * 3.1415926))
+                ang_line2 = Trim(Str(0.5 * PI))
 
             End If
             ' Atan keeps ang_line within ±π/2, so the size label never reads upside down. For
@@ -220,7 +220,7 @@ qd:
                 '直线角度
                 ang_line = Math.Atan((qdzb(1) - qdzb_next(1)) / (qdzb(0) - qdzb_next(0)))
                 '文字角度
-                ang_line2 = Math.Atan((qdzb(1) - qdzb_next(1)) / (qdzb(0) - qdzb_next(0))) + 3.1415926
+                ang_line2 = Math.Atan((qdzb(1) - qdzb_next(1)) / (qdzb(0) - qdzb_next(0))) + PI
             End If
             If qdzb(0) < qdzb_next(0) Then
                 '直线角度
@@ -230,7 +230,7 @@ qd:
 
             End If
             '修改中点
-            If ang_line > 0.5 * 3.1415926 And ang_line <= 1.5 * 3.1415926 Then
+            If ang_line > 0.5 * PI And ang_line <= 1.5 * PI Then
 
 
                 ' Since Atan stays within ±π/2, only the downward vertical angle 1.5π lands in
@@ -239,7 +239,7 @@ qd:
                 mid_y = (qdzb(1) + qdzb_next(1)) / 2 - 0.3 * Math.Cos(ang_line)
             End If
 
-            If ang_line <= 0.5 * 3.1415926 Or ang_line > 1.5 * 3.1415926 Then
+            If ang_line <= 0.5 * PI Or ang_line > 1.5 * PI Then
                 ' The label sits 0.3 units to the left of the direction ang_line, e.g. a
                 ' horizontal segment (angle 0) puts it 0.3 above the midpoint.
                 mid_x = (qdzb(0) + qdzb_next(0)) / 2 - 0.3 * Math.Sin(ang_line)

@@ -242,8 +242,8 @@ Public Sub hzlg()
                 ' If the new pick equals the previous one, no branch matches, so ang and phi2 keep
                 ' their values from the previous segment. On the second pick they start at 0.
                 If y2 > y1 And x2 = x1 Then
-                    ang = CDbl(Trim(Str(1.5 * 3.1415926)))
-                    phi2 = CDbl(Trim(Str(1.5 * 3.1415926)))
+                    ang = CDbl(Trim(Str(1.5 * PI)))
+                    phi2 = CDbl(Trim(Str(1.5 * PI)))
                 End If
                 If y2 < y1 And x2 = x1 Then
                     ang = CDbl(Trim(Str(1.5707963)))
@@ -254,7 +254,7 @@ Public Sub hzlg()
                 ' one.
                 If x2 > x1 Then
                     ang = Math.Atan((y2 - y1) / (x2 - x1))
-                    phi2 = Math.Atan((y2 - y1) / (x2 - x1)) + 3.1415926
+                    phi2 = Math.Atan((y2 - y1) / (x2 - x1)) + PI
                 End If
                 If x2 < x1 Then
                     ang = Math.Atan((y2 - y1) / (x2 - x1))
@@ -263,14 +263,14 @@ Public Sub hzlg()
 
                 ' ang exceeds pi/2 only for a straight-down segment (1.5 * 3.1415926). There the
                 ' label shifts 0.6 * bizhi in negative x.
-                If ang > 1.5707963 And ang <= 1.5 * 3.1415926 Then
+                If ang > 1.5707963 And ang <= 1.5 * PI Then
                     jlx = (x2 + x1) / 2 + 0.6 * bizhi * Math.Sin(ang)
                     jly = (y2 + y1) / 2 - 0.6 * bizhi * Math.Cos(ang)
                 End If
                 ' The label sits 0.6 * bizhi from the midpoint, perpendicular to the line. For
                 ' example, from (0,0) to (10,0) with bizhi 0.5 gives ang 0 and a label at (5,
                 ' 0.3).
-                If ang <= 1.5707963 Or ang > 1.5 * 3.1415926 Then
+                If ang <= 1.5707963 Or ang > 1.5 * PI Then
                     jlx = (x2 + x1) / 2 - 0.6 * bizhi * Math.Sin(ang)
                     jly = (y2 + y1) / 2 + 0.6 * bizhi * Math.Cos(ang)
                 End If
