@@ -28,14 +28,14 @@ Partial Public Class PipelineCommands
         Dim acadline(4) As AutoCAD.AcadLine
         acadapp = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication
         acaddoc = acadapp.ActiveDocument
-        Dim agency As Integer
+        Dim removedCount As Integer
         ' The count is read once and Item(0) is removed each pass, so every selection set is
         ' deleted; Add("SSET") below raises an error if a set of that name already exists.
         Dim num As Integer = acaddoc.SelectionSets.Count
-        While agency < num
+        While removedCount < num
             Dim sstemp As AutoCAD.AcadSelectionSet = acaddoc.SelectionSets.Item(0)
             sstemp.Delete()
-            agency += 1
+            removedCount += 1
         End While
         Dim sset As AutoCAD.AcadSelectionSet = acaddoc.SelectionSets.Add("SSET")
         Dim acadgroupcodes(1) As Integer
@@ -310,9 +310,9 @@ Partial Public Class PipelineCommands
         On Error Resume Next
         Dim acadapp As AutoCAD.AcadApplication
         Dim acaddoc As AutoCAD.AcadDocument
-        Dim name As AutoCAD.AcadObject
+        Dim modelSpaceObject As AutoCAD.AcadObject
         Dim Sstmp3 As String
-        Dim a As String
+        Dim blockName As String
         Sstmp3 = Dir(TopoMapCatalog + "\*.dwg")
         If Sstmp3 = "" Then
             MsgBox("请选择图形目录")
@@ -326,13 +326,13 @@ Partial Public Class PipelineCommands
             FileOpen(1, kwj, Microsoft.VisualBasic.OpenMode.Input)
             While Not (EOF(1))
                 Dim a1 As String = LineInput(1)
-                a = a1
-                Dim hospital As System.Collections.IEnumerator = acaddoc.ModelSpace.GetEnumerator
-                While hospital.MoveNext
-                    name = hospital.Current
-                    If name.EntityName = "AcDbBlockReference" Then
-                        If CObj(name).name = a Then
-                            name.Delete()
+                blockName = a1
+                Dim entityEnumerator As System.Collections.IEnumerator = acaddoc.ModelSpace.GetEnumerator
+                While entityEnumerator.MoveNext
+                    modelSpaceObject = entityEnumerator.Current
+                    If modelSpaceObject.EntityName = "AcDbBlockReference" Then
+                        If CObj(modelSpaceObject).name = blockName Then
+                            modelSpaceObject.Delete()
                         End If
                     End If
                 End While
