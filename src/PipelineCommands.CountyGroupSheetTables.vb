@@ -130,7 +130,7 @@ Partial Public Class PipelineCommands
                     Dim hssfcellstl2 As ICellStyle
 
                     wsfont = workbook.CreateFont
-                    wsfont.FontHeightInPoints = CType(9, Short)
+                    wsfont.FontHeightInPoints = 9
                     wsfont.FontName = "宋体"
 
                     hssfcellstl2 = workbook.CreateCellStyle

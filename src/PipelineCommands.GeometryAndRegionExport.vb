@@ -165,7 +165,7 @@ Partial Public Class PipelineCommands
                         ' conversion throws, and the row is skipped by the Catch below while the
                         ' meter still advances.
                         bRead = Line_PSize.IndexOf("X")
-                        If Convert.ToDouble(bRead) > 0 Then
+                        If bRead > 0 Then
                             xinValue = Convert.ToDouble(Line_PSize.Substring(bRead + 1)) / 1000
                             Line_xin = xinValue.ToString
                         Else

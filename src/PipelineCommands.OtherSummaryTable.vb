@@ -47,7 +47,7 @@ Partial Public Class PipelineCommands
         '构建字体
         Dim font_S9_songti As IFont = mywork.CreateFont
         '字体的高度  9号字
-        font_S9_songti.FontHeightInPoints = CType(9, Short)
+        font_S9_songti.FontHeightInPoints = 9
         '字体类型
         font_S9_songti.FontName = "宋体"
 
