@@ -325,8 +325,7 @@ Partial Public Class PipelineCommands
             '打开图形
             FileOpen(1, kwj, Microsoft.VisualBasic.OpenMode.Input)
             While Not (EOF(1))
-                Dim a1 As String = LineInput(1)
-                blockName = a1
+                blockName = LineInput(1)
                 Dim entityEnumerator As System.Collections.IEnumerator = acaddoc.ModelSpace.GetEnumerator
                 While entityEnumerator.MoveNext
                     modelSpaceObject = entityEnumerator.Current

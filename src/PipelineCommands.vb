@@ -339,7 +339,6 @@ Partial Public Class PipelineCommands
             End Try
             Dim sqlstr As String
             Dim comm As OleDb.OleDbCommand
-            Dim iint As Integer
             Try
                 ' This runs on the reference connection but writes into the new project file
                 ' through IN. Single quotes in the path are doubled to keep the literal intact.
@@ -347,7 +346,7 @@ Partial Public Class PipelineCommands
                 ' has no ProjectInfo row.
                 sqlstr = "INSERT INTO ProjectInfo ([Prj_No],[Area],[PCoord],[ECoord],[JSUnit],[KCUnit],[SJUnit],[SGUnit],[TCUnit],[StartDate],[FinishDate],[Principal],[Surveyor],[Checker],[SuperUnit],[Supervisor]) IN '" & SurveyDbPath.Replace("'", "''") & "' SELECT [Prj_No],[Area],[PCoord],[ECoord],[jsdwDM],[KCUnit],[SJUnit],[SGUnit],[dwmcDM],[StartDate],[FinishDate],[Principal],[Surveyor],[Checker],[SuperUnit],[Supervisor] FROM LastPRJInfo"
                 comm = New OleDb.OleDbCommand(sqlstr, conn)
-                iint = comm.ExecuteNonQuery
+                comm.ExecuteNonQuery()
             Catch ex As System.Exception
 
             End Try
