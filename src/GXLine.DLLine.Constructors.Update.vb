@@ -485,7 +485,7 @@ Partial Public Class GXLine
                     If strType = "" Then strType = "0"
                     Dim number As Integer = 0
                     number = strType.IndexOf("X")
-                    If Convert.ToDouble(number) > 0 Then
+                    If number > 0 Then
                         width = (Convert.ToDouble(strType.Substring(number + 1)) / 1000).ToString
                     Else
                         width = Convert.ToString(Convert.ToDouble(strType) / 1000)

@@ -139,7 +139,7 @@ Partial Public Class GXLine
                     ' millimetres and become metres: "800X600" gives 0.6, and "300" gives 0.3. An
                     ' X at index 0 is not treated as a separator.
                     iposition = psize1.IndexOf("X")
-                    If Convert.ToDouble(iposition) > 0 Then
+                    If iposition > 0 Then
                         psizex = (Convert.ToDouble(psize1.Substring(iposition + 1)) / 1000).ToString
                     Else
                         psizex = Convert.ToString(Convert.ToDouble(psize1) / 1000)

@@ -80,7 +80,7 @@ Partial Public Class GXLine
                     If line_size = "" Then line_size = "0"
                     Dim lin As Integer = 0
                     lin = line_size.IndexOf("X")
-                    If Convert.ToDouble(lin) > 0 Then
+                    If lin > 0 Then
                         line_height = (Convert.ToDouble(line_size.Substring(lin + 1)) / 1000).ToString
                     Else
                         line_height = Convert.ToString(Convert.ToDouble(line_size) / 1000)
@@ -252,7 +252,7 @@ Partial Public Class GXLine
                     If line_size = "" Then line_size = "0"
                     Dim lin As Integer = 0
                     lin = line_size.IndexOf("X")
-                    If Convert.ToDouble(lin) > 0 Then
+                    If lin > 0 Then
                         line_height = (Convert.ToDouble(line_size.Substring(lin + 1)) / 1000).ToString
                     Else
                         line_height = Convert.ToString(Convert.ToDouble(line_size) / 1000)

@@ -282,7 +282,7 @@ Partial Public Class GXLine
                     ' Only a PSize with an "X" after its first character is split, and then the
                     ' number after the "X" is used. "600X400" gives index 3 and xj 0.4, "300"
                     ' gives 0.3, and an empty size has become "0" and gives 0.
-                    If Convert.ToDouble(index) > 0 Then
+                    If index > 0 Then
                         xj = (Convert.ToDouble(psi.Substring(index + 1)) / 1000).ToString()
 
                     Else

@@ -74,7 +74,7 @@ Partial Public Class GXLine
                     If Cizo = "" Then Cizo = "0"
                     xxi = 0
                     xxi = Cizo.IndexOf("X")
-                    If Convert.ToDouble(xxi) > 0 Then
+                    If xxi > 0 Then
                         len = (Convert.ToDouble(Cizo.Substring(xxi + 1)) / 1000).ToString()
                     Else
                         len = Convert.ToString(Convert.ToDouble(Cizo) / 1000)
@@ -221,7 +221,7 @@ Partial Public Class GXLine
                     If Cizo = "" Then Cizo = "0"
                     xxi = 0
                     xxi = Cizo.IndexOf("X")
-                    If Convert.ToDouble(xxi) > 0 Then
+                    If xxi > 0 Then
                         len = (Convert.ToDouble(Cizo.Substring(xxi + 1)) / 1000).ToString()
                     Else
                         len = Convert.ToString(Convert.ToDouble(Cizo) / 1000)

@@ -411,7 +411,7 @@ Partial Class GXLine
                     ' e.g. "600" gives R = 0.6 and "800X600" also gives 0.6. When "X" is at index
                     ' 0, the whole string is parsed, which fails and triggers the catch above.
                     LAST = size.IndexOf("X")
-                    If Convert.ToDouble(LAST) > 0 Then
+                    If LAST > 0 Then
                         R = (Convert.ToDouble(size.Substring(LAST + 1)) / 1000).ToString
                     Else
                         R = Convert.ToString(Convert.ToDouble(size) / 1000)

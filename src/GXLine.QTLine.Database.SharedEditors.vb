@@ -119,7 +119,7 @@ Partial Public Class GXLine
                     ' 0.6 and "300" gives 0.3. An "X" at index 0 is not taken as a split because n
                     ' must be > 0.
                     n = pipeSize.IndexOf("X")
-                    If Convert.ToDouble(n) > 0 Then
+                    If n > 0 Then
                         pSize1 = (Convert.ToDouble(pipeSize.Substring(n + 1)) / 1000).ToString
                     Else
                         pSize1 = Convert.ToString(Convert.ToDouble(pipeSize) / 1000)

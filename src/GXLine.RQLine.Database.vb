@@ -99,7 +99,7 @@ Partial Public Class GXLine
                     ' by 1000. For example, "300X200" gives 0.2, and "150" gives 0.15. An X at
                     ' position 0 falls to the Else branch and fails conversion there.
                     indexx = psize1.IndexOf("X")
-                    If Convert.ToDouble(indexx) > 0 Then
+                    If indexx > 0 Then
                         ps = (Convert.ToDouble(psize1.Substring(indexx + 1)) / 1000).ToString
                     Else
                         ps = Convert.ToString(Convert.ToDouble(psize1) / 1000)
@@ -294,7 +294,7 @@ Partial Public Class GXLine
                     End If
                     indexx = 0
                     indexx = psize1.IndexOf("X")
-                    If Convert.ToDouble(indexx) > 0 Then
+                    If indexx > 0 Then
                         ps = (Convert.ToDouble(psize1.Substring(indexx + 1)) / 1000).ToString
                     Else
                         ps = Convert.ToString(Convert.ToDouble(psize1) / 1000)

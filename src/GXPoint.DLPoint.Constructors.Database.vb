@@ -301,8 +301,8 @@ Partial Public Class GXPoint
 
             Dim tfbh As String = ""
             Try
-                Dim levelY As Integer = Fix((Convert.ToDouble(Y) - 80000) / 500)
-                Dim levelX As Integer = Fix((Convert.ToDouble(X) - 8000) / 500)
+                Dim levelY As Integer = Fix((Y - 80000) / 500)
+                Dim levelX As Integer = Fix((X - 8000) / 500)
                 tfbh = levelY.ToString("000") & levelX.ToString("00")
             Catch
             End Try
@@ -521,8 +521,8 @@ Partial Public Class GXPoint
             sbFild.Append("[DataSource],")
             Dim tfbh As String = ""
             Try
-                Dim levelY As Integer = Fix((Convert.ToDouble(Y) - 80000) / 500)
-                Dim levelX As Integer = Fix((Convert.ToDouble(X) - 8000) / 500)
+                Dim levelY As Integer = Fix((Y - 80000) / 500)
+                Dim levelX As Integer = Fix((X - 8000) / 500)
                 tfbh = levelY.ToString("000") & levelX.ToString("00")
             Catch
             End Try

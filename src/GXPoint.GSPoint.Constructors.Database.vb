@@ -387,8 +387,8 @@ Partial Public Class GXPoint
                     ' = 2; X 9100.2 gives Fix(1100.2 / 500) = 2; MapCode is "002" & "02" =
                     ' "00202". Coordinates below the origin give a negative index with a minus
                     ' sign. If the calculation throws, MapCode stays empty.
-                    Dim row As Integer = CInt(Fix((Convert.ToDouble(Me._coordY) - 80000) / 500))
-                    Dim col As Integer = CInt(Fix((Convert.ToDouble(Me._coordX) - 8000) / 500))
+                    Dim row As Integer = CInt(Fix((Me._coordY - 80000) / 500))
+                    Dim col As Integer = CInt(Fix((Me._coordX - 8000) / 500))
 
                     MapCode = row.ToString("000") & col.ToString("00")
 
@@ -631,8 +631,8 @@ Partial Public Class GXPoint
             Dim MapCode As String = ""
             Try
                 ' Same sheet rule as in Update; the two copies must give the same MapCode.
-                Dim row As Integer = CInt(Fix((Convert.ToDouble(Me._coordY) - 80000) / 500))
-                Dim col As Integer = CInt(Fix((Convert.ToDouble(Me._coordX) - 8000) / 500))
+                Dim row As Integer = CInt(Fix((Me._coordY - 80000) / 500))
+                Dim col As Integer = CInt(Fix((Me._coordX - 8000) / 500))
 
                 MapCode = row.ToString("000") & col.ToString("00")
 

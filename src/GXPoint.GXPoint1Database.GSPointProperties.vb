@@ -146,8 +146,8 @@ Partial Public Class GXPoint
                 ' Map sheet code: 500-unit cells offset from Y = 80000 and X = 8000. Example:
                 ' Y = 81250, X = 9100 gives dy = Fix(1250 / 500) = 2 and dx = Fix(1100 / 500) = 2, so
                 ' tfbh = "00202". If the result overflows Integer, tfbh stays "".
-                dy = CInt(Fix((Convert.ToDouble(_coordY) - 80000) / 500))
-                dx = CInt(Fix((Convert.ToDouble(_coordX) - 8000) / 500))
+                dy = CInt(Fix((_coordY - 80000) / 500))
+                dx = CInt(Fix((_coordX - 8000) / 500))
                 tfbh = dy.ToString("000") & dx.ToString("00")
             Catch
 
@@ -384,8 +384,8 @@ Partial Public Class GXPoint
 
                 ' Same map sheet formula as in Update. Example: Y = 81250, X = 9100 gives
                 ' "00202". Any failure leaves tfbh "".
-                dy = CInt(Fix((Convert.ToDouble(_coordY) - 80000) / 500))
-                dx = CInt(Fix((Convert.ToDouble(_coordX) - 8000) / 500))
+                dy = CInt(Fix((_coordY - 80000) / 500))
+                dx = CInt(Fix((_coordX - 8000) / 500))
                 tfbh = dy.ToString("000") & dx.ToString("00")
             Catch
 

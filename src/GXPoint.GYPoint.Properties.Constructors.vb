@@ -602,8 +602,8 @@ Partial Public Class GXPoint
             Dim j, k As Integer, mapcode As String
             mapcode = ""
             Try
-                j = CInt(Fix((Convert.ToDouble(Y) - 80000) / 500))
-                k = CInt(Fix((Convert.ToDouble(X) - 8000) / 500))
+                j = CInt(Fix((Y - 80000) / 500))
+                k = CInt(Fix((X - 8000) / 500))
 
                 mapcode = j.ToString("000") & k.ToString("00")
             Catch

@@ -169,8 +169,8 @@ Partial Public Class GXPoint
                 ' The sheet row comes from Y and the sheet column from X, in steps of 500 after
                 ' offsets of 80000 and 8000, truncated. For example, Y = 112345.6 and X = 9800 give
                 ' Fix(32345.6 / 500) = 64 and Fix(1800 / 500) = 3, so MapCode is "06403".
-                Dim hh As Integer = CInt(Fix((Convert.ToDouble(Y) - 80000) / 500))
-                Dim ll As Integer = CInt(Fix((Convert.ToDouble(X) - 8000) / 500))
+                Dim hh As Integer = CInt(Fix((Y - 80000) / 500))
+                Dim ll As Integer = CInt(Fix((X - 8000) / 500))
                 MapCode = (hh).ToString("000") & (ll).ToString("00")
             Catch
             End Try

@@ -77,8 +77,8 @@ Partial Public Class GXPoint
                 ' The map-sheet number comes from 500-unit cells with Y first, then X. For Y =
                 ' 81250 and X = 9100, a1 = 2 and a2 = 2, so tfbh1 = "00202". The exact offsets are
                 ' divided and each quotient is truncated toward zero.
-                Dim a1 As Integer = CInt(Fix((Convert.ToDouble(Me._yCoord) - 80000) / 500))
-                Dim a2 As Integer = CInt(Fix((Convert.ToDouble(Me._xCoord) - 8000) / 500))
+                Dim a1 As Integer = CInt(Fix((Me._yCoord - 80000) / 500))
+                Dim a2 As Integer = CInt(Fix((Me._xCoord - 8000) / 500))
                 tfbh1 = a1.ToString("000") & a2.ToString("00")
             Catch
             End Try
@@ -330,8 +330,8 @@ Partial Public Class GXPoint
             '---------------------插入图幅编号
             Dim tfbh1 As String = ""
             Try
-                Dim a1 As Integer = CInt(Fix((Convert.ToDouble(Me._yCoord) - 80000) / 500))
-                Dim a2 As Integer = CInt(Fix((Convert.ToDouble(Me._xCoord) - 8000) / 500))
+                Dim a1 As Integer = CInt(Fix((Me._yCoord - 80000) / 500))
+                Dim a2 As Integer = CInt(Fix((Me._xCoord - 8000) / 500))
                 tfbh1 = a1.ToString("000") & a2.ToString("00")
             Catch
             End Try

@@ -68,8 +68,8 @@ Partial Public Class GXPoint
             Dim strmapCode As String = ""
             Try
                 '以广州独立坐标为准 
-                py = CInt(Fix((Convert.ToDouble(Y) - 80000) / 500))
-                px = CInt(Fix((Convert.ToDouble(X) - 8000) / 500))
+                py = CInt(Fix((Y - 80000) / 500))
+                px = CInt(Fix((X - 8000) / 500))
                 strmapCode = py.ToString("000") & px.ToString("00")
             Catch
             End Try
@@ -273,8 +273,8 @@ Partial Public Class GXPoint
             Dim strmapCode As String = ""
             Try
                 '以广州独立坐标为准 
-                py = CInt(Fix((Convert.ToDouble(Y) - 80000) / 500))
-                px = CInt(Fix((Convert.ToDouble(X) - 8000) / 500))
+                py = CInt(Fix((Y - 80000) / 500))
+                px = CInt(Fix((X - 8000) / 500))
                 strmapCode = py.ToString("000") & px.ToString("00")
             Catch
             End Try

@@ -326,8 +326,8 @@ Partial Public Class GXPoint
                 ' 9100.2 give 1234.6 / 500 -> 2 and 1100.2 / 500 -> 2, so "00202". Values below the
                 ' offsets truncate toward zero or carry a minus sign, and an overflow leaves
                 ' MapCode empty.
-                X1 = Fix((Convert.ToDouble(_yCoordinate) - 80000) / 500)
-                Y1 = Fix((Convert.ToDouble(_xCoordinate) - 8000) / 500)
+                X1 = Fix((_yCoordinate - 80000) / 500)
+                Y1 = Fix((_xCoordinate - 8000) / 500)
                 zbdm = X1.ToString("000") + Y1.ToString("00")
             Catch
             End Try
@@ -510,8 +510,8 @@ Partial Public Class GXPoint
             Try
                 ' Same map sheet derivation as in Update; both must stay identical so inserted and
                 ' updated points get the same code.
-                X1 = Fix((Convert.ToDouble(_yCoordinate) - 80000) / 500)
-                Y1 = Fix((Convert.ToDouble(_xCoordinate) - 8000) / 500)
+                X1 = Fix((_yCoordinate - 80000) / 500)
+                Y1 = Fix((_xCoordinate - 8000) / 500)
                 zbdm = X1.ToString("000") + Y1.ToString("00")
             Catch
             End Try

@@ -427,7 +427,7 @@ Partial Public Class GXLine
                     End If
                     Dim tuhao As Integer = 0
                     tuhao = Pipesize.IndexOf("X")
-                    If Convert.ToDouble(tuhao) > 0 Then
+                    If tuhao > 0 Then
                         Thickness = (Convert.ToDouble(Pipesize.Substring(tuhao + 1)) / 1000).ToString
                     Else
                         Thickness = Convert.ToString((Convert.ToDouble(Pipesize)) / 1000)

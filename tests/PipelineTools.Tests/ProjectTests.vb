@@ -97,7 +97,7 @@ Public Class ProjectTests
     Public Sub CtszSetsTheMappingSettings()
         Run("_ctsz ", "xjctbzCheckBox=True", "BlockCountComboBox=1000", "OK")
         Assert.Equal("1", xjctbz)
-        Assert.Equal(1000, CInt(BlockCount))
+        Assert.Equal(1000, BlockCount)
         Run("_ctsz ", "xjctbzCheckBox=False", "BlockCountComboBox=500", "OK")
         Assert.Equal("0", xjctbz)
     End Sub
