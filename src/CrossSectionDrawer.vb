@@ -423,8 +423,7 @@ Friend Class CrossSectionDrawer
         Next
 
         For i = 0 To pointInfo.Count - 1
-            Dim tmpP = pointInfo(i)
-            If tmpP.h > max_h Then
+            If pointInfo(i).h > max_h Then
                 max_h = pointInfo(i).h
             End If
 

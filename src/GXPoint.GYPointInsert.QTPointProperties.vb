@@ -254,8 +254,7 @@ Partial Public Class GXPoint
         Public Sub deletePoint(ByVal conn1 As Data.OleDb.OleDbConnection)
             ' Deletes every row with this dh, not just one. A Nothing PointNumber matches rows
             ' whose dh is an empty string.
-            Dim sss As String = "delete  * from Point where dh = ?"
-            Dim cmd As OleDbCommand = New OleDbCommand(sss, conn1)
+            Dim cmd As OleDbCommand = New OleDbCommand("delete  * from Point where dh = ?", conn1)
             cmd.Parameters.AddWithValue("?", If(PointNumber, ""))
             cmd.ExecuteNonQuery()
         End Sub

@@ -123,9 +123,7 @@ Public Class 连接关系
                 Else
                     ToolStripLabel4.Text = "上游"
                 End If
-                Dim ob As GXLine.PSLine
-                ob = New GXLine.PSLine(dt.Rows(0), SurveyDbPath)
-                PropertyGrid1.SelectedObject = ob
+                PropertyGrid1.SelectedObject = New GXLine.PSLine(dt.Rows(0), SurveyDbPath)
             ElseIf dalei = "DL" Then
                 PropertyGrid1.SelectedObject = New GXLine.DLLine(dt.Rows(0), SurveyDbPath)
             ElseIf dalei = "TX" Then
