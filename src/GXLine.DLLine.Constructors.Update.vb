@@ -327,13 +327,13 @@ Partial Public Class GXLine
                                         ' conn1 is the survey database and conn2 the code database
                                         ' under syspath. If either cannot be opened, nothing is
                                         ' inserted.
-                                        Dim pipe As String = syspath + "\gxsystem\GXSJBZK_SZ.mdb"
+                                        Dim mdbPath As String = syspath + "\gxsystem\GXSJBZK_SZ.mdb"
                                         Dim conn2 As New System.Data.OleDb.OleDbConnection
-                                        conn2.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" + pipe
+                                        conn2.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" + mdbPath
                                         Try
                                             conn2.Open()
                                         Catch
-                                            conn2.ConnectionString = "provider=Microsoft.Jet.OLEDB.4.0;Data Source=" + pipe
+                                            conn2.ConnectionString = "provider=Microsoft.Jet.OLEDB.4.0;Data Source=" + mdbPath
                                             Try
                                                 conn2.Open()
                                             Catch

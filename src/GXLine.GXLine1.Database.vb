@@ -262,7 +262,7 @@ Partial Public Class GXLine
                     Dim xj As String = "0"
                     Dim sstart As String = ""
                     Dim bstart As String = ""
-                    Dim ziplaying As String = _embedType
+                    Dim burialMode As String = _embedType
                     Dim elhigh As Double = starth
                     Dim rlhigh As Double = endh
 
@@ -299,7 +299,7 @@ Partial Public Class GXLine
 
                         ' Embed types 方沟, 管沟 and 矩形管沟 follow the same bottom-based rule as the
                         ' types above.
-                        If ziplaying = "方沟" Or ziplaying = "管沟" Or ziplaying = "矩形管沟" Then
+                        If burialMode = "方沟" Or burialMode = "管沟" Or burialMode = "矩形管沟" Then
                             startbottom = Convert.ToString(elhigh - Convert.ToDouble(sstart)).Trim()
                             startcrow = Convert.ToString(elhigh - Convert.ToDouble(sstart) + Convert.ToDouble(xj)).Trim()
                         Else
@@ -317,7 +317,7 @@ Partial Public Class GXLine
                         endcrow = Convert.ToString(rlhigh - Convert.ToDouble(bstart) + Convert.ToDouble(xj)).Trim()
                     Else
 
-                        If ziplaying = "方沟" Or ziplaying = "管沟" Or ziplaying = "矩形管沟" Then
+                        If burialMode = "方沟" Or burialMode = "管沟" Or burialMode = "矩形管沟" Then
                             endbottom = Convert.ToString(rlhigh - Convert.ToDouble(bstart)).Trim()
                             endcrow = Convert.ToString(rlhigh - Convert.ToDouble(bstart) + Convert.ToDouble(xj)).Trim()
                         Else

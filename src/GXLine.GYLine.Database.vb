@@ -63,21 +63,21 @@ Partial Public Class GXLine
             cmd.ExecuteNonQuery()
             Try
                 If Type <> "" Then
-                    Dim Cizo As String, len As String = "0"
+                    Dim pipeSize As String, len As String = "0"
                     Dim s, e As String
                     Dim starty, enddy As Double
                     s = "" : e = ""
-                    Cizo = PSize : Dim xxi As Integer = 0
+                    pipeSize = PSize : Dim xIndex As Integer = 0
                     Dim d As String = EmbedMode : starty = starth : enddy = endh
                     s = S_Deep.ToString : e = E_Deep.ToString
                     Dim sstartb As String = "0", sendb As String = "0", estartb As String = "0", eendb As String = "0"
-                    If Cizo = "" Then Cizo = "0"
-                    xxi = 0
-                    xxi = Cizo.IndexOf("X")
-                    If xxi > 0 Then
-                        len = (Convert.ToDouble(Cizo.Substring(xxi + 1)) / 1000).ToString()
+                    If pipeSize = "" Then pipeSize = "0"
+                    xIndex = 0
+                    xIndex = pipeSize.IndexOf("X")
+                    If xIndex > 0 Then
+                        len = (Convert.ToDouble(pipeSize.Substring(xIndex + 1)) / 1000).ToString()
                     Else
-                        len = Convert.ToString(Convert.ToDouble(Cizo) / 1000)
+                        len = Convert.ToString(Convert.ToDouble(pipeSize) / 1000)
                     End If
                     If Type = "HS" Or Type = "YS" Or Type = "WS" Or Type = "AS" Then
                         sstartb = Convert.ToString(starty - Convert.ToDouble(s)).Trim : sendb = Convert.ToString(starty - Convert.ToDouble(s) + Convert.ToDouble(len)).Trim
@@ -209,22 +209,22 @@ Partial Public Class GXLine
             cmd.ExecuteNonQuery()
             Try
                 If Type <> "" Then
-                    Dim Cizo As String, len As String = "0"
+                    Dim pipeSize As String, len As String = "0"
                     Dim s, e As String
 
                     s = "" : e = ""
-                    Cizo = PSize : Dim xxi As Integer = 0
+                    pipeSize = PSize : Dim xIndex As Integer = 0
                     Dim d As String = EmbedMode : Dim starty, enddy As Double
                     starty = starth : enddy = endh
                     s = S_Deep.ToString : e = E_Deep.ToString
                     Dim sstartb As String = "0", sendb As String = "0", estartb As String = "0", eendb As String = "0"
-                    If Cizo = "" Then Cizo = "0"
-                    xxi = 0
-                    xxi = Cizo.IndexOf("X")
-                    If xxi > 0 Then
-                        len = (Convert.ToDouble(Cizo.Substring(xxi + 1)) / 1000).ToString()
+                    If pipeSize = "" Then pipeSize = "0"
+                    xIndex = 0
+                    xIndex = pipeSize.IndexOf("X")
+                    If xIndex > 0 Then
+                        len = (Convert.ToDouble(pipeSize.Substring(xIndex + 1)) / 1000).ToString()
                     Else
-                        len = Convert.ToString(Convert.ToDouble(Cizo) / 1000)
+                        len = Convert.ToString(Convert.ToDouble(pipeSize) / 1000)
                     End If
                     If Type = "HS" Or Type = "YS" Or Type = "WS" Or Type = "AS" Then
                         sstartb = Convert.ToString(starty - Convert.ToDouble(s)).Trim : sendb = Convert.ToString(starty - Convert.ToDouble(s) + Convert.ToDouble(len)).Trim

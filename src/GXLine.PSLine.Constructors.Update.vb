@@ -384,7 +384,7 @@ Partial Class GXLine
 
                     Dim size As String = PSize
                     Dim R As String = "0"
-                    Dim LAST As Integer
+                    Dim xIndex As Integer
                     Dim sstr As String = ""
                     Dim sstr2 As String = ""
 
@@ -406,13 +406,13 @@ Partial Class GXLine
 
 
 
-                    LAST = 0
+                    xIndex = 0
                     ' For a size with "X", R is the part after the "X". Sizes are divided by 1000,
                     ' e.g. "600" gives R = 0.6 and "800X600" also gives 0.6. When "X" is at index
                     ' 0, the whole string is parsed, which fails and triggers the catch above.
-                    LAST = size.IndexOf("X")
-                    If LAST > 0 Then
-                        R = (Convert.ToDouble(size.Substring(LAST + 1)) / 1000).ToString
+                    xIndex = size.IndexOf("X")
+                    If xIndex > 0 Then
+                        R = (Convert.ToDouble(size.Substring(xIndex + 1)) / 1000).ToString
                     Else
                         R = Convert.ToString(Convert.ToDouble(size) / 1000)
                     End If

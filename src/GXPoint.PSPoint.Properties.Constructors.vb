@@ -644,13 +644,13 @@ Partial Public Class GXPoint
             End Try
             ' The second database is found under syspath and opened the same way as the first.
             ' If it cannot be opened, Insert is skipped as well.
-            Dim xcxs_temp_db As String = syspath & "\gxsystem\GXSJBZK_SZ.mdb"
+            Dim mdbPath As String = syspath & "\gxsystem\GXSJBZK_SZ.mdb"
             Dim ocn2 As OleDbConnection = New OleDbConnection()
-            ocn2.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & xcxs_temp_db
+            ocn2.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & mdbPath
             Try
                 ocn2.Open()
             Catch
-                ocn2.ConnectionString = "provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & xcxs_temp_db
+                ocn2.ConnectionString = "provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & mdbPath
                 Try
                     ocn2.Open()
                 Catch

@@ -222,13 +222,13 @@ Partial Public Class GXPoint
             End Try
 
             '配置信息数据库
-            Dim dbanvil As String = syspath & "\gxsystem\GXSJBZK_SZ.mdb"
+            Dim mdbPath As String = syspath & "\gxsystem\GXSJBZK_SZ.mdb"
             Dim conn2 As New OleDb.OleDbConnection
-            conn2.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & dbanvil
+            conn2.ConnectionString = "provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & mdbPath
             Try
                 conn2.Open()
             Catch
-                conn2.ConnectionString = "provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & dbanvil
+                conn2.ConnectionString = "provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & mdbPath
                 Try
                     conn2.Open()
                 Catch

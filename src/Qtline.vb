@@ -411,7 +411,7 @@ Partial Public Class GXLine
                     Dim Thickness As String = "0"
                     Dim spipecrown As String = ""
                     Dim epipecrown As String = ""
-                    Dim pmodal As String = EmBed
+                    Dim burialMode As String = EmBed
                     Dim sbottom As Double = starth
                     Dim ebottom As Double = endh
                     spipecrown = S_Deep.ToString
@@ -425,10 +425,10 @@ Partial Public Class GXLine
                     If Pipesize = Nothing Then
                         Pipesize = "0"
                     End If
-                    Dim tuhao As Integer = 0
-                    tuhao = Pipesize.IndexOf("X")
-                    If tuhao > 0 Then
-                        Thickness = (Convert.ToDouble(Pipesize.Substring(tuhao + 1)) / 1000).ToString
+                    Dim xIndex As Integer = 0
+                    xIndex = Pipesize.IndexOf("X")
+                    If xIndex > 0 Then
+                        Thickness = (Convert.ToDouble(Pipesize.Substring(xIndex + 1)) / 1000).ToString
                     Else
                         Thickness = Convert.ToString((Convert.ToDouble(Pipesize)) / 1000)
                     End If
@@ -439,7 +439,7 @@ Partial Public Class GXLine
                     If Type = "HS" Or Type = "YS" Or Type = "WS" Or Type = "AS" Then
                         startbottom = Convert.ToString(sbottom - Convert.ToDouble(spipecrown)).Trim
                         startcrow = Convert.ToString(sbottom - Convert.ToDouble(spipecrown) + Convert.ToDouble(Thickness)).Trim
-                    ElseIf pmodal = "方沟" Or pmodal = "管沟" Or pmodal = "矩形管沟" Then
+                    ElseIf burialMode = "方沟" Or burialMode = "管沟" Or burialMode = "矩形管沟" Then
                         startbottom = Convert.ToString(sbottom - Convert.ToDouble(spipecrown)).Trim
                         startcrow = Convert.ToString(sbottom - Convert.ToDouble(spipecrown) + Convert.ToDouble(Thickness)).Trim
                     Else
@@ -450,7 +450,7 @@ Partial Public Class GXLine
                     If Type = "HS" Or Type = "YS" Or Type = "WS" Or Type = "AS" Then
                         endbottom = Convert.ToString(ebottom - Convert.ToDouble(epipecrown)).Trim
                         endcrow = Convert.ToString(ebottom - Convert.ToDouble(epipecrown) + Convert.ToDouble(Thickness)).Trim
-                    ElseIf pmodal = "方沟" Or pmodal = "管沟" Or pmodal = "矩形管沟" Then
+                    ElseIf burialMode = "方沟" Or burialMode = "管沟" Or burialMode = "矩形管沟" Then
                         endbottom = Convert.ToString(ebottom - Convert.ToDouble(epipecrown)).Trim
                         endcrow = Convert.ToString(ebottom - Convert.ToDouble(epipecrown) + Convert.ToDouble(Thickness)).Trim
                     Else

@@ -964,64 +964,64 @@ Public Class pointsx
             ' attribute starts blank.
             If isPoint = True Then                          '以下为生成新分属性
                 If dalei = "GS" Then     '钢塑管
-                    Dim asd As New GXPoint.GSPoint(Module1.SurveyDbPath)
-                    asd.管线点类别 = zilei
-                    PropertyGrid1.SelectedObject = asd
+                    Dim newPoint As New GXPoint.GSPoint(Module1.SurveyDbPath)
+                    newPoint.管线点类别 = zilei
+                    PropertyGrid1.SelectedObject = newPoint
                 ElseIf dalei = "PS" Then            '排水
-                    Dim ass As New GXPoint.PSPoint(Module1.SurveyDbPath)
-                    ass.管线点类别 = zilei
-                    PropertyGrid1.SelectedObject = ass
+                    Dim newPoint As New GXPoint.PSPoint(Module1.SurveyDbPath)
+                    newPoint.管线点类别 = zilei
+                    PropertyGrid1.SelectedObject = newPoint
                 ElseIf dalei = "DL" Then
-                    Dim assd As New GXPoint.DLPoint(Module1.SurveyDbPath)
-                    assd.管线点类别 = zilei
-                    PropertyGrid1.SelectedObject = assd
+                    Dim newPoint As New GXPoint.DLPoint(Module1.SurveyDbPath)
+                    newPoint.管线点类别 = zilei
+                    PropertyGrid1.SelectedObject = newPoint
                 ElseIf dalei = "TX" Then
-                    Dim a1 As New GXPoint.TXPoint(Module1.SurveyDbPath)
-                    a1.管线点类别 = zilei
-                    PropertyGrid1.SelectedObject = a1
+                    Dim newPoint As New GXPoint.TXPoint(Module1.SurveyDbPath)
+                    newPoint.管线点类别 = zilei
+                    PropertyGrid1.SelectedObject = newPoint
                 ElseIf dalei = "RQ" Then
-                    Dim a2 As New GXPoint.RQPoint(Module1.SurveyDbPath)
-                    a2.管线点类别 = zilei
-                    PropertyGrid1.SelectedObject = a2
+                    Dim newPoint As New GXPoint.RQPoint(Module1.SurveyDbPath)
+                    newPoint.管线点类别 = zilei
+                    PropertyGrid1.SelectedObject = newPoint
                 ElseIf dalei = "GY" Then
-                    Dim a3 As New GXPoint.GYPoint(Module1.SurveyDbPath)
-                    a3.管线点类别 = zilei
-                    PropertyGrid1.SelectedObject = a3
+                    Dim newPoint As New GXPoint.GYPoint(Module1.SurveyDbPath)
+                    newPoint.管线点类别 = zilei
+                    PropertyGrid1.SelectedObject = newPoint
                 Else
-                    Dim a8 As New GXPoint.QTPoint(Module1.SurveyDbPath)
-                    a8.管线点类别 = zilei
-                    PropertyGrid1.SelectedObject = a8
+                    Dim newPoint As New GXPoint.QTPoint(Module1.SurveyDbPath)
+                    newPoint.管线点类别 = zilei
+                    PropertyGrid1.SelectedObject = newPoint
                 End If
                 add = True
             Else                                              '以下生成新管线属性
                 If dalei = "GS" Then
-                    Dim luasd4 As New GXLine.GSLine(Module1.SurveyDbPath)
-                    luasd4.管线类别 = zilei
-                    PropertyGrid1.SelectedObject = luasd4
+                    Dim newLine As New GXLine.GSLine(Module1.SurveyDbPath)
+                    newLine.管线类别 = zilei
+                    PropertyGrid1.SelectedObject = newLine
                 ElseIf dalei = "PS" Then
-                    Dim luasd5 As New GXLine.PSLine(Module1.SurveyDbPath)
-                    luasd5.管线类别 = zilei
-                    PropertyGrid1.SelectedObject = luasd5
+                    Dim newLine As New GXLine.PSLine(Module1.SurveyDbPath)
+                    newLine.管线类别 = zilei
+                    PropertyGrid1.SelectedObject = newLine
                 ElseIf dalei = "DL" Then
-                    Dim luasd5 As New GXLine.DLLine(Module1.SurveyDbPath)
-                    luasd5.管线类别 = zilei
-                    PropertyGrid1.SelectedObject = luasd5
+                    Dim newLine As New GXLine.DLLine(Module1.SurveyDbPath)
+                    newLine.管线类别 = zilei
+                    PropertyGrid1.SelectedObject = newLine
                 ElseIf dalei = "TX" Then
-                    Dim luasd5 As New GXLine.TXLine(Module1.SurveyDbPath)
-                    luasd5.管线类别 = zilei
-                    PropertyGrid1.SelectedObject = luasd5
+                    Dim newLine As New GXLine.TXLine(Module1.SurveyDbPath)
+                    newLine.管线类别 = zilei
+                    PropertyGrid1.SelectedObject = newLine
                 ElseIf dalei = "RQ" Then
-                    Dim luasd5 As New GXLine.RQLine(Module1.SurveyDbPath)
-                    luasd5.管线类别 = zilei
-                    PropertyGrid1.SelectedObject = luasd5
+                    Dim newLine As New GXLine.RQLine(Module1.SurveyDbPath)
+                    newLine.管线类别 = zilei
+                    PropertyGrid1.SelectedObject = newLine
                 ElseIf dalei = "GY" Then
-                    Dim luasd5 As New GXLine.GYLine(Module1.SurveyDbPath)
-                    luasd5.管线类别 = zilei
-                    PropertyGrid1.SelectedObject = luasd5
+                    Dim newLine As New GXLine.GYLine(Module1.SurveyDbPath)
+                    newLine.管线类别 = zilei
+                    PropertyGrid1.SelectedObject = newLine
                 Else
-                    Dim luasd5 As New GXLine.QTLine(Module1.SurveyDbPath)
-                    luasd5.管线类别 = zilei
-                    PropertyGrid1.SelectedObject = luasd5
+                    Dim newLine As New GXLine.QTLine(Module1.SurveyDbPath)
+                    newLine.管线类别 = zilei
+                    PropertyGrid1.SelectedObject = newLine
                 End If
                 add = True
             End If
@@ -1125,91 +1125,91 @@ Public Class pointsx
             ' pointbb and pointss are the two window corners, in drawing order, x then y.
             Dim pointbb(2) As Double, pointss(2) As Double
             If TypeOf selectobj Is GXPoint.GSPoint Then
-                Dim luasd1 As GXPoint.GSPoint = selectobj
+                Dim selectedPoint As GXPoint.GSPoint = selectobj
                 ' For a point the window is a 20-unit square centred on it.
-                pointbb(0) = luasd1.Y坐标 + 10
-                pointbb(1) = luasd1.X坐标 + 10
-                pointss(0) = luasd1.Y坐标 - 10
-                pointss(1) = luasd1.X坐标 - 10
+                pointbb(0) = selectedPoint.Y坐标 + 10
+                pointbb(1) = selectedPoint.X坐标 + 10
+                pointss(0) = selectedPoint.Y坐标 - 10
+                pointss(1) = selectedPoint.X坐标 - 10
             ElseIf TypeOf selectobj Is GXPoint.PSPoint Then
-                Dim luasd2 As GXPoint.PSPoint = selectobj
-                pointbb(0) = luasd2.Y坐标 + 10
-                pointbb(1) = luasd2.X坐标 + 10
-                pointss(0) = luasd2.Y坐标 - 10
-                pointss(1) = luasd2.X坐标 - 10
+                Dim selectedPoint As GXPoint.PSPoint = selectobj
+                pointbb(0) = selectedPoint.Y坐标 + 10
+                pointbb(1) = selectedPoint.X坐标 + 10
+                pointss(0) = selectedPoint.Y坐标 - 10
+                pointss(1) = selectedPoint.X坐标 - 10
             ElseIf TypeOf selectobj Is GXPoint.DLPoint Then
-                Dim luasd2 As GXPoint.DLPoint = selectobj
-                pointbb(0) = luasd2.Y坐标 + 10
-                pointbb(1) = luasd2.X坐标 + 10
-                pointss(0) = luasd2.Y坐标 - 10
-                pointss(1) = luasd2.X坐标 - 10
+                Dim selectedPoint As GXPoint.DLPoint = selectobj
+                pointbb(0) = selectedPoint.Y坐标 + 10
+                pointbb(1) = selectedPoint.X坐标 + 10
+                pointss(0) = selectedPoint.Y坐标 - 10
+                pointss(1) = selectedPoint.X坐标 - 10
             ElseIf TypeOf selectobj Is GXPoint.TXPoint Then
-                Dim luasd2 As GXPoint.TXPoint = selectobj
-                pointbb(0) = luasd2.Y坐标 + 10
-                pointbb(1) = luasd2.X坐标 + 10
-                pointss(0) = luasd2.Y坐标 - 10
-                pointss(1) = luasd2.X坐标 - 10
+                Dim selectedPoint As GXPoint.TXPoint = selectobj
+                pointbb(0) = selectedPoint.Y坐标 + 10
+                pointbb(1) = selectedPoint.X坐标 + 10
+                pointss(0) = selectedPoint.Y坐标 - 10
+                pointss(1) = selectedPoint.X坐标 - 10
             ElseIf TypeOf selectobj Is GXPoint.RQPoint Then
-                Dim luasd2 As GXPoint.RQPoint = selectobj
-                pointbb(0) = luasd2.Y坐标 + 10
-                pointbb(1) = luasd2.X坐标 + 10
-                pointss(0) = luasd2.Y坐标 - 10
-                pointss(1) = luasd2.X坐标 - 10
+                Dim selectedPoint As GXPoint.RQPoint = selectobj
+                pointbb(0) = selectedPoint.Y坐标 + 10
+                pointbb(1) = selectedPoint.X坐标 + 10
+                pointss(0) = selectedPoint.Y坐标 - 10
+                pointss(1) = selectedPoint.X坐标 - 10
             ElseIf TypeOf selectobj Is GXPoint.GYPoint Then
-                Dim luasd2 As GXPoint.GYPoint = selectobj
-                pointbb(0) = luasd2.Y坐标 + 10
-                pointbb(1) = luasd2.X坐标 + 10
-                pointss(0) = luasd2.Y坐标 - 10
-                pointss(1) = luasd2.X坐标 - 10
+                Dim selectedPoint As GXPoint.GYPoint = selectobj
+                pointbb(0) = selectedPoint.Y坐标 + 10
+                pointbb(1) = selectedPoint.X坐标 + 10
+                pointss(0) = selectedPoint.Y坐标 - 10
+                pointss(1) = selectedPoint.X坐标 - 10
             ElseIf TypeOf selectobj Is GXPoint.QTPoint Then
-                Dim luasd2 As GXPoint.QTPoint = selectobj
-                pointbb(0) = luasd2.Y坐标 + 10
-                pointbb(1) = luasd2.X坐标 + 10
-                pointss(0) = luasd2.Y坐标 - 10
-                pointss(1) = luasd2.X坐标 - 10
+                Dim selectedPoint As GXPoint.QTPoint = selectobj
+                pointbb(0) = selectedPoint.Y坐标 + 10
+                pointbb(1) = selectedPoint.X坐标 + 10
+                pointss(0) = selectedPoint.Y坐标 - 10
+                pointss(1) = selectedPoint.X坐标 - 10
             ElseIf TypeOf selectobj Is GXLine.GSLine Then
-                Dim luasd3 As GXLine.GSLine = selectobj
+                Dim selectedLine As GXLine.GSLine = selectobj
                 ' For a line the corners are the start plus 10 and the end minus 10 on each axis.
-                pointbb(0) = luasd3.起点Y + 10
-                pointbb(1) = luasd3.起点X + 10
-                pointss(0) = luasd3.终点Y - 10
-                pointss(1) = luasd3.终点X - 10
+                pointbb(0) = selectedLine.起点Y + 10
+                pointbb(1) = selectedLine.起点X + 10
+                pointss(0) = selectedLine.终点Y - 10
+                pointss(1) = selectedLine.终点X - 10
             ElseIf TypeOf selectobj Is GXLine.PSLine Then
-                Dim luasd3 As GXLine.PSLine = selectobj
-                pointbb(0) = luasd3.起点Y + 10
-                pointbb(1) = luasd3.起点X + 10
-                pointss(0) = luasd3.终点Y - 10
-                pointss(1) = luasd3.终点X - 10
+                Dim selectedLine As GXLine.PSLine = selectobj
+                pointbb(0) = selectedLine.起点Y + 10
+                pointbb(1) = selectedLine.起点X + 10
+                pointss(0) = selectedLine.终点Y - 10
+                pointss(1) = selectedLine.终点X - 10
             ElseIf TypeOf selectobj Is GXLine.DLLine Then
-                Dim luasd3 As GXLine.DLLine = selectobj
-                pointbb(0) = luasd3.起点Y + 10
-                pointbb(1) = luasd3.起点X + 10
-                pointss(0) = luasd3.终点Y - 10
-                pointss(1) = luasd3.终点X - 10
+                Dim selectedLine As GXLine.DLLine = selectobj
+                pointbb(0) = selectedLine.起点Y + 10
+                pointbb(1) = selectedLine.起点X + 10
+                pointss(0) = selectedLine.终点Y - 10
+                pointss(1) = selectedLine.终点X - 10
             ElseIf TypeOf selectobj Is GXLine.TXLine Then
-                Dim luasd3 As GXLine.TXLine = selectobj
-                pointbb(0) = luasd3.起点Y + 10
-                pointbb(1) = luasd3.起点X + 10
-                pointss(0) = luasd3.终点Y - 10
-                pointss(1) = luasd3.终点X - 10
+                Dim selectedLine As GXLine.TXLine = selectobj
+                pointbb(0) = selectedLine.起点Y + 10
+                pointbb(1) = selectedLine.起点X + 10
+                pointss(0) = selectedLine.终点Y - 10
+                pointss(1) = selectedLine.终点X - 10
             ElseIf TypeOf selectobj Is GXLine.RQLine Then
-                Dim luasd3 As GXLine.RQLine = selectobj
-                pointbb(0) = luasd3.起点Y + 10
-                pointbb(1) = luasd3.起点X + 10
-                pointss(0) = luasd3.终点Y - 10
-                pointss(1) = luasd3.终点X - 10
+                Dim selectedLine As GXLine.RQLine = selectobj
+                pointbb(0) = selectedLine.起点Y + 10
+                pointbb(1) = selectedLine.起点X + 10
+                pointss(0) = selectedLine.终点Y - 10
+                pointss(1) = selectedLine.终点X - 10
             ElseIf TypeOf selectobj Is GXLine.GYLine Then
-                Dim luasd3 As GXLine.GYLine = selectobj
-                pointbb(0) = luasd3.起点Y + 10
-                pointbb(1) = luasd3.起点X + 10
-                pointss(0) = luasd3.终点Y - 10
-                pointss(1) = luasd3.终点X - 10
+                Dim selectedLine As GXLine.GYLine = selectobj
+                pointbb(0) = selectedLine.起点Y + 10
+                pointbb(1) = selectedLine.起点X + 10
+                pointss(0) = selectedLine.终点Y - 10
+                pointss(1) = selectedLine.终点X - 10
             ElseIf TypeOf selectobj Is GXLine.QTLine Then
-                Dim luasd3 As GXLine.QTLine = selectobj
-                pointbb(0) = luasd3.起点Y + 10
-                pointbb(1) = luasd3.起点X + 10
-                pointss(0) = luasd3.终点Y - 10
-                pointss(1) = luasd3.终点X - 10
+                Dim selectedLine As GXLine.QTLine = selectobj
+                pointbb(0) = selectedLine.起点Y + 10
+                pointbb(1) = selectedLine.起点X + 10
+                pointss(0) = selectedLine.终点Y - 10
+                pointss(1) = selectedLine.终点X - 10
             End If
             ' ZOOM Window with the two corners; the trailing space ends the input. The numbers are
             ' joined to the command text in the current culture's format.
