@@ -180,12 +180,12 @@ Public Class pointsx
                 ' when X decreases and π/2 when it increases. A zero-length segment matches none
                 ' of the four tests and keeps jd and linejd at 0.
                 If 管线.起点X > 管线.终点X And 管线.起点Y = 管线.终点Y Then
-                    jd = Trim(Str(3 * 3.1415926 / 2))
-                    linejd = Trim(Str(3 * 3.1415926 / 2))
+                    jd = Trim(Str(3 * PI / 2))
+                    linejd = Trim(Str(3 * PI / 2))
                 End If
                 If 管线.起点X < 管线.终点X And 管线.起点Y = 管线.终点Y Then
-                    jd = Trim(Str(3.1415926 / 2))
-                    linejd = Trim(Str(3.1415926 / 2))
+                    jd = Trim(Str(PI / 2))
+                    linejd = Trim(Str(PI / 2))
                 End If
                 ' linejd is the direction from start to end in drawing terms. jd is that direction
                 ' folded into -π/2..π/2, so the label text never reads upside down. Example: start
@@ -193,7 +193,7 @@ Public Class pointsx
                 ' linejd is -0.785 + π = 2.356 (135°).
                 If 管线.起点Y > 管线.终点Y Then
                     jd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
-                    linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y)) + 3.1415926
+                    linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y)) + PI
                 End If
                 If 管线.起点Y < 管线.终点Y Then
                     jd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
@@ -201,14 +201,14 @@ Public Class pointsx
                 End If
                 ' Math.Atan results never fall in this range. Only the values set above for
                 ' segments with equal Y can.
-                If jd > 3.1415926 / 2 And jd <= 3 * 3.1415926 / 2 Then
+                If jd > PI / 2 And jd <= 3 * PI / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 + 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 - 0.3 * Math.Cos(jd)
                 End If
                 ' The label goes at the segment midpoint, shifted 0.3 units at right angles to the
                 ' text, on its left side. For the example above the midpoint is drawing (45, 105)
                 ' and the label lands at (45.212, 105.212).
-                If jd <= 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
+                If jd <= PI / 2 Or jd > 3 * PI / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 - 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 + 0.3 * Math.Cos(jd)
                 End If
@@ -228,26 +228,26 @@ Public Class pointsx
                 SelectedEntity = acaddoc.HandleToObject(Module1.addline(qdpoint, zdpoint, 0).Handle.ToString())
                 Dim jd As Double, pspos(2) As Double, linejd As Double, linex As Double, liney As Double
                 If 管线.起点X > 管线.终点X And 管线.起点Y = 管线.终点Y Then
-                    jd = Trim(Str(3 * 3.1415926 / 2))
-                    linejd = Trim(Str(3 * 3.1415926 / 2))
+                    jd = Trim(Str(3 * PI / 2))
+                    linejd = Trim(Str(3 * PI / 2))
                 End If
                 If 管线.起点X < 管线.终点X And 管线.起点Y = 管线.终点Y Then
-                    jd = Trim(Str(3.1415926 / 2))
-                    linejd = Trim(Str(3.1415926 / 2))
+                    jd = Trim(Str(PI / 2))
+                    linejd = Trim(Str(PI / 2))
                 End If
                 If 管线.起点Y > 管线.终点Y Then
                     jd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
-                    linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y)) + 3.1415926
+                    linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y)) + PI
                 End If
                 If 管线.起点Y < 管线.终点Y Then
                     jd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
                     linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
                 End If
-                If jd > 3.1415926 / 2 And jd <= 3 * 3.1415926 / 2 Then
+                If jd > PI / 2 And jd <= 3 * PI / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 + 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 - 0.3 * Math.Cos(jd)
                 End If
-                If jd <= 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
+                If jd <= PI / 2 Or jd > 3 * PI / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 - 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 + 0.3 * Math.Cos(jd)
                 End If
@@ -268,26 +268,26 @@ Public Class pointsx
                 SelectedEntity = acaddoc.HandleToObject(Module1.addline(qdpoint, zdpoint, 0).Handle.ToString())
                 Dim jd As Double, pspos(2) As Double, linejd As Double, linex As Double, liney As Double
                 If 管线.起点X > 管线.终点X And 管线.起点Y = 管线.终点Y Then
-                    jd = Trim(Str(3 * 3.1415926 / 2))
-                    linejd = Trim(Str(3 * 3.1415926 / 2))
+                    jd = Trim(Str(3 * PI / 2))
+                    linejd = Trim(Str(3 * PI / 2))
                 End If
                 If 管线.起点X < 管线.终点X And 管线.起点Y = 管线.终点Y Then
-                    jd = Trim(Str(3.1415926 / 2))
-                    linejd = Trim(Str(3.1415926 / 2))
+                    jd = Trim(Str(PI / 2))
+                    linejd = Trim(Str(PI / 2))
                 End If
                 If 管线.起点Y > 管线.终点Y Then
                     jd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
-                    linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y)) + 3.1415926
+                    linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y)) + PI
                 End If
                 If 管线.起点Y < 管线.终点Y Then
                     jd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
                     linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
                 End If
-                If jd > 3.1415926 / 2 And jd <= 3 * 3.1415926 / 2 Then
+                If jd > PI / 2 And jd <= 3 * PI / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 + 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 - 0.3 * Math.Cos(jd)
                 End If
-                If jd <= 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
+                If jd <= PI / 2 Or jd > 3 * PI / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 - 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 + 0.3 * Math.Cos(jd)
                 End If
@@ -304,26 +304,26 @@ Public Class pointsx
                 SelectedEntity = acaddoc.HandleToObject(Module1.addline(qdpoint, zdpoint, 0).Handle.ToString())
                 Dim jd As Double, pspos(2) As Double, linejd As Double, linex As Double, liney As Double
                 If 管线.起点X > 管线.终点X And 管线.起点Y = 管线.终点Y Then
-                    jd = Trim(Str(3 * 3.1415926 / 2))
-                    linejd = Trim(Str(3 * 3.1415926 / 2))
+                    jd = Trim(Str(3 * PI / 2))
+                    linejd = Trim(Str(3 * PI / 2))
                 End If
                 If 管线.起点X < 管线.终点X And 管线.起点Y = 管线.终点Y Then
-                    jd = Trim(Str(3.1415926 / 2))
-                    linejd = Trim(Str(3.1415926 / 2))
+                    jd = Trim(Str(PI / 2))
+                    linejd = Trim(Str(PI / 2))
                 End If
                 If 管线.起点Y > 管线.终点Y Then
                     jd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
-                    linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y)) + 3.1415926
+                    linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y)) + PI
                 End If
                 If 管线.起点Y < 管线.终点Y Then
                     jd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
                     linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
                 End If
-                If jd > 3.1415926 / 2 And jd <= 3 * 3.1415926 / 2 Then
+                If jd > PI / 2 And jd <= 3 * PI / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 + 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 - 0.3 * Math.Cos(jd)
                 End If
-                If jd <= 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
+                If jd <= PI / 2 Or jd > 3 * PI / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 - 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 + 0.3 * Math.Cos(jd)
                 End If
@@ -340,26 +340,26 @@ Public Class pointsx
                 SelectedEntity = acaddoc.HandleToObject(Module1.addline(qdpoint, zdpoint, 0).Handle.ToString())
                 Dim jd As Double, pspos(2) As Double, linejd As Double, linex As Double, liney As Double
                 If 管线.起点X > 管线.终点X And 管线.起点Y = 管线.终点Y Then
-                    jd = Trim(Str(3 * 3.1415926 / 2))
-                    linejd = Trim(Str(3 * 3.1415926 / 2))
+                    jd = Trim(Str(3 * PI / 2))
+                    linejd = Trim(Str(3 * PI / 2))
                 End If
                 If 管线.起点X < 管线.终点X And 管线.起点Y = 管线.终点Y Then
-                    jd = Trim(Str(3.1415926 / 2))
-                    linejd = Trim(Str(3.1415926 / 2))
+                    jd = Trim(Str(PI / 2))
+                    linejd = Trim(Str(PI / 2))
                 End If
                 If 管线.起点Y > 管线.终点Y Then
                     jd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
-                    linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y)) + 3.1415926
+                    linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y)) + PI
                 End If
                 If 管线.起点Y < 管线.终点Y Then
                     jd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
                     linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
                 End If
-                If jd > 3.1415926 / 2 And jd <= 3 * 3.1415926 / 2 Then
+                If jd > PI / 2 And jd <= 3 * PI / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 + 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 - 0.3 * Math.Cos(jd)
                 End If
-                If jd <= 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
+                If jd <= PI / 2 Or jd > 3 * PI / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 - 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 + 0.3 * Math.Cos(jd)
                 End If
@@ -376,26 +376,26 @@ Public Class pointsx
                 SelectedEntity = acaddoc.HandleToObject(Module1.addline(qdpoint, zdpoint, 0).Handle.ToString())
                 Dim jd As Double, pspos(2) As Double, linejd As Double, linex As Double, liney As Double
                 If 管线.起点X > 管线.终点X And 管线.起点Y = 管线.终点Y Then
-                    jd = Trim(Str(3 * 3.1415926 / 2))
-                    linejd = Trim(Str(3 * 3.1415926 / 2))
+                    jd = Trim(Str(3 * PI / 2))
+                    linejd = Trim(Str(3 * PI / 2))
                 End If
                 If 管线.起点X < 管线.终点X And 管线.起点Y = 管线.终点Y Then
-                    jd = Trim(Str(3.1415926 / 2))
-                    linejd = Trim(Str(3.1415926 / 2))
+                    jd = Trim(Str(PI / 2))
+                    linejd = Trim(Str(PI / 2))
                 End If
                 If 管线.起点Y > 管线.终点Y Then
                     jd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
-                    linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y)) + 3.1415926
+                    linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y)) + PI
                 End If
                 If 管线.起点Y < 管线.终点Y Then
                     jd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
                     linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
                 End If
-                If jd > 3.1415926 / 2 And jd <= 3 * 3.1415926 / 2 Then
+                If jd > PI / 2 And jd <= 3 * PI / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 + 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 - 0.3 * Math.Cos(jd)
                 End If
-                If jd <= 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
+                If jd <= PI / 2 Or jd > 3 * PI / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 - 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 + 0.3 * Math.Cos(jd)
                 End If
@@ -412,26 +412,26 @@ Public Class pointsx
                 SelectedEntity = acaddoc.HandleToObject(Module1.addline(qdpoint, zdpoint, 0).Handle.ToString())
                 Dim jd As Double, pspos(2) As Double, linejd As Double, linex As Double, liney As Double
                 If 管线.起点X > 管线.终点X And 管线.起点Y = 管线.终点Y Then
-                    jd = Trim(Str(3 * 3.1415926 / 2))
-                    linejd = Trim(Str(3 * 3.1415926 / 2))
+                    jd = Trim(Str(3 * PI / 2))
+                    linejd = Trim(Str(3 * PI / 2))
                 End If
                 If 管线.起点X < 管线.终点X And 管线.起点Y = 管线.终点Y Then
-                    jd = Trim(Str(3.1415926 / 2))
-                    linejd = Trim(Str(3.1415926 / 2))
+                    jd = Trim(Str(PI / 2))
+                    linejd = Trim(Str(PI / 2))
                 End If
                 If 管线.起点Y > 管线.终点Y Then
                     jd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
-                    linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y)) + 3.1415926
+                    linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y)) + PI
                 End If
                 If 管线.起点Y < 管线.终点Y Then
                     jd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
                     linejd = Math.Atan((管线.起点X - 管线.终点X) / (管线.起点Y - 管线.终点Y))
                 End If
-                If jd > 3.1415926 / 2 And jd <= 3 * 3.1415926 / 2 Then
+                If jd > PI / 2 And jd <= 3 * PI / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 + 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 - 0.3 * Math.Cos(jd)
                 End If
-                If jd <= 3.1415926 / 2 Or jd > 3 * 3.1415926 / 2 Then
+                If jd <= PI / 2 Or jd > 3 * PI / 2 Then
                     liney = (管线.起点Y + 管线.终点Y) / 2 - 0.3 * Math.Sin(jd)
                     linex = (管线.起点X + 管线.终点X) / 2 + 0.3 * Math.Cos(jd)
                 End If
