@@ -378,10 +378,10 @@ Partial Public Class GXLine
             values.Add(Me.Type)
             sb.Append("qdh = ?,")
             values.Add(Me.qdh)
-            sb.Append("S_Deep = " & Convert.ToString(Me.S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("S_Deep = " & SqlNumber(Me.S_Deep) & ",")
             sb.Append("zdh = ?,")
             values.Add(Me.zdh)
-            sb.Append("E_Deep = " & Convert.ToString(Me.E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("E_Deep = " & SqlNumber(Me.E_Deep) & ",")
             sb.Append("PSize = ?,")
             values.Add(Me.PSize)
             sb.Append("EmBed = ?,")
@@ -451,7 +451,7 @@ Partial Public Class GXLine
             comm.ExecuteNonQuery()
 
             '更新line坐标
-            strsql = "update Line set startx=" & Convert.ToString(startx, Globalization.CultureInfo.InvariantCulture) & ",starty=" & Convert.ToString(starty, Globalization.CultureInfo.InvariantCulture) & ",starth=" & Convert.ToString(starth, Globalization.CultureInfo.InvariantCulture) & ",endx=" & Convert.ToString(endx, Globalization.CultureInfo.InvariantCulture) & ",endy=" & Convert.ToString(endy, Globalization.CultureInfo.InvariantCulture) & ",endh=" & Convert.ToString(endh, Globalization.CultureInfo.InvariantCulture) & " where line.ID=" & FirstRowId
+            strsql = "update Line set startx=" & SqlNumber(startx) & ",starty=" & SqlNumber(starty) & ",starth=" & SqlNumber(starth) & ",endx=" & SqlNumber(endx) & ",endy=" & SqlNumber(endy) & ",endh=" & SqlNumber(endh) & " where line.ID=" & FirstRowId
             comm = New OleDb.OleDbCommand(strsql, conn1)
             comm.ExecuteNonQuery()
             '更新样db
@@ -543,10 +543,10 @@ Partial Public Class GXLine
             values.Add(Me.Type)
             sb.Append("qdh = ?,")
             values.Add(Me.zdh)
-            sb.Append("S_Deep = " & Convert.ToString(Me.E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("S_Deep = " & SqlNumber(Me.E_Deep) & ",")
             sb.Append("zdh = ?,")
             values.Add(Me.qdh)
-            sb.Append("E_Deep = " & Convert.ToString(Me.S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("E_Deep = " & SqlNumber(Me.S_Deep) & ",")
             sb.Append("PSize = ?,")
             values.Add(Me.PSize)
             sb.Append("EmBed = ?,")
@@ -594,12 +594,12 @@ Partial Public Class GXLine
             values.Add(ZType)
             ' The reverse row's coordinates are swapped inside this statement, while the forward
             ' row's coordinates are written by a separate statement above.
-            sb.Append("startx = " & Convert.ToString(Me.endx, Globalization.CultureInfo.InvariantCulture) & ",")
-            sb.Append("starty = " & Convert.ToString(Me.endy, Globalization.CultureInfo.InvariantCulture) & ",")
-            sb.Append("starth = " & Convert.ToString(Me.endh, Globalization.CultureInfo.InvariantCulture) & ",")
-            sb.Append("endx = " & Convert.ToString(Me.startx, Globalization.CultureInfo.InvariantCulture) & ",")
-            sb.Append("endy = " & Convert.ToString(Me.starty, Globalization.CultureInfo.InvariantCulture) & ",")
-            sb.Append("endh = " & Convert.ToString(Me.starth, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("startx = " & SqlNumber(Me.endx) & ",")
+            sb.Append("starty = " & SqlNumber(Me.endy) & ",")
+            sb.Append("starth = " & SqlNumber(Me.endh) & ",")
+            sb.Append("endx = " & SqlNumber(Me.startx) & ",")
+            sb.Append("endy = " & SqlNumber(Me.starty) & ",")
+            sb.Append("endh = " & SqlNumber(Me.starth) & ",")
             sb.Length -= 1
             strsql = "update Line set " & sb.ToString() & " where ID=" & EndLineId
             comm = New OleDb.OleDbCommand(strsql, conn1)

@@ -57,13 +57,13 @@ Partial Public Class GXLine
             dbstr2.Append("[qdh],")
 
             ' Numeric fields are appended unquoted. Unset fields go in as 0.
-            dbstr1.Append(Convert.ToString(S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
+            dbstr1.Append(SqlNumber(S_Deep) & ",")
             dbstr2.Append("[S_Deep],")
 
             dbstr1.Append("'" + SqlText(EndNode) + "',")
             dbstr2.Append("[zdh],")
 
-            dbstr1.Append(Convert.ToString(E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
+            dbstr1.Append(SqlNumber(E_Deep) & ",")
             dbstr2.Append("[E_Deep],")
 
             dbstr1.Append("'" + SqlText(PSize) + "',")
@@ -78,22 +78,22 @@ Partial Public Class GXLine
             dbstr1.Append(ServiceLife & ",")
             dbstr2.Append("[ServiceLife],")
 
-            dbstr1.Append(Convert.ToString(startx, Globalization.CultureInfo.InvariantCulture) & ",")
+            dbstr1.Append(SqlNumber(startx) & ",")
             dbstr2.Append("[startx],")
 
-            dbstr1.Append(Convert.ToString(starty, Globalization.CultureInfo.InvariantCulture) & ",")
+            dbstr1.Append(SqlNumber(starty) & ",")
             dbstr2.Append("[starty],")
 
-            dbstr1.Append(Convert.ToString(starth, Globalization.CultureInfo.InvariantCulture) & ",")
+            dbstr1.Append(SqlNumber(starth) & ",")
             dbstr2.Append("[starth],")
 
-            dbstr1.Append(Convert.ToString(endx, Globalization.CultureInfo.InvariantCulture) & ",")
+            dbstr1.Append(SqlNumber(endx) & ",")
             dbstr2.Append("[endx],")
 
-            dbstr1.Append(Convert.ToString(endy, Globalization.CultureInfo.InvariantCulture) & ",")
+            dbstr1.Append(SqlNumber(endy) & ",")
             dbstr2.Append("[endy],")
 
-            dbstr1.Append(Convert.ToString(endh, Globalization.CultureInfo.InvariantCulture) & ",")
+            dbstr1.Append(SqlNumber(endh) & ",")
             dbstr2.Append("[endh],")
 
             dbstr1.Append("'" + SqlText(Address) & "',")

@@ -195,9 +195,9 @@ Partial Public Class GXLine
             Dim sb As New StringBuilder
             sb.Append("Type = '" & SqlText(Type) & "',")
             sb.Append("qdh = '" & SqlText(_startNodeId) & "',")
-            sb.Append("S_Deep = " & Convert.ToString(S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("S_Deep = " & SqlNumber(S_Deep) & ",")
             sb.Append("zdh = '" & SqlText(_endNodeId) & "',")
-            sb.Append("E_Deep = " & Convert.ToString(E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("E_Deep = " & SqlNumber(E_Deep) & ",")
             sb.Append("PSize = '" & SqlText(PSize) & "',")
             sb.Append("EmBed = '" & SqlText(EmbedMode) & "',")
             sb.Append("Material = '" & SqlText(Material) & "',")
@@ -250,7 +250,7 @@ Partial Public Class GXLine
 
             ' The forward row's coordinates are written in a separate statement. The reverse row
             ' gets its swapped coordinates inside its main update below.
-            sql = "update Line set startx=" & Convert.ToString(startx, Globalization.CultureInfo.InvariantCulture) & ",starty=" & Convert.ToString(starty, Globalization.CultureInfo.InvariantCulture) & ",starth=" & Convert.ToString(starth, Globalization.CultureInfo.InvariantCulture) & ",endx=" & Convert.ToString(endx, Globalization.CultureInfo.InvariantCulture) & ",endy=" & Convert.ToString(endy, Globalization.CultureInfo.InvariantCulture) & ",endh=" & Convert.ToString(endh, Globalization.CultureInfo.InvariantCulture) & " where line.ID=" & StartLineId
+            sql = "update Line set startx=" & SqlNumber(startx) & ",starty=" & SqlNumber(starty) & ",starth=" & SqlNumber(starth) & ",endx=" & SqlNumber(endx) & ",endy=" & SqlNumber(endy) & ",endh=" & SqlNumber(endh) & " where line.ID=" & StartLineId
 
             cmd = New OleDbCommand(sql, conn1)
             cmd.ExecuteNonQuery()
@@ -353,9 +353,9 @@ Partial Public Class GXLine
             sb = New StringBuilder
             sb.Append("Type = '" & SqlText(Type) & "',")
             sb.Append("qdh = '" & SqlText(_endNodeId) & "',")
-            sb.Append("S_Deep = " & Convert.ToString(E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("S_Deep = " & SqlNumber(E_Deep) & ",")
             sb.Append("zdh = '" & SqlText(_startNodeId) & "',")
-            sb.Append("E_Deep = " & Convert.ToString(S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("E_Deep = " & SqlNumber(S_Deep) & ",")
             sb.Append("PSize = '" & SqlText(PSize) & "',")
             sb.Append("EmBed = '" & SqlText(EmbedMode) & "',")
             sb.Append("Material = '" & SqlText(Material) & "',")
@@ -382,12 +382,12 @@ Partial Public Class GXLine
             sb.Append("Code = '" & SqlText(code) & "',")
             sb.Append("Gxbh = '" & SqlText(_endNodeId & _startNodeId) & "',")
             sb.Append("ZType = '" & SqlText(Zdalei) & "',")
-            sb.Append("startx = " & Convert.ToString(endx, Globalization.CultureInfo.InvariantCulture) & ",")
-            sb.Append("starty = " & Convert.ToString(endy, Globalization.CultureInfo.InvariantCulture) & ",")
-            sb.Append("starth = " & Convert.ToString(endh, Globalization.CultureInfo.InvariantCulture) & ",")
-            sb.Append("endx = " & Convert.ToString(startx, Globalization.CultureInfo.InvariantCulture) & ",")
-            sb.Append("endy = " & Convert.ToString(starty, Globalization.CultureInfo.InvariantCulture) & ",")
-            sb.Append("endh = " & Convert.ToString(starth, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("startx = " & SqlNumber(endx) & ",")
+            sb.Append("starty = " & SqlNumber(endy) & ",")
+            sb.Append("starth = " & SqlNumber(endh) & ",")
+            sb.Append("endx = " & SqlNumber(startx) & ",")
+            sb.Append("endy = " & SqlNumber(starty) & ",")
+            sb.Append("endh = " & SqlNumber(starth) & ",")
             sb.Length -= 1
             sql = "update Line set " & sb.ToString & " where ID=" & EndLineId
 
@@ -430,9 +430,9 @@ Partial Public Class GXLine
             Dim sb As New StringBuilder
             sb.Append("Type = '" & SqlText(Type) & "',")
             sb.Append("qdh = '" & SqlText(_startNodeId) & "',")
-            sb.Append("S_Deep = " & Convert.ToString(S_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("S_Deep = " & SqlNumber(S_Deep) & ",")
             sb.Append("zdh = '" & SqlText(_endNodeId) & "',")
-            sb.Append("E_Deep = " & Convert.ToString(E_Deep, Globalization.CultureInfo.InvariantCulture) & ",")
+            sb.Append("E_Deep = " & SqlNumber(E_Deep) & ",")
             sb.Append("PSize = '" & SqlText(PSize) & "',")
             sb.Append("EmBed = '" & SqlText(EmbedMode) & "',")
             sb.Append("Material = '" & SqlText(Material) & "',")
@@ -475,7 +475,7 @@ Partial Public Class GXLine
             Dim cmd As New OleDbCommand(sql, conn1)
             cmd.ExecuteNonQuery()
 
-            sql = "update Line set startx=" & Convert.ToString(startx, Globalization.CultureInfo.InvariantCulture) & ",starty=" & Convert.ToString(starty, Globalization.CultureInfo.InvariantCulture) & ",starth=" & Convert.ToString(starth, Globalization.CultureInfo.InvariantCulture) & ",endx=" & Convert.ToString(endx, Globalization.CultureInfo.InvariantCulture) & ",endy=" & Convert.ToString(endy, Globalization.CultureInfo.InvariantCulture) & ",endh=" & Convert.ToString(endh, Globalization.CultureInfo.InvariantCulture) & " where line.ID=" & StartLineId
+            sql = "update Line set startx=" & SqlNumber(startx) & ",starty=" & SqlNumber(starty) & ",starth=" & SqlNumber(starth) & ",endx=" & SqlNumber(endx) & ",endy=" & SqlNumber(endy) & ",endh=" & SqlNumber(endh) & " where line.ID=" & StartLineId
 
             cmd = New OleDbCommand(sql, conn1)
             cmd.ExecuteNonQuery()
