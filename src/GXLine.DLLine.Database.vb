@@ -2,29 +2,29 @@ Imports System.Data.OleDb
 
 Partial Public Class GXLine
 
+    ''' <summary>
+    ''' Adds the value to the list and returns a bare "?" placeholder. OLE DB parameters bind by
+    ''' position, so SqlArg must be called in the same order the placeholders appear in the SQL
+    ''' text.
+    ''' </summary>
+    Friend Shared Function SqlArg(ByVal values As List(Of Object), ByVal value As Object) As String
+        values.Add(value)
+        Return "?"
+    End Function
+
+    ''' <summary>
+    ''' The "?" name is ignored because binding is by position. A Nothing value is sent as an
+    ''' empty string.
+    ''' </summary>
+    Friend Shared Function NewParamCommand(ByVal sql As String, ByVal conn As OleDbConnection, ByVal values As IEnumerable(Of Object)) As OleDbCommand
+        Dim cmd As New OleDbCommand(sql, conn)
+        For Each value As Object In values
+            cmd.Parameters.AddWithValue("?", If(value, ""))
+        Next
+        Return cmd
+    End Function
+
     Partial Public Class DLLine
-
-        ''' <summary>
-        ''' Adds the value to the list and returns a bare "?" placeholder. OLE DB parameters bind by
-        ''' position, so SqlArg must be called in the same order the placeholders appear in the SQL
-        ''' text.
-        ''' </summary>
-        Private Shared Function SqlArg(ByVal values As List(Of Object), ByVal value As Object) As String
-            values.Add(value)
-            Return "?"
-        End Function
-
-        ''' <summary>
-        ''' The "?" name is ignored because binding is by position. A Nothing value is sent as an
-        ''' empty string.
-        ''' </summary>
-        Private Shared Function NewParamCommand(ByVal sql As String, ByVal conn As OleDbConnection, ByVal values As IEnumerable(Of Object)) As OleDbCommand
-            Dim cmd As New OleDbCommand(sql, conn)
-            For Each value As Object In values
-                cmd.Parameters.AddWithValue("?", If(value, ""))
-            Next
-            Return cmd
-        End Function
 
         ''' <summary>
         ''' Writes the edited attributes to the forward row only, in three or four separate

@@ -417,6 +417,21 @@ Public Class EditingToolsTests
         EdGrid().材质 = "铜"
         EdPress(PointSettings, "ToolStripButton2")
         Assert.Equal({"铜,2X3"}, EdRows(db, "select Material,HXL from Line where qdh='YS1'"))
+        ' An industrial line: a note with an apostrophe is stored as typed in both rows, and in a copy of the line.
+        Exec(db, "update Line set Type='RL',ZType='GY' where qdh='YS1'")
+        Exec(db, "insert into Line(qdh,zdh,Type,ZType,FlowDir) values('YS9','YS1','RL','GY','-')")
+        Run("_sxcx ", EdLineFrom(2000, 1040))
+        EdGrid().备注 = "O'Neil"
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Equal({"O'Neil", "O'Neil"}, EdRows(db, "select Note from Line where 'YS1' in (qdh,zdh)"))
+        EdPress(PointSettings, "复制当前ToolStripMenuItem")
+        EdPress(PointSettings, "ToolStripDropDownButton1")
+        ClickStatus = "起点Y"
+        Run("", "2090,1060")
+        ClickStatus = "终点Y"
+        Run("", "2090,1090")
+        EdPress(PointSettings, "ToolStripButton2")
+        Assert.Equal({"+,O'Neil", "-,O'Neil"}, EdRows(db, "select FlowDir,Note from Line where starty=2090 order by ID"))
     End Sub
 
     <Fact>
@@ -532,6 +547,17 @@ Public Class EditingToolsTests
         EdPress(f, "ToolStripButton1")
         EdPress(f, "ToolStripButton3")
         Assert.Equal({"YS0,YS1,+", "YS1,YS0,-", "YS1,YS2,+", "YS2,YS1,-"}, EdRows(db, "select qdh,zdh,FlowDir from Line where Type='YS' order by qdh,zdh"))
+        f.Close()
+        ' An industrial point's line: a note with an apostrophe is stored as typed.
+        Exec(db, "update Point set Type='RL',ZType='GY' where DH='JS2'")
+        Exec(db, "update Line set Type='RL',ZType='GY' where 'JS2' in (qdh,zdh)")
+        Run("_sxcx ", EdBlockAt(2030, 1000))
+        EdPress(PointSettings, "编辑ToolStripMenuItem")
+        f = System.Windows.Forms.Application.OpenForms.OfType(Of 连接关系)().Last()
+        grid = CType(EdMember(f, "PropertyGrid1"), System.Windows.Forms.PropertyGrid)
+        grid.SelectedObject.备注 = "O'Neil"
+        EdPress(f, "ToolStripButton1")
+        Assert.Equal({"JS2,JS1"}, EdRows(db, "select qdh,zdh from Line where Note='O''Neil'"))
         f.Close()
     End Sub
 End Class
