@@ -575,6 +575,8 @@ Module Module1
                     ' Append the new layer to the Layer table and the transaction
                     layid = acLyrTbl.Add(acLyrTblRec)
                     myT.AddNewlyCreatedDBObject(acLyrTblRec, True)
+                Else
+                    layid = acLyrTbl(tcm)
                 End If
             Catch ex As System.Exception
                 Dim ex1 As String = ex.Message
@@ -582,6 +584,7 @@ Module Module1
             End Try
 
             myT.Commit()
+            Return layid
         End Using
     End Function
 
@@ -605,6 +608,8 @@ Module Module1
                     ' Append the new layer to the Layer table and the transaction
 
                     myT.AddNewlyCreatedDBObject(acLyrTblRec, True)
+                Else
+                    layid = acLyrTbl(tcm)
                 End If
             Catch ex As System.Exception
                 Dim ex1 As String = ex.Message
@@ -612,6 +617,7 @@ Module Module1
             End Try
 
             myT.Commit()
+            Return layid
         End Using
     End Function
     '根据施工证号码计算施工证的号码
