@@ -209,7 +209,7 @@ Partial Public Class PipelineCommands
                             acaddoc.ModelSpace.InsertBlock(ptc, syspath + "\gxsystem\TK500.dwg", 1, 1, 1, 0)
                             acaddoc.ActiveTextStyle = acaddoc.TextStyles.Item("GXTK")
                             acaddoc.ActiveLayer = acaddoc.Layers.Item("TK")
-                        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                        Catch ex As System.Exception
                         End Try
                         ' Neighbour numbers sit in three rows 4 units apart above the frame, at x
                         ' offsets 2, 9.5 and 17. The middle of the centre row stays empty; ns(0)
@@ -430,6 +430,8 @@ Partial Public Class PipelineCommands
             Loop
             FileClose(1)
         Catch ex As System.Exception
+            FileClose(1)
+            MsgBox(ex.Message)
         End Try
 
     End Sub

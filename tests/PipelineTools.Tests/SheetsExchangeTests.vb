@@ -61,6 +61,11 @@ Public Class SheetsExchangeTests
         Assert.Contains("9.50", t)
         ' Neighbours of sheet 1: 2 to its right, 3 above, 4 above right; its own number only in the title.
         Assert.Equal({"1", "2", "3", "4"}, t.Where(Function(s) s.Length = 1).OrderBy(Function(s) s).ToArray())
+        ' A sheet number that is not a whole number stops the run with a message; the list can be read again.
+        File.WriteAllLines(list, {"A,86000,9500,86250,9750"})
+        Assert.Contains("[MsgBox] ", Run("_gxzyff ", "ButtonGxzyff2"))
+        Run("_gxzyff ", "ButtonGxzyff1")
+        Assert.True(File.Exists(Path.Combine(dir, "A.dwg")))
     End Sub
 
     <Fact>
