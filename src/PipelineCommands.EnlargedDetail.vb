@@ -6,7 +6,7 @@ Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.AutoCAD.Colors
 Partial Public Class PipelineCommands
     Implements IExtensionApplication
-    <CommandMethod("fdt")>
+    <CommandMethod("fdt", CommandFlags.Session)>
     Public Sub fdt()
         On Error GoTo 100
 
