@@ -375,9 +375,11 @@ qd:
                 GoTo L0
             End If
             ghbh_s = prestr5.StringResult
-            ' A non-numeric elevation is not added to hList.
+            ' A non-numeric elevation takes the offered default, so hList stays in step with dhList.
             If IsNumeric(ghbh_s) Then
                 hList.Add(ghbh_s)
+            Else
+                hList.Add(ghgc)
             End If
 
 
