@@ -184,8 +184,6 @@ Partial Public Class PipelineCommands
         Catch ex As Exception
         End Try
 
-222:    If numfeatures_qxjbxx > 0 Then
-
             Try
                 ' Rounding happens before copying, so Point and Line receive the same
                 ' three-decimal values.
@@ -203,6 +201,8 @@ Partial Public Class PipelineCommands
                 nOK = myCmd.ExecuteNonQuery()
             Catch ex As Exception
             End Try
+
+222:    If numfeatures_qxjbxx > 0 Then
 
             Try
                 ' Start coordinates come from the point named by qdh and end coordinates from the

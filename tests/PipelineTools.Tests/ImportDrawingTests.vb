@@ -219,6 +219,12 @@ Public Class ImportDrawingTests
         Assert.Equal(Math.PI / 2, CDbl(l("BZJD")), 6)
         Assert.Equal({"+", "9.15", "9.3"}, {l("FlowDir").ToString, CDbl(l("startbottom")).ToString("0.0#"), CDbl(l("startcrow")).ToString("0.0#")})
         Assert.Equal("-", Query(db, "select FlowDir from Line where qdh='JS3' and zdh='JS2'").Rows(0)(0))
+        ' A project with points and no lines still takes the coordinates into its points.
+        Exec(db, "delete from Line")
+        Exec(db, "delete from ZB")
+        Exec(db, "update Point set X=0")
+        Run("_clsjdr ", csv, "")
+        Assert.Equal("20100", Query(db, "select X from Point where DH='JS2'").Rows(0)(0).ToString)
     End Sub
 
     <Fact>
@@ -323,9 +329,10 @@ Public Class ImportDrawingTests
         Dim db = NewProject()
         Run("_zjgxtc ")
         Run("_hzgx ", "13-200", "300,700", "JS10", "10.5", "7", "0", "")
-        Dim out = Run("_hzgx ", "PE200", "13-150", "300,700", "300,740", "JS12", "10.2", "1", "0", "1.0-1.1", "")
+        Dim out = Run("_hzgx ", "PE200", "13-150", "300,700", "300,740", "JS12", "高", "1", "0", "1.0-1.1", "")
         Assert.Contains("管线参数格式错误", out)
         Assert.Equal({"JS10", "JS12"}, ColumnOf(Query(db, "select DH from Point order by ID"), "DH"))
+        Assert.Equal("10.5", Query(db, "select High from Point where DH='JS12'").Rows(0)(0).ToString) ' a non-numeric elevation takes the default
         Assert.Equal({"JS10-JS12+", "JS12-JS10-"}, ColumnOf(Query(db, "select qdh || '-' || zdh || FlowDir as seg from Line order by ID"), "seg"))
         ' A segment drawn straight up is labelled beside its midpoint.
         Assert.Contains(SavedEntities(), Function(e) e.StartsWith("TEXT|JL|150|299.7"))
