@@ -78,6 +78,7 @@ Partial Public Class PipelineCommands
                 End If
             End If
         End If
+        oleconn.Close()
         dalei = Getdalei([type])
 
         ' A matched record is required. Otherwise the property grid keeps whatever object it
