@@ -50,7 +50,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
         Dim plLength As Double = 0
         Dim ToPlLength As Double = 0
         ' File number 1 is opened in append mode, so every run adds a new report below the earlier
-        ' ones. FileOpen fails if number 1 is already open.
+        ' ones. FileOpen fails if number 1 is already open, so the Catch below closes it too.
         FileOpen(1, datamulu & "\统计工作量.txt", OpenMode.Append)
         Try
             PrintLine(1, "**********************管线统计****************************")
@@ -169,6 +169,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
             Shell("C:\WINDOWS\system32\notepad.exe " & datamulu & "\统计工作量.txt", vbNormalFocus)
             Application.DoEvents()
         Catch ex As System.Exception
+            FileClose(1)
         End Try
 
     End Sub
