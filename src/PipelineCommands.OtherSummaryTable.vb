@@ -138,6 +138,7 @@ Partial Public Class PipelineCommands
         Dim pm As New Autodesk.AutoCAD.Runtime.ProgressMeter()
         pm.Start("生成总成果表")
         pm.SetLimit(temptable.Rows.Count)
+        Dim exportFailed As Boolean = False
 
         Try
             ' sigmadic maps each kept sheet name to its final row count, and the contents sheet is
@@ -422,8 +423,8 @@ Partial Public Class PipelineCommands
                             '|计算管长
                             Dim gx_len As Double
                             ' PipeLength has no local Try, so it must be numeric on every listed
-                            ' line. A null value throws to the outer Catch, which ends this and
-                            ' all later types, though the workbook is still saved.
+                            ' line. A null value throws to the outer Catch, which shows the error
+                            ' and ends the export without saving the workbook.
                             gx_len = dataTemp.Rows(J)("PipeLength")
 
                             ' Written as text, not as a number, so style_0_00 does not apply to
@@ -1422,23 +1423,27 @@ Partial Public Class PipelineCommands
 
             Catch
             End Try
-        Catch
+        Catch ex As Exception
+            exportFailed = True
+            MsgBox(ex.Message)
         Finally
-            ' Finally runs after success and after the outer Catch, so a partly filled workbook is
-            ' still written. If writing fails, the stream and both connections are still closed,
-            ' the meter is stopped and the error is shown.
+            ' Finally runs after success and after the outer Catch. The workbook is written and the
+            ' finish message shown only when filling succeeded. If writing fails, the stream and
+            ' both connections are still closed, the meter is stopped and the error is shown.
             Dim fsout2 As FileStream = Nothing
             Try
                 ' File.Create truncates and rewrites the template path itself. This only works
                 ' because the whole file was read into memory and its read stream closed right
                 ' after loading.
-                fsout2 = File.Create(myFile)
-                mywork.Write(fsout2)
-                fsout2.Close()
+                If Not exportFailed Then
+                    fsout2 = File.Create(myFile)
+                    mywork.Write(fsout2)
+                    fsout2.Close()
+                End If
                 cn.Close()
                 cn1.Close()
                 pm.Stop()
-                MsgBox("导出总成果表完毕")
+                If Not exportFailed Then MsgBox("导出总成果表完毕")
             Catch ex As Exception
                 If fsout2 IsNot Nothing Then fsout2.Close()
                 cn.Close()

@@ -160,6 +160,11 @@ Public Class ResultsTests
         Assert.Equal("0=测区A|2=YS2|3=YS2|4=YS1|5=直埋|6=PE|7=300|8=直线点|9=雨水篦|10=130.00|11=220.00|12=10.50|14=9.10|15=100.00|16=221.00|17=12.20|19=11.00|20=30.00|21=1.40|25=" & New Date(2020, 5, 6).ToShortDateString(),
                      RowText(ReadBook(SummaryExportPath).GetSheet("YS"), 4))
         Assert.Equal("0", OtherSummaryFlag)
+        ' A line without a length: the error is shown, not the finish message.
+        Exec(db, "update Line set PipeLength=null where qdh='YS1'")
+        Dim o = Run("_cgb ", CgbAnswers(dir, "", "ButtonOther"))
+        Assert.DoesNotContain("[MsgBox] 导出总成果表完毕", o)
+        Assert.Contains("[MsgBox] ", o)
     End Sub
 
     <Fact>
