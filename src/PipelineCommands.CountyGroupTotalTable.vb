@@ -107,6 +107,7 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
         ' The limit is the total Point count. Only points that match one of the seven filters
         ' advance the meter, once each.
         pmt.SetLimit(dtb.Rows.Count)
+        Dim exportFailed As Boolean = False
         Try
             Dim sheet3 As NPOI.SS.UserModel.ISheet
             Dim wz As Integer
@@ -725,24 +726,26 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
             Catch
             End Try
 
-        Catch
-
+        Catch ex As System.Exception
+            exportFailed = True
+            MsgBox(ex.Message)
         Finally
             Try
                 ' The file at datasavepath was read as the template and is now truncated and
-                ' replaced, so the result overwrites the template path itself. This also runs
-                ' after the outer Catch has swallowed an error, which saves whatever rows were
-                ' filled before it.
-                Dim fs1 As IO.FileStream = System.IO.File.Create(datasavepath)
-                workbook.Write(fs1)
-                fs1.Close()
+                ' replaced, so the result overwrites the template path itself. After the outer
+                ' Catch has shown an error, the half-filled workbook is not written.
+                If Not exportFailed Then
+                    Dim fs1 As IO.FileStream = System.IO.File.Create(datasavepath)
+                    workbook.Write(fs1)
+                    fs1.Close()
+                End If
 
                 ' The connections close, the meter stops and the message shows only if the
                 ' write above succeeded. Any failure in this block is swallowed silently.
                 con.Close()
                 con2.Close()
                 pmt.Stop()
-                MsgBox("导出总成果表完毕")
+                If Not exportFailed Then MsgBox("导出总成果表完毕")
             Catch
             End Try
         End Try

@@ -94,8 +94,9 @@ Partial Public Class PipelineCommands
         ' is processed.
         mProgressMeter1.SetLimit(Dt_Access.Rows.Count)
 
-        ' Any error from here on abandons the remaining types and the cover sheets without a
-        ' message. The Finally block still writes whatever was filled so far.
+        ' Any error from here on abandons the remaining types and the cover sheets. The Catch
+        ' shows it, and the Finally block then writes no workbook and no finish message.
+        Dim exportFailed As Boolean = False
         Try
             Dim dihao1 As Dictionary(Of String, Integer) = New Dictionary(Of String, Integer)()
             Dim GZname As String
@@ -681,20 +682,24 @@ t:              ''跳出
                 End If
             Catch
             End Try
-        Catch
+        Catch ex As System.Exception
+            exportFailed = True
+            MsgBox(ex.Message)
         Finally
             Try
-                ' Overwrites the template file at mdbFullname with the filled workbook. Closing
-                ' the connections, stopping the meter and the final message share this Try, so a
-                ' failed write skips them all silently.
-                Dim fss As FileStream = File.Create(mdbFullname)
-                hssfworkbook.Write(fss)
-                fss.Close()
+                ' Overwrites the template file at mdbFullname with the filled workbook, unless the
+                ' export failed. Closing the connections, stopping the meter and the final message
+                ' share this Try, so a failed write skips them all silently.
+                If Not exportFailed Then
+                    Dim fss As FileStream = File.Create(mdbFullname)
+                    hssfworkbook.Write(fss)
+                    fss.Close()
+                End If
 
                 Con_Access.Close()
                 JsdwCon.Close()
                 mProgressMeter1.Stop()
-                MsgBox("导出总成果表完毕")
+                If Not exportFailed Then MsgBox("导出总成果表完毕")
             Catch
             End Try
         End Try
