@@ -44,6 +44,7 @@ Partial Public Class PipelineCommands
                 End Try
             End Try
             Dim pm As ProgressMeter = New ProgressMeter
+            Dim convertFailed As Boolean = False
 
             Try
                 ' The "TABLE" restriction lists only user tables, leaving out views and system
@@ -121,11 +122,11 @@ Partial Public Class PipelineCommands
                         cmd3.Parameters.AddWithValue("@ZType", If(dalei, ""))
                         cmd3.Parameters.AddWithValue("@Type", ss1)
                         cmd3.ExecuteNonQuery()
-                    ElseIf ss = "DANGERINFO" Then
+                    ElseIf ss = "PROJECTINFO" Then
                         cmd4 = "Insert into Projectinfo(Prj_No,Area,PCoord,ECoord,JSUnit,KCUnit,SJUnit,SGUnit,TCUnit,StartDate,FinishDate,PLNumber,PLLength,EPoints,HPoints,JPoints,Principal,Surveyor,Checker,SuperUnit,Supervisor) IN '" & savePath & "' select Prj_No,Area,PCoord,ECoord,JSUnit,KCUnit,SJUnit,SGUnit,TCUnit,StartDate,FinishDate,PLNumber,PLLength,EPoints,HPoints,JPoints,Principal,Surveyor,Checker,SuperUnit,Supervisor from Projectinfo"
                         Dim cmd3 As New OleDbCommand(cmd4, con)
                         cmd3.ExecuteNonQuery()
-                    ElseIf ss = "PROJECTINFO" Then
+                    ElseIf ss = "DANGERINFO" Then
                         cmd4 = "Insert into DangerInfo(Dg_No,DType,DName,YType,DPart,Address,DRemark,ZrUnit,Contanctor,Tele,IsFlag,IsStep) IN '" & savePath & "' select Dg_No,DType,DName,YType,DPart,Address,DRemark,ZrUnit,Contanctor,Tele,IsFlag,IsStep from DangerInfo"
                         Dim cmd3 As New OleDbCommand(cmd4, con)
                         cmd3.ExecuteNonQuery()
@@ -290,6 +291,7 @@ Partial Public Class PipelineCommands
                 cmd1 = New OleDbCommand(cmd4, con1)
                 cmd1.ExecuteNonQuery()
             Catch ex As System.Exception
+                convertFailed = True
                 MsgBox(ex.Message)
             Finally
                 Try
@@ -301,7 +303,7 @@ Partial Public Class PipelineCommands
                 Catch ex As System.Exception
                 End Try
                 pm.Stop()
-                MsgBox("转换完成")
+                If Not convertFailed Then MsgBox("转换完成")
             End Try
 
         Else

@@ -180,6 +180,17 @@ Public Class SheetsExchangeTests
         ' 10.7 - 1.3 deep, 0.3 pipe measured to its top (a JS line).
         Assert.Equal(9.1, CDbl(l("startbottom")), 6)
         Assert.Equal(9.4, CDbl(l("startcrow")), 6)
+        ' A storage file with the danger table but no project table: the danger rows are copied.
+        Exec(rk, "drop table ProjectInfo")
+        Exec(rk, "insert into Dangerinfo(Dg_No,DName) values('D1','燃气阀')")
+        Run("_sjkzh ", "sourcePathTextBox=" & rk, "savePathTextBox=" & target, "ButtonRktokey", "")
+        Assert.Equal("燃气阀", Query(target, "select DName from DangerInfo where Dg_No='D1'").Rows(0)(0))
+        Assert.Equal(5L, Query(target, "select count(*) from ZB").Rows(0)(0))
+        ' A point number whose last six characters are no number: the error is shown, not the finish message.
+        Exec(rk, "update JSPoint set Exp_No='JS00001A' where Exp_No='JS000001'")
+        o = Run("_sjkzh ", "sourcePathTextBox=" & rk, "savePathTextBox=" & target, "ButtonRktokey", "")
+        Assert.DoesNotContain("[MsgBox] 转换完成", o)
+        Assert.Contains("[MsgBox] ", o)
         ' A storage file that is not there is refused.
         sourcePath = Path.Combine(datamulu, "none.mdb")
         Assert.Contains("[MsgBox] 文件不存在！", Run("_rktokey ", ""))
