@@ -191,9 +191,10 @@ Partial Public Class PipelineCommands
                 End Try
             End Try
             ' Each statement takes effect on its own and no transaction is used. An exception here
-            ' skips every later statement, earlier ones stay applied, and the completion message
-            ' still shows. The text-to-code updates match only descriptive texts, so a second run
-            ' leaves already converted codes unchanged.
+            ' skips every later statement, earlier ones stay applied, and the error is shown instead
+            ' of the completion message. The text-to-code updates match only descriptive texts, so a
+            ' second run leaves already converted codes unchanged.
+            Dim updateFailed As Boolean = False
             Try
                 Dim sql As String
                 Dim cmd As OleDbCommand
@@ -520,8 +521,9 @@ Partial Public Class PipelineCommands
                         End If
                     End If
                 Next
-            Catch
-
+            Catch ex As System.Exception
+                updateFailed = True
+                MsgBox(ex.Message)
             End Try
             Try
                 conStr.Close()
@@ -533,8 +535,7 @@ Partial Public Class PipelineCommands
             Catch
 
             End Try
-            ' This message also appears when a statement above failed and its error was swallowed.
-            MsgBox("更新完毕")
+            If Not updateFailed Then MsgBox("更新完毕")
         Else
             MsgBox("请先打开或新建一个项目")
         End If
