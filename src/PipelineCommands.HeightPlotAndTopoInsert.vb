@@ -459,11 +459,14 @@ Partial Public Class PipelineCommands
                     basepoint(0) = 0
                     basepoint(1) = 0
                     pathdxt = pathdxt & "\" & swa & ".dwg"
-                    ' If a sheet file fails to insert, the error reaches the outer handler and no
-                    ' further sheets are processed.
-                    acadBR = acaddoc.ModelSpace.InsertBlock(basepoint, pathdxt, 1, 1, 1, 0)
-                    objec3 = acadBR.Explode()
-                    acadBR.Delete()
+                    ' A sheet file that fails to insert, such as one missing from the folder, is
+                    ' skipped, and the further sheets are still processed.
+                    Try
+                        acadBR = acaddoc.ModelSpace.InsertBlock(basepoint, pathdxt, 1, 1, 1, 0)
+                        objec3 = acadBR.Explode()
+                        acadBR.Delete()
+                    Catch ex As Exception
+                    End Try
                
                 Next
             Next

@@ -166,6 +166,11 @@ Public Class EditingToolsTests
         Assert.Contains("插入地形图完成!", Run("_plcrdxt ", "1000", "81250,9750", "81750,10100"))
         Assert.Equal(sheets.Concat(sheets.Select(Function(s) "图" & s)).OrderBy(Function(x) x), EdTexts().OrderBy(Function(x) x))
         Assert.Equal(4, EdEnts().OfType(Of Autodesk.AutoCAD.DatabaseServices.Polyline)().Count(Function(p) p.Layer = "TK" AndAlso p.Closed))
+        ' The first sheet file missing: the other three are still inserted.
+        EdNewDrawing()
+        File.Delete(Path.Combine(TopoMapFolder, "00203.dwg"))
+        Run("_plcrdxt ", "1000", "81250,9750", "81750,10100")
+        Assert.Equal({"图00204", "图00303", "图00304"}, EdTexts().Where(Function(t) t.StartsWith("图")).OrderBy(Function(x) x))
         Assert.Contains("[MsgBox] 请输入正规比例尺", Run("_plcrdxt ", "1500", ""))
     End Sub
 
