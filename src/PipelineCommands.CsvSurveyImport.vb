@@ -74,6 +74,10 @@ Partial Public Class PipelineCommands
         myCmd = New System.Data.OleDb.OleDbCommand("select * from point", cn)
 
         nOK = myCmd.ExecuteNonQuery()
+        ' ZB rows up to this ID come from earlier imports.
+        Dim zbLastId As New System.Data.DataSet
+        Dim zbLastIdAdpt As New OleDb.OleDbDataAdapter("select max(ID) as LastID from ZB", cn)
+        zbLastIdAdpt.Fill(zbLastId)
         System.Windows.Forms.Application.DoEvents()
         Dim SQL_STR_qxjbxx As String = "select * from line"
         Dim data_qxjbxx As New OleDb.OleDbDataAdapter(SQL_STR_qxjbxx, cn)
@@ -165,6 +169,13 @@ Partial Public Class PipelineCommands
                     End Try
 
                     Try
+                        ' A point imported again loses its ZB rows from earlier imports, so the new
+                        ' coordinates are the ones copied below.
+                        str_SQL = "delete from ZB where DH=? and ID<=?"
+                        myCmd = New System.Data.OleDb.OleDbCommand(str_SQL, cn)
+                        myCmd.Parameters.AddWithValue("@DH", strdm)
+                        myCmd.Parameters.AddWithValue("@ID", If(IsDBNull(zbLastId.Tables(0).Rows(0)("LastID")), 0, zbLastId.Tables(0).Rows(0)("LastID")))
+                        nOK = myCmd.ExecuteNonQuery()
                         str_SQL = "insert into ZB (DH,X,Y,H,tfbh) values(?,?,?,?,?)"
 
                         myCmd = New System.Data.OleDb.OleDbCommand(str_SQL, cn)
@@ -285,7 +296,7 @@ Partial Public Class PipelineCommands
                         qdh = showdata_qxjbxx.Tables(0).Rows(i).Item("qdh").ToString
                         zdh = showdata_qxjbxx.Tables(0).Rows(i).Item("zdh").ToString
 
-                        Dim S_deep As Double = 0, E_deep As Double = 0
+                        Dim S_deep As Double = 0, E_deep As Double = 0, hasReverseDepth As Boolean = False
                         Try
                             Dim sql11 As String
                             sql11 = "select qdh,zdh,s_deep from line where qdh=? and zdh=?"
@@ -303,6 +314,7 @@ Partial Public Class PipelineCommands
                             If n > 0 Then
 
                                 If IsNumeric(oleDs.Tables(0).Rows(0).Item("S_Deep")) Then S_deep = oleDs.Tables(0).Rows(0).Item("S_Deep").ToString
+                                hasReverseDepth = IsNumeric(oleDs.Tables(0).Rows(0).Item("S_Deep"))
 
                                 oleDs.Clear()
                                 oleAdpt.Dispose()
@@ -311,8 +323,8 @@ Partial Public Class PipelineCommands
                         End Try
 
                         Try
-                            ' This runs even when no reverse segment was found, so E_Deep is then
-                            ' written as 0.
+                            ' Without a reverse segment or its depth, the stored E_Deep is kept.
+                            If Not hasReverseDepth Then Exit Try
                             SQL_STR = "update line set E_Deep=" & S_deep & " where ID=" & Feature
 
                             myCmd = New System.Data.OleDb.OleDbCommand(SQL_STR, cn)
@@ -444,11 +456,12 @@ Partial Public Class PipelineCommands
                     Try
                         ' S_deep and E_deep hold the elevations (starth, endh), and S_Bottom and
                         ' E_Bottom hold the depths. The subtraction below therefore gives an
-                        ' elevation.
+                        ' elevation. A depth of -99 (unreadable) counts as missing, as the null it
+                        ' becomes below.
                         If IsNumeric(ds1.Tables(0).Rows(i).Item("starth")) Then S_deep = CDbl(ds1.Tables(0).Rows(i).Item("starth").ToString)
                         If IsNumeric(ds1.Tables(0).Rows(i).Item("endh")) Then E_deep = CDbl(ds1.Tables(0).Rows(i).Item("endh").ToString)
-                        If IsNumeric(ds1.Tables(0).Rows(i).Item("S_Deep")) Then S_Bottom = CDbl(ds1.Tables(0).Rows(i).Item("S_Deep").ToString)
-                        If IsNumeric(ds1.Tables(0).Rows(i).Item("E_Deep")) Then E_Bottom = CDbl(ds1.Tables(0).Rows(i).Item("E_Deep").ToString)
+                        If IsNumeric(ds1.Tables(0).Rows(i).Item("S_Deep")) AndAlso ds1.Tables(0).Rows(i).Item("S_Deep") <> -99 Then S_Bottom = CDbl(ds1.Tables(0).Rows(i).Item("S_Deep").ToString)
+                        If IsNumeric(ds1.Tables(0).Rows(i).Item("E_Deep")) AndAlso ds1.Tables(0).Rows(i).Item("E_Deep") <> -99 Then E_Bottom = CDbl(ds1.Tables(0).Rows(i).Item("E_Deep").ToString)
                     Catch ex As Exception
                     End Try
                     '读取管线断面规格

@@ -201,6 +201,9 @@ Public Class ImportDrawingTests
         Run("_gxsjdr ", SurveyWorkbook(), "")
         ' JS4 lies south-west of JS3: FlowDir follows the coordinates, not the point numbers.
         Exec(db, "insert into Line(qdh,zdh,Type) values('JS3','JS4','JS'),('JS4','JS3','JS')")
+        ' A segment without its reverse record keeps its recorded end depth; an unreadable depth (-99) counts as missing.
+        Exec(db, "insert into Line(qdh,zdh,Type,S_Deep,E_Deep) values('JS1','YS1','JS',1.0,1.4)")
+        Exec(db, "update Line set S_Deep=-99 where qdh='YS1' and zdh='YS2'")
         Dim csv = SurveyCsv()
         IO.File.AppendAllLines(csv, {"20100.000,100110.000,10.0,JS4"})
         Dim out = Run("_clsjdr ", csv, "")
@@ -219,12 +222,20 @@ Public Class ImportDrawingTests
         Assert.Equal(Math.PI / 2, CDbl(l("BZJD")), 6)
         Assert.Equal({"+", "9.15", "9.3"}, {l("FlowDir").ToString, CDbl(l("startbottom")).ToString("0.0#"), CDbl(l("startcrow")).ToString("0.0#")})
         Assert.Equal("-", Query(db, "select FlowDir from Line where qdh='JS3' and zdh='JS2'").Rows(0)(0))
+        Assert.Equal(1.4, CDbl(Query(db, "select E_Deep from Line where qdh='JS1' and zdh='YS1'").Rows(0)(0)), 6)
+        l = Query(db, "select * from Line where qdh='YS1' and zdh='YS2'").Rows(0)
+        Assert.Equal({"", "10.2"}, {l("S_Deep").ToString, CDbl(l("startbottom")).ToString("0.0#")})
         ' A project with points and no lines still takes the coordinates into its points.
         Exec(db, "delete from Line")
         Exec(db, "delete from ZB")
         Exec(db, "update Point set X=0")
         Run("_clsjdr ", csv, "")
         Assert.Equal("20100", Query(db, "select X from Point where DH='JS2'").Rows(0)(0).ToString)
+        ' A second run with a corrected coordinate replaces the point's earlier ZB row.
+        IO.File.WriteAllLines(csv, {"20101.000,100120.000,10.6,JS2"})
+        Run("_clsjdr ", csv, "")
+        Assert.Equal({"20101"}, ColumnOf(Query(db, "select X from ZB where DH='JS2'"), "X"))
+        Assert.Equal("20101", Query(db, "select X from Point where DH='JS2'").Rows(0)(0).ToString)
     End Sub
 
     <Fact>
