@@ -170,6 +170,8 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
             Application.DoEvents()
         Catch ex As System.Exception
             FileClose(1)
+            pbar.Stop()
+            MsgBox(ex.Message)
         End Try
 
     End Sub
@@ -235,6 +237,8 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
             Shell("C:\WINDOWS\system32\notepad.exe " & datamulu & "\图上统计工作量.txt", vbNormalFocus)
             Application.DoEvents()
         Catch ex As System.Exception
+            FileClose(1)
+            MsgBox(ex.Message)
         End Try
     End Sub
 
@@ -434,6 +438,9 @@ Partial Public Class PipelineCommands : Implements IExtensionApplication
             Application.DoEvents()
 
         Catch ex As System.Exception
+            mysw.Close()
+            pbar.Stop()
+            MsgBox(ex.Message)
         End Try
 
         ' The connection is closed in its own Try, so this runs even when the report above stopped

@@ -81,6 +81,11 @@ Public Class ResultsTests
                      Column(db, "select ifnull(Interface,'')||'|'||LineType||'|'||ifnull(DataSource,'')||'|'||ifnull(LLong,'')||'|'||ifnull(Plan,'')||'|'||ifnull(SType,'')||'|'||" &
                                 "ifnull(Belong,'')||'|'||ifnull(SUnit,'') from Line where ID<>3 and ID<>4 order by ZType desc, ID"))
         Assert.Equal("2|4|W09", Column(db, "select PointPosition||'|'||Interface||'|'||Belong from Point where DH='YS1'")(0))
+        ' A Point table without PointPosition: the error is shown, not the finish message.
+        Exec(db, "alter table Point drop column PointPosition")
+        Dim o = Run("_gxsxdh ", "", "")
+        Assert.DoesNotContain("[MsgBox] 更新完毕", o)
+        Assert.Contains("[MsgBox] ", o)
         SurveyDbPath = Path.Combine(Path.GetDirectoryName(db), "none.mdb")
         Assert.Contains("[MsgBox] 请先打开或新建一个项目", Run("_gxsxdh ", ""))
     End Sub
@@ -173,7 +178,8 @@ Public Class ResultsTests
         Exec(db, "insert into ProjectInfo(Prj_No) values('P1')")
         ' A segment with a zero coordinate is not counted in the lengths.
         Exec(db, "update Line set startx=0 where qdh='GD1'")
-        Run("_gxgzl ")
+        ' Notepad is not here: that failure is shown, after the report and the totals are written.
+        Assert.Contains("[MsgBox] ", Run("_gxgzl ", ""))
         Dim report = File.ReadAllText(Path.Combine(datamulu, "统计工作量.txt"))
         Assert.Contains("JS 长度：30.00 米" & vbCrLf & "YS 长度：30.00 米" & vbCrLf & "总长度：60.00 米", report)
         Assert.Contains("GD 明显点：0 个 隐蔽点：2 个 总点数：2 个" & vbCrLf & "总计 明显点：4 个 隐蔽点：3 个 总点数：7 个", report)
@@ -192,7 +198,7 @@ Public Class ResultsTests
             doc.Layers.Add(l(0))
             doc.ModelSpace.AddLine(New Double() {CDbl(l(1)), CDbl(l(2)), 0}, New Double() {CDbl(l(3)), CDbl(l(4)), 0}).Layer = l(0)
         Next
-        Run("_txgzltj ")
+        Assert.Contains("[MsgBox] ", Run("_txgzltj ", ""))
         Dim report = File.ReadAllText(Path.Combine(datamulu, "图上统计工作量.txt"))
         Assert.Contains("QQ 长度：7.50 米", report)
         Assert.Contains("ZZ 长度：7.00 米", report)
@@ -201,7 +207,7 @@ Public Class ResultsTests
     <Fact>
     Public Sub GjfswtjReportsLengthsBySizeAndFittingCounts()
         ResultsProject()
-        Run("_gjfswtj ")
+        Assert.Contains("[MsgBox] ", Run("_gjfswtj ", ""))
         Dim report = File.ReadAllText(Path.Combine(datamulu, "分类统计工作量.txt"))
         Assert.Contains(String.Join(Environment.NewLine, "项目管线的总长度：75.5 米", "项目附属物总个数为：4"), report)
         Assert.Contains(String.Join(Environment.NewLine, "  给水的总长度：30 米", "  给水，管径DN100的长度：10 米", "  给水，管径DN150的长度：20 米"), report)
