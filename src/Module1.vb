@@ -357,7 +357,7 @@ Module Module1
                 ' 打开文本样式表
                 Dim acTxtSty As TextStyleTable
                 acTxtSty = tm.GetObject(db.TextStyleTableId, _
-                    OpenMode.ForWrite)
+                    OpenMode.ForRead)
                 If acTxtSty.Has(stylename) = False Then
                     ' 创建新文本样式表记录
                     Dim acTxtStyTblRec As New TextStyleTableRecord()
@@ -451,7 +451,8 @@ Module Module1
             Dim opendoc As Document = Application.DocumentManager.Open(filename, False)
             Application.DocumentManager.MdiActiveDocument = opendoc
             tardb = opendoc.Database
-            Using transaction As Transaction = tardb.TransactionManager.StartTransaction()
+            HostApplicationServices.WorkingDatabase = tardb
+            Using docLock As DocumentLock = opendoc.LockDocument(), transaction As Transaction = tardb.TransactionManager.StartTransaction()
 
                 Dim rp As New Point3d(100, 100, 0)
                 addtext(rp, "DDD", 2, 0)
@@ -1061,7 +1062,7 @@ Module Module1
         ' Builds block "rmnum": a closed 36 by 12 rectangle centered on (0,0), with its base
         ' point at the upper-left corner (-18,6), plus three middle-centered attribute
         ' definitions of height 8. Returns ObjectId.Null when the block table already holds
-        ' "管线点号".
+        ' "rmnum".
         Dim blockId As ObjectId
         Dim db As Database = HostApplicationServices.WorkingDatabase
         blockId = ObjectId.Null
@@ -1131,7 +1132,7 @@ Module Module1
             btr.AppendEntity(attSubsid)
 
             bt = tr.GetObject(db.BlockTableId, OpenMode.ForWrite)
-            If Not bt.Has("管线点号") Then
+            If Not bt.Has("rmnum") Then
                 blockId = bt.Add(btr)
                 tr.AddNewlyCreatedDBObject(btr, True)
                 tr.Commit()
@@ -1963,12 +1964,12 @@ Module Module1
             Dim doc As Document
             Dim dt As New Autodesk.AutoCAD.DatabaseServices.DataTable()
             dt.TableName = "point"
-            dt.AppendColumn(Autodesk.AutoCAD.DatabaseServices.CellType.Double, "piperef")
-            dt.AppendColumn(Autodesk.AutoCAD.DatabaseServices.CellType.Double, "X")
-            dt.AppendColumn(Autodesk.AutoCAD.DatabaseServices.CellType.Double, "Y")
-            dt.AppendColumn(Autodesk.AutoCAD.DatabaseServices.CellType.Double, "H")
-            dt.AppendColumn(Autodesk.AutoCAD.DatabaseServices.CellType.Double, "depth")
-            dt.AppendColumn(Autodesk.AutoCAD.DatabaseServices.CellType.Double, "pipetype")
+            dt.AppendColumn(Autodesk.AutoCAD.DatabaseServices.CellType.CharPtr, "piperef")
+            dt.AppendColumn(Autodesk.AutoCAD.DatabaseServices.CellType.CharPtr, "X")
+            dt.AppendColumn(Autodesk.AutoCAD.DatabaseServices.CellType.CharPtr, "Y")
+            dt.AppendColumn(Autodesk.AutoCAD.DatabaseServices.CellType.CharPtr, "H")
+            dt.AppendColumn(Autodesk.AutoCAD.DatabaseServices.CellType.CharPtr, "depth")
+            dt.AppendColumn(Autodesk.AutoCAD.DatabaseServices.CellType.CharPtr, "pipetype")
             Dim ed As Editor
             Dim cellNo As DataCell
             Dim cellType As DataCell

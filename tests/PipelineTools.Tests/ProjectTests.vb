@@ -127,6 +127,9 @@ Public Class ProjectTests
         Assert.Contains("100∅", dxf)
         Assert.Contains(vbLf & "111" & vbLf, dxf.Replace(vbCr, ""))
         Assert.Contains(vbLf & "rmnum" & vbLf, dxf.Replace(vbCr, ""))
+        ' A second ABY finds its block and defines no second "rmnum".
+        Run("_ABY ")
+        Assert.Equal(Split(dxf, "rmnum").Length, Split(Drawing(), "rmnum").Length)
     End Sub
 
     <Fact>
