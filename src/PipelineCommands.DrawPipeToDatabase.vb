@@ -306,6 +306,7 @@ qd:
             End If
             pstr3.DefaultValue = dh2
             Dim prestr3 As PromptResult
+dhsr:
             prestr3 = ed_small6.GetString(pstr3)
             ' Cancelling any per-point prompt also goes to L0 and stores what has been collected.
             If prestr3.Status = PromptStatus.Cancel Then
@@ -337,6 +338,11 @@ qd:
                     Exit For
                 End If
             Next
+            ' A number without trailing digits gives no serial to continue from, so it is asked again.
+            If k >= chars.Length Then
+                ed_small6.WriteMessage("点号格式错误")
+                GoTo dhsr
+            End If
             ' The zone code is whatever precedes the two-letter type code, or the one-letter code
             ' in label mode, e.g. "AJS12" gives z = 1 and zone "A". A z below 1 clears the zone.
             Dim z As Integer = k - 2
@@ -349,7 +355,7 @@ qd:
                 ZoneCode = dh3.Substring(0, z)
 
             End If
-            ' A number with no trailing digits makes this conversion fail, which jumps to L0.
+            ' The check above leaves at least one trailing digit here.
             dalei = Convert.ToInt32(dh3.Substring(k))
 
 
@@ -496,8 +502,8 @@ qd:
             Dim mqdms As Double = 0
             Dim mzdms As Double = 0
 
-            ' Input without exactly two parts stores 0 for both depths.
-            If shuzu3.Count = 2 Then
+            ' Input that is not exactly two numbers stores 0 for both depths.
+            If shuzu3.Count = 2 AndAlso IsNumeric(shuzu3(0)) AndAlso IsNumeric(shuzu3(1)) Then
                 mqdms = Math.Round(Convert.ToDouble(shuzu3(0)), 2)
                 mzdms = Math.Round(Convert.ToDouble(shuzu3(1)), 2)
 
@@ -512,8 +518,8 @@ qd:
 L0:
         ' Nothing is stored when no point was picked.
         If 1 <= CoordX.Count Then
-            ' An error while storing skips the remaining records and goes straight to clearing the
-            ' lists.
+            ' An error while storing skips the remaining records and goes straight to L1, which shows
+            ' it and clears the lists.
             On Error GoTo L1
             ' The lists are read by point index. CoordX, CoordY and cList get one entry per pick;
             ' number, elevation, feature and fitting come from a database match or the prompts.
@@ -640,6 +646,9 @@ L0:
                 Next
             End If
 L1:
+            ' A list index past the end is the point that a cancel left incomplete, which is dropped
+            ' as before; any other error is shown, since the records after it were not stored.
+            If Err.Number <> 0 AndAlso Not TypeOf Err.GetException() Is ArgumentOutOfRangeException Then MsgBox("管线入库失败，原因：" & Err.Description)
             ' The lists are shared fields; they are cleared here and rebuilt the next time the
             ' command starts.
             CoordX = Nothing

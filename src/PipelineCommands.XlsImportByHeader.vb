@@ -32,8 +32,8 @@ Partial Public Class PipelineCommands
                 Return
             End Try
         End Try
-        ' These record a failure outside the per-row and per-sheet catches, which is reported once
-        ' at the end.
+        ' These record a failure, also one caught for a row or a sheet, which is reported once at
+        ' the end.
         Dim mistake As Boolean
         Dim errmsg As String
         mistake = False
@@ -199,9 +199,9 @@ Partial Public Class PipelineCommands
                             row = st.GetRow(i)
 
                             ' Every column named here must exist in the sheet header, or col()
-                            ' throws. That skips every row of the sheet silently. Columns read
-                            ' with StringCellValue only must hold text; a numeric cell there
-                            ' throws and the whole row is skipped.
+                            ' throws. That skips every row of the sheet, and is reported. Columns
+                            ' read with StringCellValue only must hold text; a numeric cell there
+                            ' throws and the whole row is skipped, and is reported.
                             dh = row.GetCell(col("管线点号"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim '管线点号
                             '根据管线种类加GS排序
                             If type = 1 And row.GetCell(col("管线种类"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue = "YS" Then
@@ -269,8 +269,8 @@ Partial Public Class PipelineCommands
                                 End Try
                             End Try
                             ' 2000-1-1 marks "no burial date" and is set to null at the end by
-                            ' comparing cstr(MDate). The sentinel has to equal the text cstr
-                            ' produces for that date. A real date equal to it is cleared as well.
+                            ' comparing MDate with CDate('2000-1-1'), which does not depend on the
+                            ' system's date format. A real date equal to it is cleared as well.
                             If cblh = "" Then
                                 cblh = "2000-1-1"
                             End If
@@ -515,9 +515,10 @@ Partial Public Class PipelineCommands
                                 ' Consecutive rows with the same point number (one row per
                                 ' outgoing segment) yield a single point, built from the first of
                                 ' those rows. The same number on non-adjacent rows is inserted
-                                ' again. The first data row has no previous row to compare
-                                ' against, so it is always inserted.
-                                If i <> 1 Then
+                                ' again. The first data row, and a row after a missing (blank)
+                                ' row, has no previous row to compare against, so it is always
+                                ' inserted.
+                                If i <> 1 AndAlso st.GetRow(i - 1) IsNot Nothing Then
                                     '与上个管线点号判断
                                     If row.GetCell(col("管线点号"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim() <> st.GetRow(i - 1).GetCell(col("管线点号"), NPOI.SS.UserModel.MissingCellPolicy.CREATE_NULL_AS_BLANK).StringCellValue.Trim() Then
 
@@ -600,13 +601,18 @@ Partial Public Class PipelineCommands
                                 End If
                             End If
 
-                        Catch
+                        Catch ex As System.Exception
+                            ' A missing (blank) row is skipped quietly; any other failure is
+                            ' reported at the end.
+                            If row IsNot Nothing Then mistake = True : errmsg = ex.Message
                         End Try
 
                         Pm.MeterProgress()
                     Next
-                Catch
-
+                Catch ex As System.Exception
+                    ' A missing or empty sheet (no header row) is skipped quietly; any other
+                    ' failure, such as duplicate or non-text headers, is reported at the end.
+                    If Not TypeOf ex Is NullReferenceException Then mistake = True : errmsg = ex.Message
                 End Try
 
             Next
@@ -703,10 +709,10 @@ Partial Public Class PipelineCommands
             comm1 = New OleDbCommand(sqlstring1, conn)
             comm1.ExecuteNonQuery()
 
-            sqlstring1 = "update point set MDate= null where cstr(MDate) ='2000-1-1'"
+            sqlstring1 = "update point set MDate= null where MDate =CDate('2000-1-1')"
             comm1 = New OleDbCommand(sqlstring1, conn)
             comm1.ExecuteNonQuery()
-            sqlstring1 = "update point set SDate= null where cstr(SDate) ='2015-1-1'"
+            sqlstring1 = "update point set SDate= null where SDate =CDate('2015-1-1')"
             comm1 = New OleDbCommand(sqlstring1, conn)
             comm1.ExecuteNonQuery()
 
@@ -731,10 +737,10 @@ Partial Public Class PipelineCommands
             comm1 = New OleDbCommand(sqlstring1, conn)
             comm1.ExecuteNonQuery()
 
-            sqlstring1 = "update line set MDate= null where cstr(MDate) ='2000-1-1'"
+            sqlstring1 = "update line set MDate= null where MDate =CDate('2000-1-1')"
             comm1 = New OleDbCommand(sqlstring1, conn)
             comm1.ExecuteNonQuery()
-            sqlstring1 = "update line set SDate= null where cstr(SDate) ='2015-1-1'"
+            sqlstring1 = "update line set SDate= null where SDate =CDate('2015-1-1')"
             comm1 = New OleDbCommand(sqlstring1, conn)
             comm1.ExecuteNonQuery()
 
@@ -749,7 +755,7 @@ Partial Public Class PipelineCommands
             sqlstring1 = "update line set UsedHole= 0 where UsedHole =-99"
             comm1 = New OleDbCommand(sqlstring1, conn)
             comm1.ExecuteNonQuery()
-        Catch ex As Exception
+        Catch ex As System.Exception
             mistake = True
             errmsg = ex.Message
         End Try

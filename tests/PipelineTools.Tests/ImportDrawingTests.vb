@@ -4,12 +4,13 @@ Public Module ImportTestData
         "埋设日期", "探查日期", "探查方法", "权属单位", "所属道路", "使用状态", "管线位置", "备注", "井深", "井盖尺寸", "井盖形状",
         "井盖材质", "附属物规格", "附属物类型", "附属物接口方式"}
 
-    ' Writes an .xls with one sheet per name, its rows as given (a cell holds a number where its text parses).
+    ' Writes an .xls with one sheet per name, its rows as given (a cell holds a number where its text parses; Nothing leaves the row out).
     Public Function SurveyXls(sheets As Dictionary(Of String, String()())) As String
         Dim wb As New NPOI.HSSF.UserModel.HSSFWorkbook()
         For Each kv In sheets
             Dim st = wb.CreateSheet(kv.Key)
             For r = 0 To kv.Value.Length - 1
+                If kv.Value(r) Is Nothing Then Continue For ' a blank row: none is written
                 Dim row = st.CreateRow(r)
                 For c = 0 To kv.Value(r).Length - 1
                     Dim d As Double
@@ -137,10 +138,14 @@ Public Class ImportDrawingTests
         Assert.Equal({"DL", "DL", "GS", "GS", "GS", "PS", "PS"}, ColumnOf(pts, "ZType"))
         Assert.Equal("阀门井", pts.Rows(2)("Subsid"))
         Assert.Equal(ProjectCode, pts.Rows(0)("Prj_No"))
+        Assert.Equal(0, Query(db, "select * from Point where MDate is not null or SDate is not null").Rows.Count) ' blank dates stay blank
         Dim lines = Query(db, "select qdh || '-' || zdh as seg, PSize, S_Deep from Line order by ID")
         Assert.Equal({"JS1-JS2", "JS2-JS1", "JS2-JS3", "JS3-JS2", "YS1-YS2", "YS2-YS1", "GD1-GD2", "GD2-GD1"}, ColumnOf(lines, "seg"))
         Assert.Equal("400X300", lines.Rows(6)("PSize"))
         Assert.Equal(1.3, CDbl(lines.Rows(2)("S_Deep")))
+        ' A failing update after the rows is shown as a failed import.
+        Exec(db, "alter table Point drop column Operator")
+        Assert.Contains("[MsgBox] 管线数据导入失败", Run("_gxsjdr ", SurveyWorkbook(), ""))
     End Sub
 
     ' The sort key keeps the whole number and a "-" suffix; a sheet without a column it reads is skipped,
@@ -150,14 +155,14 @@ Public Class ImportDrawingTests
         Dim db = NewProject()
         Dim s As New Dictionary(Of String, String()())
         s("给水") = {SurveyHeaders("给水"), SurveyRow("给水", "JS12", "JS13", "JS", "", "", "100", "约1米"),
-                     SurveyRow("给水", "", "JS12-1", "JS", "", "", "100", "1.0"),
+                     SurveyRow("给水", "", "JS12-1", "JS", "", "", "100", "1.0"), Nothing,
                      SurveyRow("给水", "JS13", "JS12", "JS", "", "", "100", "1.1"),
                      SurveyRow("给水", "JS12-1", "JS12", "JS", "", "", "100", "1.1")}
         s("燃气") = {SurveyHeaders("给水"), SurveyRow("给水", "RQ1", "RQ2", "MQ", "", "", "100", "1.0")}
         Dim book = SurveyXls(s)
         Run("_gxsjdr ", Path.ChangeExtension(book, ".xlsx"))
         Assert.Equal(0, Query(db, "select * from Point").Rows.Count)
-        Run("_gxsjdr ", book, "")
+        Assert.Contains("[MsgBox] 管线数据导入失败", Run("_gxsjdr ", book, "")) ' the skipped sheet is reported
         Assert.Equal({"JS00012", "JS00012-1", "JS00013"}, ColumnOf(Query(db, "select Pxdh from Point order by Pxdh"), "Pxdh"))
         Dim lines = Query(db, "select qdh, zdh, S_Deep, FlowDir from Line order by ID")
         Assert.Equal({"-99.0", "1.0", "1.1", "1.1"}, lines.Rows.Cast(Of System.Data.DataRow).Select(Function(r) CDbl(r("S_Deep")).ToString("0.0")).ToArray())
@@ -331,6 +336,9 @@ Public Class ImportDrawingTests
         Assert.Contains("TEXT|JT|JS11|320.25,700.25", ents)
         Assert.Contains("LINE|JL||300,700", ents)
         Assert.Contains("TEXT|JL|200|310,700.3", ents)
+        ' A segment that the database does not take is reported, not dropped silently.
+        Exec(db, "alter table Line drop column Plan")
+        Assert.Contains("[MsgBox] 管线入库失败", Run("_hzgx ", "13-200", "300,760", "JS12", "10.5", "7", "2", "320,760", "JS13", "10.4", "1", "0", "1.2-1.3", "", ""))
     End Sub
 
     ' A malformed size is asked again; a pick on a stored point of the type reuses it without prompts;
@@ -347,6 +355,9 @@ Public Class ImportDrawingTests
         Assert.Equal({"JS10-JS12+", "JS12-JS10-"}, ColumnOf(Query(db, "select qdh || '-' || zdh || FlowDir as seg from Line order by ID"), "seg"))
         ' A segment drawn straight up is labelled beside its midpoint.
         Assert.Contains(SavedEntities(), Function(e) e.StartsWith("TEXT|JL|150|299.7"))
+        ' A point number without a serial is asked again; a depth that is not two numbers stores 0.
+        Assert.Contains("点号格式错误", Run("_hzgx ", "13-150", "400,700", "JSA", "JS20", "10.5", "7", "0", "420,700", "JS21", "10.4", "1", "0", "1.0-1.1m", ""))
+        Assert.Equal({"JS20-JS21+0.0", "JS21-JS20-0.0"}, ColumnOf(Query(db, "select qdh || '-' || zdh || FlowDir || S_Deep as seg from Line where qdh like 'JS2_' order by ID"), "seg"))
         SetActiveLayer("0")
         Assert.Contains("[MsgBox] 请选择管线图层!", Run("_hzgx ", ""))
     End Sub
