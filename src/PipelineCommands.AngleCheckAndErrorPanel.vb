@@ -88,7 +88,8 @@ Partial Public Class PipelineCommands
         count = 0
         Try
             ' File number 1 is opened in append mode, so the log grows across runs; each run is
-            ' framed by timestamp lines.
+            ' framed by timestamp lines. If it cannot be opened, WriteCheckLog skips the log lines
+            ' and the findings are still stored.
             FileOpen(1, datamulu & "\点特征夹角检查.txt", Microsoft.VisualBasic.OpenMode.Append)
 
 
@@ -98,6 +99,8 @@ Partial Public Class PipelineCommands
         End Try
 
         For i As Integer = 0 To ds.Tables(0).Rows.Count - 1
+            ' A point or pipe without coordinates gives no angle; that point is skipped.
+            Try
 
             Dim dh As String = ""
             Dim ssbh As String = ""
@@ -180,7 +183,7 @@ Partial Public Class PipelineCommands
                         ' count numbers the errors from both rules together. IID is zero-padded,
                         ' so 7 becomes "007", while 1000 keeps four digits.
                         count = count + 1
-                        PrintLine(1, count & " 点号 " & dh & " 点特征不合理： " & strtext)
+                        WriteCheckLog(count & " 点号 " & dh & " 点特征不合理： " & strtext)
                         ' Parameters are positional and must follow the column order Errtype, IID,
                         ' QDH, STRERR.
                         StrSQL = "insert into err (Errtype,IID,QDH,STRERR) values(?,?,?,?)"
@@ -200,7 +203,7 @@ Partial Public Class PipelineCommands
                         strerr = "夹角(" & Format(js, "0.000") & "弧度/" & Format(js * 57.295780490442965, "0.00") & "度)，点特征应改为直线点"
                         strtext = strerr
                         count = count + 1
-                        PrintLine(1, count & " 点号 " & dh & " 点特征不合理： " & strtext)
+                        WriteCheckLog(count & " 点号 " & dh & " 点特征不合理： " & strtext)
                         StrSQL = "insert into err (Errtype,IID,QDH,STRERR) values(?,?,?,?)"
                         CommS = New OleDbCommand(StrSQL, ACAECN1)
                         CommS.Parameters.AddWithValue("@Errtype", errname)
@@ -215,6 +218,8 @@ Partial Public Class PipelineCommands
                 End If
 
             End If
+            Catch err As System.Exception
+            End Try
 222:        pm.MeterProgress()
         Next
         Try

@@ -83,7 +83,8 @@ Public Class CheckTests
     <InlineData("sjhlxjc", "数据合理性", "", "update Line set status='废弃' where qdh='JS1';update Point set DataSource='5' where DH='JS2'",
         "001,JS1,JS2,使用状态错误:废弃|002,JS2,,数据来源错误:5")>
     <InlineData("dtzjjjc", "点特征与夹角问题", "点特征夹角检查", "update Point set Feature='拐点' where DH='JS2';update Point set Feature='直线点' where DH='JS3';insert into Line(qdh,zdh,FlowDir,startx,starty,endx,endy) values('JS3','JS4','+',1040,2040,1060,2040);" &
-        "insert into Point(DH,Feature,X,Y) values('JS5','直线点',2000,3000),('JS6','直线点',3000,3000);insert into Line(qdh,zdh,FlowDir,startx,starty,endx,endy) values('JS5','K1','+',2000,3000,2000,3020),('K2','JS5','+',2000,2980,2000,3000),('JS6','K3','+',3000,3000,3020,3000),('K4','JS6','+',2980,3000,3000,3000)",
+        "insert into Point(DH,Feature,X,Y) values('JS5','直线点',2000,3000),('JS6','直线点',3000,3000);insert into Line(qdh,zdh,FlowDir,startx,starty,endx,endy) values('JS5','K1','+',2000,3000,2000,3020),('K2','JS5','+',2000,2980,2000,3000),('JS6','K3','+',3000,3000,3020,3000),('K4','JS6','+',2980,3000,3000,3000);" &
+        "insert into Point(DH,Feature) values('JS7','直线点');insert into Line(qdh,zdh,FlowDir) values('JS7','K5','+'),('K6','JS7','+')",
         "001,JS2,,夹角(3.142弧度/180.00度)，点特征应改为直线点|002,JS3,,夹角(2.356弧度/135.00度)，点特征不应为直线点")>
     Public Sub CheckReportsExactlyItsFaults(cmd As String, errtype As String, logName As String, faults As String, expected As String)
         Dim db = ChkProject()
@@ -102,6 +103,10 @@ Public Class CheckTests
         For i = 0 To rows.Length - 1
             Assert.StartsWith((i + 1) & " 点号 " & rows(i).Split(","c)(1), block(i))
         Next
+        ' Without the data folder the log is not written, and the check still stores its findings.
+        datamulu = Path.Combine(datamulu, "missing")
+        Assert.DoesNotContain("[Exception]", Run("_" & cmd & " ", ""))
+        Assert.Equal(rows, ChkFindings(errtype))
     End Sub
 
     ' sjgfxjc clears its voltage findings (电压规范性) before a rerun, as it does its other findings.
