@@ -147,6 +147,8 @@ Public Class 连接关系
     End Sub
 
     Private Sub ToolStripButton1_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripButton1.Click
+        ' With no connection listed the grid is empty and there is nothing to save.
+        If PropertyGrid1.SelectedObject Is Nothing Then Exit Sub
         Dim dalei As String
         '线连接关系项目库的连接
         Dim ConnStrjk As String
@@ -267,6 +269,8 @@ Public Class 连接关系
     End Sub
 
     Private Sub ToolStripSplitButton1_ButtonClick(sender As System.Object, e As System.EventArgs) Handles ToolStripSplitButton1.ButtonClick
+        ' With no connection listed the grid is empty and there is nothing to copy.
+        If PropertyGrid1.SelectedObject Is Nothing Then Exit Sub
 
         Dim ConnStr As String
         Dim conn As OleDbConnection

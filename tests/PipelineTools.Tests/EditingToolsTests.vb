@@ -564,5 +564,12 @@ Public Class EditingToolsTests
         EdPress(f, "ToolStripButton1")
         Assert.Equal({"JS2,JS1"}, EdRows(db, "select qdh,zdh from Line where Note='O''Neil'"))
         f.Close()
+        ' A drain end point that starts no line: with the grid empty, copying and saving do nothing.
+        Exec(db, "delete from Line where qdh='YS2'")
+        Run("_sxcx ", EdBlockAt(2030, 1040))
+        EdPress(PointSettings, "编辑ToolStripMenuItem")
+        f = System.Windows.Forms.Application.OpenForms.OfType(Of 连接关系)().Last()
+        Assert.DoesNotContain("[Exception]", EdPress(f, "ToolStripSplitButton1") & EdPress(f, "ToolStripButton1"))
+        f.Close()
     End Sub
 End Class
