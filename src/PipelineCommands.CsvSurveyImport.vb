@@ -75,9 +75,10 @@ Partial Public Class PipelineCommands
 
         nOK = myCmd.ExecuteNonQuery()
         ' ZB rows up to this ID come from earlier imports.
-        Dim zbLastId As New System.Data.DataSet
+        Dim zbLastIdDs As New System.Data.DataSet
         Dim zbLastIdAdpt As New OleDb.OleDbDataAdapter("select max(ID) as LastID from ZB", cn)
-        zbLastIdAdpt.Fill(zbLastId)
+        zbLastIdAdpt.Fill(zbLastIdDs)
+        Dim zbLastId As Object = If(IsDBNull(zbLastIdDs.Tables(0).Rows(0)("LastID")), 0, zbLastIdDs.Tables(0).Rows(0)("LastID"))
         System.Windows.Forms.Application.DoEvents()
         Dim SQL_STR_qxjbxx As String = "select * from line"
         Dim data_qxjbxx As New OleDb.OleDbDataAdapter(SQL_STR_qxjbxx, cn)
@@ -174,7 +175,7 @@ Partial Public Class PipelineCommands
                         str_SQL = "delete from ZB where DH=? and ID<=?"
                         myCmd = New System.Data.OleDb.OleDbCommand(str_SQL, cn)
                         myCmd.Parameters.AddWithValue("@DH", strdm)
-                        myCmd.Parameters.AddWithValue("@ID", If(IsDBNull(zbLastId.Tables(0).Rows(0)("LastID")), 0, zbLastId.Tables(0).Rows(0)("LastID")))
+                        myCmd.Parameters.AddWithValue("@ID", zbLastId)
                         nOK = myCmd.ExecuteNonQuery()
                         str_SQL = "insert into ZB (DH,X,Y,H,tfbh) values(?,?,?,?,?)"
 
@@ -313,8 +314,8 @@ Partial Public Class PipelineCommands
                             n = oleDs.Tables(0).Rows.Count
                             If n > 0 Then
 
-                                If IsNumeric(oleDs.Tables(0).Rows(0).Item("S_Deep")) Then S_deep = oleDs.Tables(0).Rows(0).Item("S_Deep").ToString
                                 hasReverseDepth = IsNumeric(oleDs.Tables(0).Rows(0).Item("S_Deep"))
+                                If hasReverseDepth Then S_deep = oleDs.Tables(0).Rows(0).Item("S_Deep").ToString
 
                                 oleDs.Clear()
                                 oleAdpt.Dispose()
