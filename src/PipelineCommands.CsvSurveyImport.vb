@@ -163,8 +163,8 @@ Partial Public Class PipelineCommands
                         ' then floor((X - 8000) / 500) as two. For example, Y 81234.5 and X 9100
                         ' give "00202". If conversion fails, tdms stays "" and the row is still
                         ' inserted.
-                        x_jdbj = Int((CDbl(stry) - 80000.0#) / 500.0#)
-                        y_jdbj = Int((CDbl(strx) - 8000.0#) / 500.0#)
+                        x_jdbj = Int((Double.Parse(stry, Globalization.CultureInfo.InvariantCulture) - 80000.0#) / 500.0#)
+                        y_jdbj = Int((Double.Parse(strx, Globalization.CultureInfo.InvariantCulture) - 8000.0#) / 500.0#)
                         tdms = Format(x_jdbj, "000") & Format(y_jdbj, "00")
                     Catch ex As Exception
                     End Try
@@ -326,9 +326,10 @@ Partial Public Class PipelineCommands
                         Try
                             ' Without a reverse segment or its depth, the stored E_Deep is kept.
                             If Not hasReverseDepth Then Exit Try
-                            SQL_STR = "update line set E_Deep=" & S_deep & " where ID=" & Feature
+                            SQL_STR = "update line set E_Deep=? where ID=" & Feature
 
                             myCmd = New System.Data.OleDb.OleDbCommand(SQL_STR, cn)
+                            myCmd.Parameters.AddWithValue("@E_Deep", S_deep)
                             nOK = myCmd.ExecuteNonQuery()
                         Catch ex As Exception
                         End Try
@@ -630,10 +631,10 @@ Partial Public Class PipelineCommands
                     ElseIf rot < -3.14159 Then
                         rot += 6.283
                     End If
-                    ' rot is written into the SQL text and rounded to four decimals by the
-                    ' database.
-                    SQL_STR = "update point set rotation = round(" & rot & ",4) where dh = ?"
+                    ' rot is passed as a value and rounded to four decimals by the database.
+                    SQL_STR = "update point set rotation = round(?,4) where dh = ?"
                     myCmd = New System.Data.OleDb.OleDbCommand(SQL_STR, cn)
+                    myCmd.Parameters.AddWithValue("@rot", rot)
                     myCmd.Parameters.AddWithValue("@dh", dm)
                     myCmd.ExecuteNonQuery()
 

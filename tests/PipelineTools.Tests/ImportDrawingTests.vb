@@ -241,6 +241,19 @@ Public Class ImportDrawingTests
         Run("_clsjdr ", csv, "")
         Assert.Equal({"20101"}, ColumnOf(Query(db, "select X from ZB where DH='JS2'"), "X"))
         Assert.Equal("20101", Query(db, "select X from Point where DH='JS2'").Rows(0)(0).ToString)
+        ' Under a locale with a decimal comma, the sheet code, the reverse depth and the grate's angle are still stored.
+        Exec(db, "insert into Line(qdh,zdh,Type,S_Deep) values('JS1','JS2','JS',1.5),('JS2','JS1','JS',1.25)")
+        Exec(db, "update Point set Subsid='雨篦' where DH='JS2'")
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Run("_clsjdr ", SurveyCsv(), "")
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Equal("04024", Query(db, "select MapCode from Point where DH='JS2'").Rows(0)(0))
+        Assert.Equal(1.25, CDbl(Query(db, "select E_Deep from Line where qdh='JS1' and zdh='JS2'").Rows(0)(0)), 6)
+        Assert.Equal(1.5708, CDbl(Query(db, "select rotation from Point where DH='JS2'").Rows(0)(0)), 6)
     End Sub
 
     <Fact>
