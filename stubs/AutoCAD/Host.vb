@@ -39,6 +39,8 @@ Namespace AcadStandIn
 
         ' Like NETLOAD, the add-in's own folder is searched for the assemblies it needs.
         Public Sub Load(addinPath As String)
+            ' Mono's file dialogs fall back to the desktop folder, which a Windows session always has.
+            IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
             Dim dir = IO.Path.GetDirectoryName(IO.Path.GetFullPath(addinPath))
             AddHandler AppDomain.CurrentDomain.AssemblyResolve,
                 Function(s, e)
